@@ -1,0 +1,107 @@
+Imports System.Collections.Generic
+Imports System.Text
+Imports System.Text.RegularExpressions
+
+Public NotInheritable Class DbQueryBuilderSqlCode
+    Implements IDbQueryBuilderProcedure
+
+
+    Dim Server As DbServer
+    Dim CommandText As String
+
+
+    Public Sub New(server As DbServer, commandText As String)
+        If server Is Nothing Then
+            Throw New ArgumentNullException("server")
+        End If
+
+        If commandText Is Nothing Then
+            Throw New ArgumentNullException("commandText")
+        End If
+
+        Me.Server = server
+        Me.CommandText = DbSqlHelper.FormatSqlLineEnd(commandText)
+    End Sub
+
+    Public Function Query(values As IDictionary(Of String, Object)) As String Implements IDbQueryBuilderProcedure.Query
+        If values Is Nothing Then
+            Throw New ArgumentNullException("values")
+        End If
+
+        Return ExpandDbCodeQuery(Me.Server, Me.CommandText, values)
+    End Function
+
+
+    Public Shared Function ExpandDbCodeQuery(server As DbServer, commandText As String, values As IDictionary(Of String, Object)) As String
+        If String.IsNullOrEmpty(commandText) Then
+            Return commandText
+        End If
+
+        If server Is Nothing Then
+            Throw New ArgumentNullException("server")
+        End If
+
+        If values Is Nothing Then
+            Throw New ArgumentNullException("values")
+        End If
+
+        Dim sql As New RegularExpressions.Regex(server.SqlParameterPattern)
+        Dim m As RegularExpressions.Match
+        Dim variableName As String
+
+        ' crea la lista dei parametri presenti nella stringa sql, escludendo quelli dichiarati dall'utente
+        Dim userParNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Dim parList As New List(Of String)
+        Dim parNames As New HashSet(Of String)(StringComparer.Ordinal)
+        For Each m In sql.Matches(commandText & " ")
+            variableName = m.Groups(1).Value
+            If userParNames.Contains(variableName) Then
+                ' il parametro è già stato esaminato ed è dichiarato dall'utente
+                Continue For
+            End If
+
+            If parNames.Contains(variableName) Then
+                ' il parametro è già presente nella lista
+                Continue For
+            End If
+
+            If m.Groups(1).Index > 7 AndAlso _
+                commandText.Substring(0, m.Groups(1).Index - 1).TrimEnd().EndsWith("DECLARE", StringComparison.OrdinalIgnoreCase) Then
+                ' il parametro è dichiarato dall'utente: 
+                '   - assicura che quel nome sia escluso dai nomi dei parametri
+                '   - non perdere tempo ad esaminarlo ancora una volta, se presente una seconda volta nella stringa
+                userParNames.Add(variableName)
+            Else
+                ' parametro da inserire nella lista
+                parList.Add(variableName)
+                parNames.Add(variableName)
+            End If
+        Next
+
+        If parList.Count = 0 Then
+            ' nessun parametro nella stringa sql
+            Return commandText
+        End If
+
+        ' sostituisce i parametri con i valori passati
+        Dim newCommandText As New StringBuilder(commandText)
+        Dim obj As Object
+        obj = Nothing
+        For Each p As String In parList
+            ' legge il valore del parametro
+            variableName = p.Replace("@", "").Replace(":", "")
+            If values.TryGetValue(variableName, obj) AndAlso obj IsNot Nothing Then
+                ' sostituisce il parametro con il suo valore
+                newCommandText = newCommandText.Replace(p, server.DataTypes.ExcelValueToSqlValueByType(obj))
+            Else
+                ' sostituisce il parametro con valore null
+                newCommandText = newCommandText.Replace(p, "NULL")
+            End If
+        Next
+
+        ' compila le clausole "IS NULL"
+        Dim query As String = DbSqlParser.ReplaceSqlIsNull(newCommandText.ToString())
+        Return query
+    End Function
+
+End Class

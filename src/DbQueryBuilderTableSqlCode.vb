@@ -1,0 +1,96 @@
+Imports System.Text.RegularExpressions
+
+Public Class DbQueryBuilderTableSqlCode
+    Implements gsqlcmd.IDbQueryBuilderTableProcedure
+
+    Private Class ParameterBinding
+        Public Property Name As String
+        Friend TableColumn As Integer
+    End Class
+
+    Public Property InverseArray As Boolean Implements gsqlcmd.IDbQueryBuilderTableProcedure.InverseArray
+    Private Server As DbServer
+    Private CommandText As String
+    Private Parameters As New List(Of ParameterBinding)
+
+
+    Public Sub New(ByVal server As DbServer, ByVal commandText As String,
+    ByVal fieldColumns As IDictionary(Of String, Integer), ByVal values As IDictionary(Of String, Object))
+        If server Is Nothing Then Throw New ArgumentNullException("server")
+        If fieldColumns Is Nothing Then Throw New ArgumentNullException("fieldColumns")
+        Me.Server = server
+
+        ' With no command text, CommandText stays Nothing and no parameters are collected.
+        If String.IsNullOrEmpty(commandText) Then Return
+
+        ' Each row's script ends with a line break so consecutive row scripts stay separated.
+        Me.CommandText = DbSqlHelper.FormatSqlCommandEnd(commandText).TrimEnd & vbCrLf
+
+        Dim regex As Regex = New Regex(server.SqlParameterPattern)
+        Dim columnIndex As Integer = 0
+        Dim paramName As String
+        Dim list As New List(Of String)
+        ' Each distinct token is kept once. The text gets a trailing space so a token at the very
+        ' end still has a following character.
+        For Each m As Match In regex.Matches(commandText & " ")
+            If list.IndexOf(m.Groups(1).Value) < 0 Then list.Add(m.Groups(1).Value)
+        Next
+        list.Sort()
+
+        Dim value As Object = Nothing
+        Dim sqlValue As String = Nothing
+
+        ' Tokens are sorted and walked from the end, so a token that extends another ("@id2" and
+        ' "@id") is replaced before its prefix. Replacing "@id" first would corrupt "@id2".
+        ' Parameters keeps this order for Query.
+        For i As Integer = list.Count - 1 To 0 Step -1
+            ' Prefixes are stripped to match column and value keys, so "@Name" and ":Name" both
+            ' look up "Name".
+            paramName = list(i).Replace("@", "").Replace(":", "")
+            If fieldColumns.TryGetValue(paramName, columnIndex) Then
+                'Parameter, bound to the table column
+                Me.Parameters.Add(New ParameterBinding)
+                With Me.Parameters(Me.Parameters.Count - 1)
+                    .Name = list(i)
+                    .TableColumn = columnIndex
+                End With
+            Else
+                '"fixed" field
+                If values IsNot Nothing AndAlso values.TryGetValue(paramName, value) Then
+                    'This field is bound to a common value
+                    sqlValue = server.DataTypes.ExcelValueToSqlValueByType(value)
+                Else
+                    'Broken link! Inserting NULL value
+                    sqlValue = "NULL"
+                End If
+                'Replacing the command text directly
+                Me.CommandText = Me.CommandText.Replace(list(i), sqlValue)
+            End If
+        Next
+    End Sub
+
+
+    Public Function Query(ByVal data As Object(,), ByVal row As Integer) As String Implements gsqlcmd.IDbQueryBuilderTableProcedure.Query
+        If data Is Nothing Then Throw New ArgumentNullException("data")
+
+        Dim sqlCodeText As String = Me.CommandText
+        Dim sqlValue As String = Nothing
+
+        ' Every occurrence of each token is replaced, in the descending order set up by the
+        ' constructor.
+        For i As Integer = 0 To Me.Parameters.Count - 1
+            If Me.InverseArray Then
+                ' No column type is known here, so the SQL literal follows the value's own type.
+                sqlValue = Me.Server.DataTypes.ExcelValueToSqlValueByType(data(Me.Parameters(i).TableColumn, row))
+            Else
+                sqlValue = Me.Server.DataTypes.ExcelValueToSqlValueByType(data(row, Me.Parameters(i).TableColumn))
+            End If
+            sqlCodeText = sqlCodeText.Replace(Me.Parameters(i).Name, sqlValue)
+        Next
+
+        sqlCodeText = DbSqlParser.ReplaceSqlIsNull(sqlCodeText)
+
+        Return sqlCodeText
+    End Function
+
+End Class
