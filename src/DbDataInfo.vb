@@ -20,10 +20,10 @@ Public Class DbFieldBaseInfo
 
     Public Property OrdinalPosition As String Implements gsqlcmd.IDbFieldBaseInfo.OrdinalPosition
 
-    Public Property [DataType] As String
-    Public Property [MaxLength] As String
-    Public Property [Precision] As String
-    Public Property [Scale] As String
+    Public Property [DataType] As String Implements IDbFieldBaseInfo.DataType, IDbQueryBuilderField.DataType
+    Public Property [MaxLength] As String Implements IDbFieldBaseInfo.MaxLength, IDbQueryBuilderField.MaxLength
+    Public Property [Precision] As String Implements IDbFieldBaseInfo.Precision
+    Public Property [Scale] As String Implements IDbFieldBaseInfo.Scale
 
     Public Property [TranslatedDescription] As String Implements gsqlcmd.IDbFieldBaseInfo.TranslatedDescription
 
@@ -67,7 +67,7 @@ Public Class DbFieldBaseInfo
     Public Property SkipSelect As Boolean = False Implements gsqlcmd.IDbQueryBuilderField.SkipSelect
 
     Private _Name As String
-    Public Property [Name] As String
+    Public Property [Name] As String Implements IDbFieldBaseInfo.Name, IDbQueryBuilderField.Name
         Get
             ' The "@" prefix of a procedure parameter is stripped on read only; the raw value
             ' stays stored. For example, "@Id" reads as "Id".
@@ -118,7 +118,7 @@ Public Class DbFieldBaseInfo
 
 
     Private _DataTypeProperties As DbDataTypeProperties
-    Public ReadOnly Property DataTypeProperties As DbDataTypeProperties
+    Public ReadOnly Property DataTypeProperties As DbDataTypeProperties Implements IDbQueryBuilderField.DataTypeProperties
         Get
             ' The lookup result is cached after the first non-Nothing value. Later changes to
             ' DataType, MaxLength, Precision, Scale or Connection do not refresh it. Without a
@@ -206,25 +206,25 @@ Public Class DbFieldBaseInfo
     Public Overridable Sub SetValues(values As System.Collections.Generic.IList(Of System.Collections.Generic.KeyValuePair(Of String, Object))) Implements IDbFieldBaseInfo.SetValues
     End Sub
 
-    Public Overridable ReadOnly Property IsPrimaryKey As Boolean
+    Public Overridable ReadOnly Property IsPrimaryKey As Boolean Implements IDbQueryBuilderField.IsPrimaryKey
         Get
             Return False
         End Get
     End Property
 
-    Public Overridable ReadOnly Property IsIdentity As Boolean
+    Public Overridable ReadOnly Property IsIdentity As Boolean Implements IDbQueryBuilderField.IsIdentity
         Get
             Return False
         End Get
     End Property
 
-    Public Overridable ReadOnly Property IsNullable As Boolean
+    Public Overridable ReadOnly Property IsNullable As Boolean Implements IDbQueryBuilderField.IsNullable
         Get
             Return True
         End Get
     End Property
 
-    Public Overridable ReadOnly Property IsComputed As Boolean
+    Public Overridable ReadOnly Property IsComputed As Boolean Implements IDbQueryBuilderField.IsComputed
         Get
             Return False
         End Get

@@ -3,6 +3,11 @@ Option Explicit On
 
 Public Interface IDbFieldBaseInfo
   Property OrdinalPosition As String
+  Property Name As String
+  Property DataType As String
+  Property MaxLength As String
+  Property Precision As String
+  Property Scale As String
   Property ParameterMode As String
   ' Properties for value lists.
   Property TranslatedName As String

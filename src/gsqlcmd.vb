@@ -5,6 +5,7 @@ Imports System.IO
 Imports System.Configuration
 Imports System.Reflection
 
+Namespace Program
 Friend Class gsqlcmd
 
     Friend Shared Sub ListConnections()
@@ -262,3 +263,4 @@ Friend Class gsqlcmd
     End Sub
 
 End Class
+End Namespace
