@@ -6,16 +6,50 @@ Friend NotInheritable Class DbSqlHelper
     Private Sub New()
     End Sub
 
+    ''' <summary>
+    ''' Splits "schema.name", "[schema].[name]", "schema"."name", `schema`.`name` or a bare name
+    ''' at the last dot outside quotes, and removes the quotes. A bare name gives no schema.
+    ''' </summary>
     Friend Shared Sub ParseQueryObject(ByVal queryObject As String, ByRef schema As String, ByRef name As String)
-        Throw New NotImplementedException()
+        schema = Nothing
+        name = Nothing
+        If String.IsNullOrEmpty(queryObject) Then Return
+
+        Dim parts As New List(Of String)
+        Dim part As New System.Text.StringBuilder()
+        Dim closingQuote As Char = Nothing
+        For Each c As Char In queryObject.Trim()
+            If closingQuote <> Nothing Then
+                If c = closingQuote Then closingQuote = Nothing Else part.Append(c)
+            ElseIf c = "["c Then
+                closingQuote = "]"c
+            ElseIf c = """"c OrElse c = "`"c Then
+                closingQuote = c
+            ElseIf c = "."c Then
+                parts.Add(part.ToString())
+                part.Clear()
+            Else
+                part.Append(c)
+            End If
+        Next
+        parts.Add(part.ToString())
+
+        name = parts(parts.Count - 1)
+        If parts.Count > 1 Then schema = parts(parts.Count - 2)
     End Sub
 
     Friend Shared Function GetObjectSchema(ByVal queryObject As String) As String
-        Throw New NotImplementedException()
+        Dim schema As String = Nothing
+        Dim name As String = Nothing
+        ParseQueryObject(queryObject, schema, name)
+        Return schema
     End Function
 
     Friend Shared Function GetObjectName(ByVal queryObject As String) As String
-        Throw New NotImplementedException()
+        Dim schema As String = Nothing
+        Dim name As String = Nothing
+        ParseQueryObject(queryObject, schema, name)
+        Return name
     End Function
 
     Friend Shared Function GetBooleanValue(ByVal value As String) As Boolean
