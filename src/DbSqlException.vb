@@ -120,7 +120,7 @@ Friend NotInheritable Class DbSqlException
 					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(dbex.ErrorCode), CStr(dbex.Message), CBool(IsConnectionOpening))
 					dbex = Nothing
 
-				Case "Npgsql.NpgsqlException"
+				Case "Npgsql.PostgresException"
 					' The raw code object is passed on unconverted and matched against the
 					' SQLSTATE strings below.
 					Dim code As Object = CallByName(ex, "Code", CallType.Get)
@@ -285,7 +285,7 @@ Friend NotInheritable Class DbSqlException
 				End Select
 
 			Case DbProviderType.PostgreSqlNet, DbProviderType.PostgreSqlOdbc
-				Select Case errorCode
+				Select Case CStr(errorCode)
 					Case "01007" ' usage of pgAgent (Access control violation: 7 ERROR:  must be superuser to use pgAgent)
 						Return DbExecuteStatus.NoPermission
 					Case "42P13", "42601" ' syntax in backup file

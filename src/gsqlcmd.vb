@@ -37,7 +37,7 @@ Friend Class gsqlcmd
                 For Each connString As ConnectionStringSettings In connStrings
                     ' Only entries that have a defining source file are printed. Entries with no
                     ' source are passed over.
-                    If String.IsNullOrEmpty(connString.ElementInformation.Source) Then
+                    If String.IsNullOrEmpty(connString.ElementInformation.Source) AndAlso Not connString.ElementInformation.IsPresent Then
                     Else
                         Console.WriteLine("{0,-15} {1}", section, connString.Name)
                     End If
