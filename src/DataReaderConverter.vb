@@ -561,12 +561,12 @@ Public Class DataReaderToTxtConverter
         If resultElementList = 2 AndAlso columns = 1 AndAlso String.IsNullOrEmpty(Me._Result) AndAlso txt.Length > 1 Then
             ' A single value (one column, one data row) written first leaves out its CR LF.
             ' For example, a scalar query prints with no line break.
-            txt.Remove(txt.Length - 2, 2)
+            txt.Remove(txt.Length - Environment.NewLine.Length, Environment.NewLine.Length)
             IsRemovedLineEnd = True
         ElseIf IsRemovedLineEnd Then
             ' Puts back the line break held back by an earlier single-value set before
             ' appending the next one.
-            Me._Result &= ControlChars.CrLf
+            Me._Result &= Environment.NewLine
             IsRemovedLineEnd = False
         End If
 

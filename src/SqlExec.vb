@@ -339,8 +339,8 @@ Public NotInheritable Class SqlExec
     Dim shouldClose As Boolean = True
     Dim readState As Object
 
-    DbSqlConnect.ConnectionTimeout = If(formatter.ConnectionTimeout >= 0, 0, ConfigurationHelper.GetAppSettingsInteger("ConnectionTimeout", -1))
-    DbSqlConnect.CommandTimeout = If(formatter.CommandTimeout >= 0, 0, ConfigurationHelper.GetAppSettingsInteger("CommandTimeout", -1))
+    DbSqlConnect.ConnectionTimeout = If(formatter.ConnectionTimeout >= 0, formatter.ConnectionTimeout, ConfigurationHelper.GetAppSettingsInteger("ConnectionTimeout", -1))
+    DbSqlConnect.CommandTimeout = If(formatter.CommandTimeout >= 0, formatter.CommandTimeout, ConfigurationHelper.GetAppSettingsInteger("CommandTimeout", -1))
     DbSqlConnect.UseTransaction = Not formatter.NoTransaction
     If formatter.TraceEnabled Then
       DbSqlConnect.TraceSQL.Enabled = True
