@@ -136,7 +136,7 @@ Friend Class gsqlcmd
                     Exit For
                 End If
             Else
-                Console.WriteLine(UnknownOption, unknownOption)
+                Console.WriteLine(My.Resources.UnknownOption, unknownOption)
                 Environment.ExitCode = 2
             End If
         Next

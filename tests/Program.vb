@@ -61,7 +61,7 @@ Public Module Databases
     ''' Writes gsqlcmd.exe.config into the folder, the local configuration file, with the given
     ''' named connections: name, provider name and connection string.
     ''' </summary>
-    Public Sub WriteLocalConfig(ByVal folder As String, ParamArray connections() As String())
+    Public Sub WriteLocalConfig(ByVal folder As String, ParamArray connections As String()())
         Dim sb As New StringBuilder()
         sb.AppendLine("<?xml version=""1.0"" encoding=""utf-8""?>")
         sb.AppendLine("<configuration>")
