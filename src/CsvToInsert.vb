@@ -285,8 +285,12 @@ Public NotInheritable Class CsvToInsert
         Dim table As String = Nothing
 
         DbSqlHelper.ParseQueryObject(tableName, schema, table)
+        ' With no /table, the table takes the name of the CSV file.
+        If String.IsNullOrEmpty(table) Then table = Path.GetFileNameWithoutExtension(srcFileName)
 
         Dim sql = server.GenerateCreateTableSql(schema, table, False, True, fields, 0)
+        ' A bare name has no schema: the empty quoted schema and its dot are dropped.
+        If String.IsNullOrEmpty(schema) Then sql = sql.Replace(String.Format(Globalization.CultureInfo.InvariantCulture, server.ObjectNameFormat, "") & ".", "")
         CommandLine.WriteAllText(outFileName, sql, outputEncoding)
     End Sub
 
