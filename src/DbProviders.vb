@@ -82,9 +82,17 @@ Friend NotInheritable Class DbProviders
         End Get
     End Property
 
+    ''' <summary>
+    ''' Nothing while no NuoDB .NET provider is registered, so that a NuoDB ODBC connection keeps
+    ''' its driver (DbObjectConnection.DatabaseProvider).
+    ''' </summary>
     Friend Shared ReadOnly Property NuoDbNetProvider As DbProvider
         Get
-            Return GetProvider(DbProviderType.NuoDbNet)
+            Dim provider As DbProvider = GetProvider(DbProviderType.NuoDbNet)
+            For Each row As DataRow In Common.DbProviderFactories.GetFactoryClasses().Rows
+                If String.Equals(CStr(row("InvariantName")), provider.ProviderName, StringComparison.OrdinalIgnoreCase) Then Return provider
+            Next
+            Return Nothing
         End Get
     End Property
 
