@@ -1,3 +1,6 @@
+Imports System.Data.Common
+Imports System.Reflection
+
 ''' <summary>
 ''' Runs the SQL Server Compact engine operations of the provider the code names.
 ''' </summary>
@@ -7,10 +10,33 @@ Friend NotInheritable Class DbSqlCeHelper
     End Sub
 
     Friend Shared Function CreateDatabase(ByVal providerName As String, ByVal connectionString As String, ByRef errorMessage As String) As Boolean
-        Throw New NotImplementedException()
+        Return ExecuteEngineCommand(providerName, connectionString, "CreateDatabase", errorMessage)
     End Function
 
+    ''' <summary>
+    ''' The engine is reached through the provider: its SqlCeEngine type is taken from the
+    ''' assembly of the provider's factory, so each provider name runs its own engine version.
+    ''' </summary>
     Friend Shared Function ExecuteEngineCommand(ByVal providerName As String, ByVal connectionString As String, ByVal command As String, ByRef errorMessage As String) As Boolean
-        Throw New NotImplementedException()
+        Try
+            Dim factory As DbProviderFactory = DbProviderFactories.GetFactory(providerName)
+            Dim engineType As Type = factory.GetType().Assembly.GetType("System.Data.SqlServerCe.SqlCeEngine", True)
+            Dim engine As Object = Activator.CreateInstance(engineType, connectionString)
+            Try
+                engineType.InvokeMember(command, BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase, Nothing, engine, Nothing)
+            Finally
+                Dim disposable As IDisposable = TryCast(engine, IDisposable)
+                If disposable IsNot Nothing Then disposable.Dispose()
+            End Try
+            Return True
+        Catch ex As Exception
+            ' Reflection wraps the engine's exception, so the innermost message is the engine's.
+            Dim inner As Exception = ex
+            While inner.InnerException IsNot Nothing
+                inner = inner.InnerException
+            End While
+            errorMessage = inner.Message
+            Return False
+        End Try
     End Function
 End Class
