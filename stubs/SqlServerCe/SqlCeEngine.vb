@@ -61,7 +61,7 @@ Namespace System.Data.SqlServerCe
             End If
             Dim fileVersion As String = text.Substring(Header.Length, lineEnd - Header.Length)
             If Not upgrade AndAlso fileVersion <> EngineVersion() Then
-                Throw New InvalidOperationException(String.Format("The database file has been created by an earlier version of SQL Server Compact. Please upgrade using SqlCeEngine.Upgrade() method. [ Db version = {0}, Requested version = {1}, File name = {2} ]", fileVersion, EngineVersion(), fileName))
+                Throw New InvalidOperationException(String.Format("The database file has been created by another version of SQL Server Compact. Use SqlCeEngine.Upgrade() to change it. [ Db version = {0}, Requested version = {1}, File name = {2} ]", fileVersion, EngineVersion(), fileName))
             End If
             Dim newFile As String = fileName & ".tmp"
             WriteDatabase(newFile, text.Substring(lineEnd + 1))
