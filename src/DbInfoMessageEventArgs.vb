@@ -57,7 +57,8 @@ Public Class DbInfoMessageEventArgs
                     If notice Is Nothing Then
                         Exit Sub
                     Else
-                        _Message = CStr(CallByName(notice, "Message", CallType.Get))
+                        ' Npgsql 4 and later name the text MessageText.
+                        _Message = CStr(CallByName(notice, If(notice.GetType().GetProperty("MessageText") Is Nothing, "Message", "MessageText"), CallType.Get))
                     End If
                 ' The SqlClient, OleDb and ODBC info-message args all expose a Message
                 ' property.
