@@ -97,6 +97,18 @@ Public NotInheritable Class CsvToInsert
                         r = "varchar(255)"
                 End Select
 
+            Case DbServerType.PostgreSQL
+                Select Case t.ToString()
+                    Case "System.DateTime"
+                        r = "timestamp"
+                    Case "System.Int32"
+                        r = "integer"
+                    Case "System.Double"
+                        r = "double precision"
+                    Case Else
+                        r = "varchar(255)"
+                End Select
+
         End Select
 
         Return r

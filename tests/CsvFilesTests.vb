@@ -51,7 +51,7 @@ Public Class CsvFilesTests
     <Theory>
     <InlineData("/mssql", "CREATE TABLE [dbo].[t] (|    [id] int IDENTITY(1,1) NOT NULL,|    [price] float NULL,|    [day] datetime NULL,|  CONSTRAINT [PK_t_dbo] PRIMARY KEY CLUSTERED (")>
     <InlineData("/mysql", "CREATE TABLE `dbo`.`t` (|    `id` int NOT NULL AUTO_INCREMENT,|    `day` datetime,|  PRIMARY KEY (`id`)")>
-    <InlineData("/pgsql", "CREATE TABLE IF NOT EXISTS ""dbo"".""t"" (|    ""id"" varchar(255) NOT NULL,|  PRIMARY KEY (""id"")")>
+    <InlineData("/pgsql", "CREATE TABLE IF NOT EXISTS ""dbo"".""t"" (|    ""id"" integer NOT NULL,|  PRIMARY KEY (""id"")")>
     <InlineData("/oracle", "CREATE TABLE ""dbo"".""t"" (|    ""price"" BINARY_FLOAT,|CREATE SEQUENCE ""dbo"".""SQ_t_id""")>
     <InlineData("/sqlce", "CREATE TABLE [t](|    [id] int IDENTITY(0,1) NOT NULL,")>
     Public Sub CreateWritesTheTableOfEachServer(ByVal server As String, ByVal expected As String)
