@@ -117,8 +117,8 @@ Public Class DbServer
     Public Property InsertRowFormat As String
     Public Property UpdateRowFormat As String
     Public Property DeleteRowFormat As String
-    Public Property InsertIdentityOnFormat As String
-    Public Property InsertIdentityOffFormat As String
+    Public Property InsertIdentityOnFormat As String = String.Empty
+    Public Property InsertIdentityOffFormat As String = String.Empty
     Public Property PrintTotalFormat As String
 
     ''' <summary>The rowset of routine parameters, or Nothing when the server gives a parameter list to parse.</summary>
