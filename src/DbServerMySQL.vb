@@ -43,6 +43,7 @@ Public Class DbServerMySQL
 		' ":id", but one at the very start or end of the text has no neighbour and does not match.
 		SqlParameterPattern = "[ (,>+-/*<=](:\w+)[ ),+-/*;\r\n]"
 		ExecuteProcedureFormat = "CALL {0} ({1});" & ControlChars.NewLine
+		ExecuteFormats.Item("FUNCTION") = "SELECT {0} ({1});" & ControlChars.NewLine
 		ScriptBatchTerminator = ";"
 		' Print lines start with "--", so the server reads them as comments.
 		ScriptPrintCommand = "-- print"

@@ -66,6 +66,7 @@ Public Class DbServerPostgreSQL : Inherits DbServer
         ' Procedures are called as set-returning functions, for example SELECT * FROM "s"."f" (1,
         ' 'a');
         ExecuteProcedureFormat = "SELECT * FROM {0} ({1});" & vbCrLf
+        ExecuteFormats.Item("PROCEDURE") = "CALL {0} ({1});" & vbCrLf
         ScriptBatchTerminator = ";"
         ' Starts with "--", so the server treats these lines as comments while the script runner
         ' can still pick them out as messages.
