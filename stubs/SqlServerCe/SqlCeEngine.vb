@@ -23,59 +23,42 @@ Namespace System.Data.SqlServerCe
 
         Public Sub CreateDatabase()
             If String.IsNullOrEmpty(fileName) Then Throw New InvalidOperationException("The connection string has no Data Source.")
-            If File.Exists(fileName) Then
-                Throw New IOException(String.Format("File already exists. Try using a different database name. [ File name = {0} ]", fileName))
-            End If
-            WriteDatabase(fileName, "")
+            If File.Exists(fileName) Then Throw New IOException(String.Format("The database file {0} already exists.", fileName))
+            File.WriteAllText(fileName, Header & GetType(SqlCeEngine).Assembly.GetName().Version.ToString(2) & vbLf)
         End Sub
 
         Public Sub Compact()
-            Rewrite(False)
+            Rewrite()
         End Sub
 
         Public Sub Shrink()
-            Rewrite(False)
+            Rewrite()
         End Sub
 
         Public Sub Repair()
-            Rewrite(False)
+            Rewrite()
         End Sub
 
         Public Sub Upgrade()
-            Rewrite(True)
+            Rewrite()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
-        ' Reads an existing database, then writes it back through a new file, as the engine
-        ' writes a compacted copy and replaces the old one. Upgrade stamps this engine's version.
-        Private Sub Rewrite(ByVal upgrade As Boolean)
+        ' Writes an existing database back through a new file, as the engine writes a compacted
+        ' copy and replaces the old one.
+        Private Sub Rewrite()
             If String.IsNullOrEmpty(fileName) OrElse Not File.Exists(fileName) Then
-                Throw New FileNotFoundException(String.Format("The database file cannot be found. Check the path to the database. [ Data Source = {0} ]", fileName))
+                Throw New FileNotFoundException(String.Format("The database file {0} does not exist.", fileName))
             End If
             Dim text As String = File.ReadAllText(fileName)
-            Dim lineEnd As Integer = text.IndexOf(vbLf)
-            If Not text.StartsWith(Header) OrElse lineEnd < 0 Then
-                Throw New InvalidDataException(String.Format("The database file is not a SQL Server Compact database file. [ Data Source = {0} ]", fileName))
-            End If
-            Dim fileVersion As String = text.Substring(Header.Length, lineEnd - Header.Length)
-            If Not upgrade AndAlso fileVersion <> EngineVersion() Then
-                Throw New InvalidOperationException(String.Format("The database file has been created by another version of SQL Server Compact. Use SqlCeEngine.Upgrade() to change it. [ Db version = {0}, Requested version = {1}, File name = {2} ]", fileVersion, EngineVersion(), fileName))
-            End If
+            If Not text.StartsWith(Header) Then Throw New InvalidDataException(String.Format("The file {0} is not a database file.", fileName))
             Dim newFile As String = fileName & ".tmp"
-            WriteDatabase(newFile, text.Substring(lineEnd + 1))
+            File.WriteAllText(newFile, text)
             File.Copy(newFile, fileName, True)
             File.Delete(newFile)
         End Sub
-
-        Private Shared Sub WriteDatabase(ByVal path As String, ByVal content As String)
-            File.WriteAllText(path, Header & EngineVersion() & vbLf & content)
-        End Sub
-
-        Private Shared Function EngineVersion() As String
-            Return GetType(SqlCeEngine).Assembly.GetName().Version.ToString(2)
-        End Function
     End Class
 
 End Namespace
