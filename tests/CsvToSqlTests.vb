@@ -7,21 +7,10 @@ Imports System.Text
 ''' </summary>
 Public Class CsvToSqlTests
 
-    Private Shared ReadOnly Property PgNet As String = "Host=127.0.0.1;Port=" & Databases.PgPort & ";Database=gsqlcmd;Username=gsqlcmd;Password=gsqlcmd"
-    Private Shared ReadOnly Property MyNet As String = "Server=127.0.0.1;Port=" & Databases.MySqlPort & ";Database=gsqlcmd;Uid=gsqlcmd;Pwd=gsqlcmd"
-
-    Private Shared Function OdbcString(ByVal driver As String, ByVal port As String) As String
-        Return "Driver={" & driver & "};Server=127.0.0.1;Port=" & port & ";Database=gsqlcmd;Uid=gsqlcmd;Pwd=gsqlcmd"
-    End Function
-
     ''' <summary>A folder with a connection per provider and the sample CSV file data.csv.</summary>
     Private Shared Function NewFolder() As String
         Dim folder = Program.NewFolder()
-        Databases.WriteLocalConfig(folder,
-            {"pgnet", "Npgsql", PgNet},
-            {"mynet", "MySql.Data.MySqlClient", MyNet},
-            {"pgodbc", "System.Data.Odbc", OdbcString("PostgreSQL Unicode", Databases.PgPort)},
-            {"myodbc", "System.Data.Odbc", OdbcString("MySQL ODBC 8.0 Unicode Driver", Databases.MySqlPort)})
+        Databases.WriteProviderConnections(folder)
         ' An integer key, text holding a quote, a separator and a backslash, a decimal, a date and
         ' an empty cell.
         File.WriteAllText(Path.Combine(folder, "data.csv"),

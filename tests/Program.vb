@@ -57,6 +57,22 @@ Public Module Databases
     Public ReadOnly Property PgPort As String = If(Environment.GetEnvironmentVariable("GSQLCMD_PG_PORT"), "5432")
     Public ReadOnly Property MySqlPort As String = If(Environment.GetEnvironmentVariable("GSQLCMD_MYSQL_PORT"), "3306")
 
+    Public ReadOnly Property PgNet As String = "Host=127.0.0.1;Port=" & PgPort & ";Database=gsqlcmd;Username=gsqlcmd;Password=gsqlcmd"
+    Public ReadOnly Property MyNet As String = "Server=127.0.0.1;Port=" & MySqlPort & ";Database=gsqlcmd;Uid=gsqlcmd;Pwd=gsqlcmd"
+
+    Public Function OdbcString(ByVal driver As String, ByVal port As String) As String
+        Return "Driver={" & driver & "};Server=127.0.0.1;Port=" & port & ";Database=gsqlcmd;Uid=gsqlcmd;Pwd=gsqlcmd"
+    End Function
+
+    ''' <summary>Names a connection for each provider: pgnet, mynet, pgodbc and myodbc.</summary>
+    Public Sub WriteProviderConnections(ByVal folder As String)
+        WriteLocalConfig(folder,
+            {"pgnet", "Npgsql", PgNet},
+            {"mynet", "MySql.Data.MySqlClient", MyNet},
+            {"pgodbc", "System.Data.Odbc", OdbcString("PostgreSQL Unicode", PgPort)},
+            {"myodbc", "System.Data.Odbc", OdbcString("MySQL ODBC 8.0 Unicode Driver", MySqlPort)})
+    End Sub
+
     ''' <summary>
     ''' Writes gsqlcmd.exe.config into the folder, the local configuration file, with the given
     ''' named connections: name, provider name and connection string.
