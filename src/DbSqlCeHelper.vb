@@ -22,8 +22,16 @@ Friend NotInheritable Class DbSqlCeHelper
             Dim factory As DbProviderFactory = DbProviderFactories.GetFactory(providerName)
             Dim engineType As Type = factory.GetType().Assembly.GetType("System.Data.SqlServerCe.SqlCeEngine", True)
             Dim engine As Object = Activator.CreateInstance(engineType, connectionString)
+            ' Compact and Repair take a destination connection string, Nothing working in place,
+            ' and Repair an option of the engine's own RepairOption enum.
+            Dim args As Object() = Nothing
+            If command = "Compact" Then
+                args = New Object() {Nothing}
+            ElseIf command = "Repair" Then
+                args = New Object() {Nothing, [Enum].Parse(engineType.Assembly.GetType("System.Data.SqlServerCe.RepairOption", True), "RecoverCorruptedRows")}
+            End If
             Try
-                engineType.InvokeMember(command, BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase, Nothing, engine, Nothing)
+                engineType.InvokeMember(command, BindingFlags.InvokeMethod Or BindingFlags.Public Or BindingFlags.Instance Or BindingFlags.IgnoreCase, Nothing, engine, args)
             Finally
                 Dim disposable As IDisposable = TryCast(engine, IDisposable)
                 If disposable IsNot Nothing Then disposable.Dispose()

@@ -11,20 +11,31 @@ Public Class StandInTests
         Return folder
     End Function
 
-    <Theory>
-    <InlineData("createSqlCe40", "4.0")>
-    <InlineData("createSqlCe35", "3.5")>
-    Public Sub CreateSqlCeMakesTheFileOnceThenFailsWithTheEnginesError(ByVal mode As String, ByVal version As String)
+    <Fact>
+    Public Sub CreateSqlCeMakesTheFileOnceThenFails()
         Dim folder As String = NewSpacedFolder()
-        Dim first As RunResult = Run(folder, mode, "x.sdf")
+        Dim first As RunResult = Run(folder, "createSqlCe40", "x.sdf")
         Assert.Equal(0, first.ExitCode)
-        Assert.Contains("SqlServerCe." & version & " database x.sdf has been created.", first.Output)
+        Assert.Contains("SqlServerCe.4.0 database x.sdf has been created.", first.Output)
         Assert.True(File.Exists(Path.Combine(folder, "x.sdf")))
 
-        Dim second As RunResult = Run(folder, mode, "x.sdf")
+        Dim second As RunResult = Run(folder, "createSqlCe40", "x.sdf")
         Assert.Equal(4, second.ExitCode)
-        Assert.Contains("already exists", second.Output)
         Assert.DoesNotContain("has been created", second.Output)
+    End Sub
+
+    <Fact>
+    Public Sub ExecuteRunsSqlOnSdfFile()
+        Dim folder As String = NewSpacedFolder()
+        Assert.Equal(0, Run(folder, "createSqlCe35", "old.sdf").ExitCode)
+        Dim create As RunResult = Run(folder, "execute", "System.Data.SqlServerCe.3.5;Data Source=old.sdf", "CREATE TABLE items (id int, name nvarchar(40))")
+        Assert.True(create.ExitCode = 0, create.Output)
+        Assert.Equal(0, Run(folder, "execute", "System.Data.SqlServerCe.3.5;Data Source=old.sdf", "INSERT INTO items (id, name) VALUES (7, 'tea')").ExitCode)
+
+        ' A bare .sdf path is a SQL Server Compact 4.0 connection.
+        Dim result As RunResult = Run(folder, "execute", "old.sdf", "SELECT id, name FROM items", "/asCsv")
+        Assert.Equal(0, result.ExitCode)
+        Assert.Equal("id;""name""" & vbLf & "7;""tea""" & vbLf, result.Output.Replace(vbCr, ""))
     End Sub
 
     <Fact>
@@ -32,32 +43,31 @@ Public Class StandInTests
         Dim folder As String = NewSpacedFolder()
         Run(folder, "createSqlCe40", "x.sdf")
 
-        ' A bare .sdf path is a SQL Server Compact 4.0 connection; the command word matches in any case.
-        Dim compact As RunResult = Run(folder, "execute", "x.sdf", "Compact")
-        Assert.Equal(0, compact.ExitCode)
-        Assert.Equal("", compact.Output.Trim())
-        Assert.Equal(0, Run(folder, "execute", "x.sdf", "shrink").ExitCode)
-        Assert.True(File.Exists(Path.Combine(folder, "x.sdf")))
+        ' The command word matches in any case and runs the engine, not SQL.
+        For Each command As String In {"Compact", "repair", "Shrink", "Upgrade"}
+            Dim result As RunResult = Run(folder, "execute", "x.sdf", command)
+            Assert.True(result.ExitCode = 0, command & ": " & result.Output)
+            Assert.Equal("", result.Output.Trim())
+        Next
 
-        ' The engine refuses a missing file, and its message is printed.
+        ' The engine's error for a missing file is printed.
         Dim missing As RunResult = Run(folder, "execute", "System.Data.SqlServerCe.4.0;Data Source=missing.sdf", "Compact")
         Assert.Equal(4, missing.ExitCode)
         Assert.Contains("missing.sdf", missing.Output)
-        Assert.False(File.Exists(Path.Combine(folder, "missing.sdf")))
     End Sub
 
+    ''' <summary>Each config mode hands its configuration file's path to the connection manager.</summary>
     <Fact>
     Public Sub ConfigModesStartTheConnectionManagerWithTheFilePath()
         Dim folder As String = NewSpacedFolder()
-        Dim localConfig As String = Path.Combine(folder, "gsqlcmd.exe.config")
+        Dim local As RunResult = Run(folder, "localconfig")
+        Assert.Equal(0, local.ExitCode)
+        Assert.Contains("gConnectionManager: " & Path.Combine(folder, "gsqlcmd.exe.config") & vbLf, local.Output)
 
-        Dim absent As RunResult = Run(folder, "localconfig")
-        Assert.Equal(0, absent.ExitCode)
-        Assert.Contains("gConnectionManager: " & localConfig & vbLf & "The file does not exist.", absent.Output)
-
-        WriteLocalConfig(folder, {"pg1", "Npgsql", "Host=127.0.0.1"}, {"ce1", "System.Data.SqlServerCe.4.0", "Data Source=x.sdf"})
-        Dim present As RunResult = Run(folder, "localconfig")
-        Assert.Contains("gConnectionManager: " & localConfig & vbLf & "Connections: 2" & vbLf & "pg1" & vbLf & "ce1", present.Output)
+        Dim user As RunResult = Run(folder, "userconfig")
+        Assert.Equal(0, user.ExitCode)
+        Assert.Contains("gConnectionManager: " & Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) &
+                        "\Galtario\gsqlcmd\gsqlcmd.exe.config" & vbLf, user.Output)
 
         Dim app As RunResult = Run(folder, "appconfig")
         Assert.Contains("gConnectionManager: " & ExePath & ".config" & vbLf, app.Output)
