@@ -188,7 +188,6 @@ Friend Class CommandLine
     Friend Shared Sub StartProcess(ByVal fileName As String, ByVal arguments As String)
         Dim startInfo As New ProcessStartInfo(fileName)
         If arguments IsNot Nothing Then startInfo.Arguments = arguments
-        startInfo.UseShellExecute = False
         Process.Start(startInfo)
     End Sub
 

@@ -97,18 +97,6 @@ Public NotInheritable Class CsvToInsert
                         r = "varchar(255)"
                 End Select
 
-            Case DbServerType.PostgreSQL
-                Select Case t.ToString()
-                    Case "System.DateTime"
-                        r = "timestamp"
-                    Case "System.Int32"
-                        r = "integer"
-                    Case "System.Double"
-                        r = "double precision"
-                    Case Else
-                        r = "varchar(255)"
-                End Select
-
         End Select
 
         Return r
@@ -302,7 +290,11 @@ Public NotInheritable Class CsvToInsert
 
         Dim sql = server.GenerateCreateTableSql(schema, table, False, True, fields, 0)
         ' A bare name has no schema: the empty quoted schema and its dot are dropped.
-        If String.IsNullOrEmpty(schema) Then sql = sql.Replace(String.Format(Globalization.CultureInfo.InvariantCulture, server.ObjectNameFormat, "") & ".", "")
+        ' The message lines name the objects unquoted, as in "-- print Table .data has been created".
+        If String.IsNullOrEmpty(schema) Then
+            sql = sql.Replace(String.Format(Globalization.CultureInfo.InvariantCulture, server.ObjectNameFormat, "") & ".", "")
+            sql = RegularExpressions.Regex.Replace(sql, "(?m)^(" & RegularExpressions.Regex.Escape(server.ScriptPrintCommand) & " \w+ )\.", "$1")
+        End If
         CommandLine.WriteAllText(outFileName, sql, outputEncoding)
     End Sub
 

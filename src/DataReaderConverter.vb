@@ -172,7 +172,7 @@ Public Class DataReaderToCsvConverter
                 CsvString.Append("_RowNum")
                 CsvString.Append(Me.Separator)
             End If
-            If Not String.IsNullOrEmpty(Me.AddHeader) Then
+            If Not String.IsNullOrEmpty(Me.AddHeader) AndAlso Not SkipHeaderOutput Then
                 CsvString.Append(Me.AddHeader)
                 CsvString.Append(Me.Separator)
             End If
@@ -559,7 +559,7 @@ Public Class DataReaderToTxtConverter
 
         ' Skip last line break
         If resultElementList = 2 AndAlso columns = 1 AndAlso String.IsNullOrEmpty(Me._Result) AndAlso txt.Length > 1 Then
-            ' A single value (one column, one data row) written first leaves out its CR LF.
+            ' A single value (one column, one data row) written first leaves out its line break.
             ' For example, a scalar query prints with no line break.
             txt.Remove(txt.Length - Environment.NewLine.Length, Environment.NewLine.Length)
             IsRemovedLineEnd = True

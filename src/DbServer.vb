@@ -92,19 +92,14 @@ Public Class DbServer
     Public Property SqlParameterPattern As String
 
     Public Property ExecuteProcedureFormat As String
-    ''' <summary>Execute formats by object type, such as FUNCTION, with a _NET suffix for .NET providers.</summary>
+    ''' <summary>Execute formats by object type, such as FUNCTION; a .NET provider looks up the type with a _NET suffix.</summary>
     Public ReadOnly Property ExecuteFormats As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
-    ''' <summary>
-    ''' The format registered for the object type, else the one without the _NET suffix, else
-    ''' ExecuteProcedureFormat.
-    ''' </summary>
+    ''' <summary>The format registered for the object type, else ExecuteProcedureFormat.</summary>
     Public Function ExecuteFormat(ByVal objectType As String) As String
         Dim format As String = Nothing
         If objectType Is Nothing Then Return ExecuteProcedureFormat
         If ExecuteFormats.TryGetValue(objectType, format) Then Return format
-        If objectType.EndsWith("_NET", StringComparison.OrdinalIgnoreCase) AndAlso
-            ExecuteFormats.TryGetValue(objectType.Substring(0, objectType.Length - 4), format) Then Return format
         Return ExecuteProcedureFormat
     End Function
 

@@ -44,6 +44,7 @@ Public Class DbServerMySQL
 		SqlParameterPattern = "[ (,>+-/*<=](:\w+)[ ),+-/*;\r\n]"
 		ExecuteProcedureFormat = "CALL {0} ({1});" & ControlChars.NewLine
 		ExecuteFormats.Item("FUNCTION") = "SELECT {0} ({1});" & ControlChars.NewLine
+		ExecuteFormats.Item("FUNCTION_NET") = ExecuteFormats("FUNCTION")
 		ScriptBatchTerminator = ";"
 		' Print lines start with "--", so the server reads them as comments.
 		ScriptPrintCommand = "-- print"

@@ -63,10 +63,11 @@ Public Class DbServerPostgreSQL : Inherits DbServer
         ' also count as delimiters.
         SqlParameterPattern = "[ (,>+-/*<=](:\w+)[ ),+-/*;\r\n]"
 
-        ' Procedures are called as set-returning functions, for example SELECT * FROM "s"."f" (1,
-        ' 'a');
+        ' Functions are called as set-returning functions, for example SELECT * FROM "s"."f" (1,
+        ' 'a'); procedures with CALL, through .NET and ODBC providers alike.
         ExecuteProcedureFormat = "SELECT * FROM {0} ({1});" & vbCrLf
         ExecuteFormats.Item("PROCEDURE") = "CALL {0} ({1});" & vbCrLf
+        ExecuteFormats.Item("PROCEDURE_NET") = ExecuteFormats("PROCEDURE")
         ScriptBatchTerminator = ";"
         ' Starts with "--", so the server treats these lines as comments while the script runner
         ' can still pick them out as messages.

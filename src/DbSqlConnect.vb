@@ -437,12 +437,12 @@ Public NotInheritable Class DbSqlConnect
         If reader.FieldCount <> 1 OrElse rowCount <> 1 Then
             Return False
         End If
-        ' The Npgsql reader's command is read through a non-public field. If that field is absent,
+        ' The Npgsql reader's command is read through a non-public property. If it is absent,
         ' the reader is treated as no refcursor result.
-        If reader.GetType.FullName = "Npgsql.ForwardsOnlyDataReader" Then
-            Dim commandInfo = reader.GetType.GetField("_command", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.GetField)
+        If reader.GetType.FullName = "Npgsql.NpgsqlDataReader" Then
+            Dim commandInfo = reader.GetType.GetProperty("Command", BindingFlags.Instance Or BindingFlags.NonPublic)
             If commandInfo Is Nothing Then Return False
-            Dim command = commandInfo.GetValue(reader)
+            Dim command = commandInfo.GetValue(reader, Nothing)
             If command Is Nothing Then Return False
             Dim commandText = CStr(CallByName(command, "CommandText", CallType.Get))
             ' FETCH must appear after the first character, so a command that starts with FETCH
@@ -470,10 +470,10 @@ Public NotInheritable Class DbSqlConnect
         If reader.FieldCount <> 1 Then
             Return False
         End If
-        If reader.GetType.FullName = "Npgsql.ForwardsOnlyDataReader" Then
-            Dim commandInfo = reader.GetType.GetField("_command", BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.GetField)
+        If reader.GetType.FullName = "Npgsql.NpgsqlDataReader" Then
+            Dim commandInfo = reader.GetType.GetProperty("Command", BindingFlags.Instance Or BindingFlags.NonPublic)
             If commandInfo Is Nothing Then Return False
-            Dim command = commandInfo.GetValue(reader)
+            Dim command = commandInfo.GetValue(reader, Nothing)
             If command Is Nothing Then Return False
             Dim commandText = CStr(CallByName(command, "CommandText", CallType.Get))
             Return IsReadRefcursor(reader, commandText, newCommandText)

@@ -35,8 +35,8 @@ Friend Class gsqlcmd
                 If connSection Is Nothing Then Continue For
                 Dim connStrings As ConnectionStringSettingsCollection = connSection.ConnectionStrings
                 For Each connString As ConnectionStringSettings In connStrings
-                    ' Only entries that have a defining source file are printed. Entries with no
-                    ' source are passed over.
+                    ' Only entries that have a defining source file, or are present in the file
+                    ' read, are printed. Entries with neither are passed over.
                     If String.IsNullOrEmpty(connString.ElementInformation.Source) AndAlso Not connString.ElementInformation.IsPresent Then
                     Else
                         Console.WriteLine("{0,-15} {1}", section, connString.Name)

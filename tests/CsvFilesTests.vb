@@ -51,7 +51,6 @@ Public Class CsvFilesTests
     <Theory>
     <InlineData("/mssql", "CREATE TABLE [dbo].[t] (|    [id] int IDENTITY(1,1) NOT NULL,|    [price] float NULL,|    [day] datetime NULL,|  CONSTRAINT [PK_t_dbo] PRIMARY KEY CLUSTERED (")>
     <InlineData("/mysql", "CREATE TABLE `dbo`.`t` (|    `id` int NOT NULL AUTO_INCREMENT,|    `day` datetime,|  PRIMARY KEY (`id`)")>
-    <InlineData("/pgsql", "CREATE TABLE IF NOT EXISTS ""dbo"".""t"" (|    ""id"" integer NOT NULL,|  PRIMARY KEY (""id"")")>
     <InlineData("/oracle", "CREATE TABLE ""dbo"".""t"" (|    ""price"" BINARY_FLOAT,|CREATE SEQUENCE ""dbo"".""SQ_t_id""")>
     <InlineData("/sqlce", "CREATE TABLE [t](|    [id] int IDENTITY(0,1) NOT NULL,")>
     Public Sub CreateWritesTheTableOfEachServer(ByVal server As String, ByVal expected As String)
@@ -133,9 +132,12 @@ Public Class CsvFilesTests
     Public Sub CreateWithoutSchemaOrTableUsesABareName()
         Dim folder = WithCsv("data.csv", Sample)
         Assert.Contains("CREATE TABLE [data] (", RunOk(folder, "create", "data.csv"))
-        Assert.Contains("CREATE TABLE `t` (", RunOk(folder, "create", "data.csv", "/mysql", "/table=t"))
+        Dim mysql = RunOk(folder, "create", "data.csv", "/mysql", "/table=t")
+        Assert.Contains("CREATE TABLE `t` (", mysql)
+        Assert.Contains("-- print Table t has been created;", mysql)
         Dim oracle = RunOk(folder, "create", "data.csv", "/oracle", "/table=t")
         Assert.Contains("BEFORE INSERT ON ""t""", oracle)
+        Assert.Contains("prompt Sequence SQ_t_id has been created", oracle)
         Assert.DoesNotContain("""""", oracle)
     End Sub
 

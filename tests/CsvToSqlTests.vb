@@ -143,6 +143,7 @@ Public Class CsvToSqlTests
 
     <Theory>
     <InlineData("pgnet")>
+    <InlineData("mynet")>
     <InlineData("myodbc")>
     Public Sub ProcedureAndFunctionAreCalledOncePerRow(ByVal connection As String)
         Dim folder = NewFolder()
@@ -166,14 +167,14 @@ Public Class CsvToSqlTests
 
         If Not IsPg(connection) Then
             ' MySQL gives a parameter list text; its OUT and INOUT parameters are not passed.
-            Assert.Equal("CALL `gsqlcmd`.`csvsql_prc_myodbc_out` ('O''Neil, J');",
+            Assert.Equal("CALL `gsqlcmd`.`" & table & "_out` ('O''Neil, J');",
                          Lines(Ok(folder, "insert", connection, "args.csv", "/table=" & table & "_out"))(0))
         End If
         Ok(folder, "insert", connection, "args.csv", "call.sql", "/table=" & table & "_add")
         Dim calls = Lines(File.ReadAllText(Path.Combine(folder, "call.sql")))
         Assert.Equal(If(IsPg(connection),
             "CALL ""public"".""csvsql_prc_pgnet_add"" ('O''Neil, J'::character varying, 1.5::numeric, '2024-07-01'::date);",
-            "CALL `gsqlcmd`.`csvsql_prc_myodbc_add` ('O''Neil, J', 1.5, '2024-07-01');"), calls(0).TrimStart(ChrW(&HFEFF)))
+            "CALL `gsqlcmd`.`" & table & "_add` ('O''Neil, J', 1.5, '2024-07-01');"), calls(0).TrimStart(ChrW(&HFEFF)))
         Ok(folder, "execute", connection, "call.sql")
         Assert.Equal({"1;""O'Neil, J"";1.50;2024-07-01;""""", "2;""Bob"";;2024-07-02;"""""}, Rows(folder, connection, table))
 

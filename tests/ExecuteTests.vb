@@ -98,9 +98,9 @@ Public Class ExecuteTests
         Assert.Equal(1, lines.Count(Function(line) line.StartsWith("id;")))
         Assert.Equal(lines(1), lines(3))
 
-        ' Without /append the file is written anew; text headers can be left out or numbered.
-        RunOk(folder, "execute", "pgnet", "select 7 as n", "out.csv", "/noHeaders")
-        Assert.Equal("7" & vbLf, ReadFile(folder, "out.csv"))
+        ' Without /append the file is written anew; headers, added ones too, can be left out or numbered.
+        RunOk(folder, "execute", "pgnet", "select 7 as n", "out.csv", "/noHeaders", "/add=src=ex")
+        Assert.Equal("""ex"";7" & vbLf, ReadFile(folder, "out.csv"))
         Dim output = RunOk(folder, "execute", "pgodbc", "select 1 as n union all select 2", "/addRowNum")
         Assert.Equal("# n" & vbLf & "1 1" & vbLf & "2 2" & vbLf, output)
     End Sub
@@ -118,6 +118,10 @@ Public Class ExecuteTests
         RunOk(folder, "execute", "mynet", "select 5 as n", "out.htm", "/template=page.htm", "/title=Report", "/placeHolder=[rows]")
         Assert.Equal("<html><head><title>Report</title></head><body><table>" & vbLf & "<tr><th>n</th></tr>" & vbLf &
                      "<tr><td>5</td></tr>" & vbLf & "</table></body></html>", ReadFile(folder, "out.htm").TrimStart(ChrW(&HFEFF)))
+
+        ' The built-in template names the output code page.
+        RunOk(folder, "execute", "pgnet", "select 1 as a", "c.htm", "/outputCodepage=1252")
+        Assert.Contains("charset=windows-1252", ReadFile(folder, "c.htm"), StringComparison.OrdinalIgnoreCase)
     End Sub
 
     <Fact>
@@ -128,6 +132,17 @@ Public Class ExecuteTests
         RunOk(folder, "execute", "myodbc", "script.sql", "out.txt", "/inputCodepage=1251", "/outputCodepage=1251")
         Assert.Equal("greeting" & vbLf & "Привет" & vbLf & "n" & vbLf & "2" & vbLf,
                      File.ReadAllText(Path.Combine(folder, "out.txt"), cp1251).Replace(vbCr, ""))
+    End Sub
+
+    ''' <summary>A PostgreSQL function that returns a refcursor prints the cursor's rows.</summary>
+    <Fact>
+    Public Sub RefcursorPrintsTheCursorsRows()
+        Dim folder = NewFolder()
+        RunOk(folder, "execute", "pgnet", "CREATE OR REPLACE FUNCTION exec_cursor() RETURNS refcursor AS $$ DECLARE c refcursor; " &
+              "BEGIN OPEN c FOR SELECT 1 AS a UNION ALL SELECT 2; RETURN c; END; $$ LANGUAGE plpgsql")
+        For Each name In {"pgnet", "pgodbc"}
+            Assert.Equal("a" & vbLf & "1" & vbLf & "2" & vbLf, RunOk(folder, "execute", name, "select exec_cursor()"))
+        Next
     End Sub
 
     ''' <summary>An unknown connection stops with exit code 3; a server error with 4.</summary>
