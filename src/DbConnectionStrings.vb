@@ -1,4 +1,4 @@
-Imports System.Text
+Imports System.Data.Common
 
 ''' <summary>
 ''' Reads the parts of a connection string and builds connection strings from parts.
@@ -233,65 +233,23 @@ Friend NotInheritable Class DbConnectionStrings
         Return False
     End Function
 
-    ''' <summary>The value of the first of the keys that the string has, ignoring case; else Nothing.</summary>
+    ''' <summary>
+    ''' The value of the first of the keys that the string has, ignoring case; else Nothing. A
+    ''' leading .NET provider name, which has no "=", is dropped; an ODBC string (Driver=, DSN=)
+    ''' is read by ODBC rules, its values quoted in braces.
+    ''' </summary>
     Private Shared Function GetValue(ByVal connectionString As String, ByVal ParamArray keys As String()) As String
-        Dim values As Dictionary(Of String, String) = ParseConnectionString(connectionString)
-        Dim value As String = Nothing
+        If String.IsNullOrEmpty(connectionString) Then Return Nothing
+        Dim first As String = connectionString.Split(";"c)(0)
+        If first.IndexOf("="c) < 0 Then connectionString = connectionString.Substring(Math.Min(first.Length + 1, connectionString.Length))
+        Dim isOdbc As Boolean = connectionString.StartsWith("Driver=", StringComparison.OrdinalIgnoreCase) OrElse
+            connectionString.StartsWith("DSN=", StringComparison.OrdinalIgnoreCase)
+        Dim builder As New DbConnectionStringBuilder(isOdbc)
+        builder.ConnectionString = connectionString
+        Dim value As Object = Nothing
         For Each key As String In keys
-            If values.TryGetValue(key, value) Then Return value
+            If builder.TryGetValue(key, value) Then Return CStr(value)
         Next
         Return Nothing
-    End Function
-
-    ''' <summary>
-    ''' The "key=value" parts of the string. A value may be quoted in braces, double or single
-    ''' quotes, a doubled closing character standing for itself. Parts without "=", such as a
-    ''' leading .NET provider name, are skipped; a later key wins.
-    ''' </summary>
-    Private Shared Function ParseConnectionString(ByVal connectionString As String) As Dictionary(Of String, String)
-        Dim result As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-        If String.IsNullOrEmpty(connectionString) Then Return result
-        Dim length As Integer = connectionString.Length
-        Dim i As Integer = 0
-        While i < length
-            Dim keyEnd As Integer = connectionString.IndexOfAny({"="c, ";"c}, i)
-            If keyEnd < 0 Then Exit While
-            If connectionString(keyEnd) = ";"c Then
-                i = keyEnd + 1
-                Continue While
-            End If
-            Dim key As String = connectionString.Substring(i, keyEnd - i).Trim()
-            i = keyEnd + 1
-            While i < length AndAlso Char.IsWhiteSpace(connectionString(i))
-                i += 1
-            End While
-            Dim value As New StringBuilder()
-            If i < length AndAlso (connectionString(i) = "{"c OrElse connectionString(i) = """"c OrElse connectionString(i) = "'"c) Then
-                Dim closing As Char = If(connectionString(i) = "{"c, "}"c, connectionString(i))
-                i += 1
-                While i < length
-                    If connectionString(i) = closing Then
-                        If i + 1 < length AndAlso connectionString(i + 1) = closing Then
-                            value.Append(closing)
-                            i += 2
-                            Continue While
-                        End If
-                        i += 1
-                        Exit While
-                    End If
-                    value.Append(connectionString(i))
-                    i += 1
-                End While
-                Dim delimiter As Integer = connectionString.IndexOf(";"c, i)
-                i = If(delimiter < 0, length, delimiter + 1)
-            Else
-                Dim delimiter As Integer = connectionString.IndexOf(";"c, i)
-                If delimiter < 0 Then delimiter = length
-                value.Append(connectionString.Substring(i, delimiter - i).Trim())
-                i = delimiter + 1
-            End If
-            If key.Length > 0 Then result(key) = value.ToString()
-        End While
-        Return result
     End Function
 End Class

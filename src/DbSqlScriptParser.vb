@@ -65,32 +65,32 @@ Friend NotInheritable Class DbSqlScriptParser
         Private Shared ReadOnly NonQueryStarts As String() = {"INSERT", "UPDATE", "DELETE", "MERGE", "REPLACE", "CREATE", "ALTER", "DROP", "TRUNCATE", "GRANT", "REVOKE", "DENY", "SET", "USE", "COMMENT", "RENAME"}
         Private Shared ReadOnly RowWords As String() = {"SELECT", "EXEC", "EXECUTE", "CALL", "RETURNING", "OUTPUT", "SHOW", "FETCH", "WITH", "DESCRIBE", "EXPLAIN"}
 
-        Public BracketQuotes As Boolean
-        Public BacktickQuotes As Boolean
-        Public BackslashEscapes As Boolean
-        Public HashComments As Boolean
-        Public RoutineBlocks As Boolean
-        Public DollarQuotes As Boolean
-        Public EscapeStrings As Boolean
-        Public NestedComments As Boolean
-        Public OracleBlocks As Boolean
+        Public Property BracketQuotes As Boolean
+        Public Property BacktickQuotes As Boolean
+        Public Property BackslashEscapes As Boolean
+        Public Property HashComments As Boolean
+        Public Property RoutineBlocks As Boolean
+        Public Property DollarQuotes As Boolean
+        Public Property EscapeStrings As Boolean
+        Public Property NestedComments As Boolean
+        Public Property OracleBlocks As Boolean
 
-        Private ReadOnly _terminator As String
-        Private ReadOnly _printCommand As String
-        Private _commands As List(Of DbExecuteCommand)
-        Private ReadOnly _buffer As New StringBuilder()
-        Private ReadOnly _words As New List(Of String)
-        Private ReadOnly _queuedMessages As New List(Of String)
-        Private _hasSql As Boolean
-        Private _returnsRows As Boolean
-        Private _depth As Integer
-        Private _previousToken As String = ""
-        Private _afterEnd As Boolean
+        Private ReadOnly _Terminator As String
+        Private ReadOnly _PrintCommand As String
+        Private _Commands As List(Of DbExecuteCommand)
+        Private ReadOnly _Buffer As New StringBuilder()
+        Private ReadOnly _Words As New List(Of String)
+        Private ReadOnly _QueuedMessages As New List(Of String)
+        Private _HasSql As Boolean
+        Private _ReturnsRows As Boolean
+        Private _Depth As Integer
+        Private _PreviousToken As String = ""
+        Private _AfterEnd As Boolean
 
         Public Sub New(ByVal terminator As String, ByVal printCommand As String)
-            _terminator = If(terminator, "").Trim()
-            If _terminator.Length = 0 Then _terminator = ";"
-            _printCommand = If(printCommand, "").Trim()
+            _Terminator = If(terminator, "").Trim()
+            If _Terminator.Length = 0 Then _Terminator = ";"
+            _PrintCommand = If(printCommand, "").Trim()
         End Sub
 
         ''' <summary>
@@ -99,13 +99,13 @@ Friend NotInheritable Class DbSqlScriptParser
         ''' </summary>
         Public ReadOnly Property IsWordTerminator As Boolean
             Get
-                Return Char.IsLetter(_terminator(0))
+                Return Char.IsLetter(_Terminator(0))
             End Get
         End Property
 
         Public Function Split(ByVal script As String) As IList(Of DbExecuteCommand)
-            _commands = New List(Of DbExecuteCommand)
-            If String.IsNullOrEmpty(script) Then Return _commands
+            _Commands = New List(Of DbExecuteCommand)
+            If String.IsNullOrEmpty(script) Then Return _Commands
 
             Dim n As Integer = script.Length
             Dim i As Integer = 0
@@ -123,7 +123,7 @@ Friend NotInheritable Class DbSqlScriptParser
                 If c = "-"c AndAlso i + 1 < n AndAlso script(i + 1) = "-"c OrElse
                    HashComments AndAlso c = "#"c AndAlso (i = 0 OrElse Char.IsWhiteSpace(script(i - 1)) OrElse script(i - 1) = ";"c) Then
                     Dim lineEnd As Integer = FindLineEnd(script, i)
-                    _buffer.Append(script, i, lineEnd - i)
+                    _Buffer.Append(script, i, lineEnd - i)
                     i = lineEnd
                 ElseIf c = "/"c AndAlso i + 1 < n AndAlso script(i + 1) = "*"c Then
                     i = AppendBlockComment(script, i)
@@ -139,7 +139,7 @@ Friend NotInheritable Class DbSqlScriptParser
                     Dim tag As String = DollarQuotePattern.Match(script, i).Value
                     Dim closing As Integer = script.IndexOf(tag, i + tag.Length, StringComparison.Ordinal)
                     Dim endIndex As Integer = If(closing < 0, n, closing + tag.Length)
-                    _buffer.Append(script, i, endIndex - i)
+                    _Buffer.Append(script, i, endIndex - i)
                     MarkSql("$")
                     i = endIndex
                 ElseIf Char.IsLetterOrDigit(c) OrElse c = "_"c Then
@@ -150,12 +150,12 @@ Friend NotInheritable Class DbSqlScriptParser
                     Dim word As String = script.Substring(i, wordEnd - i)
                     Dim nextIsQuote As Boolean = wordEnd < n AndAlso script(wordEnd) = "'"c
                     If nextIsQuote AndAlso EscapeStrings AndAlso String.Equals(word, "E", StringComparison.OrdinalIgnoreCase) Then
-                        _buffer.Append(word)
+                        _Buffer.Append(word)
                         i = AppendQuoted(script, wordEnd, "'"c, True)
                     ElseIf nextIsQuote AndAlso OracleBlocks AndAlso (String.Equals(word, "Q", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(word, "NQ", StringComparison.OrdinalIgnoreCase)) AndAlso wordEnd + 1 < n Then
                         i = AppendOracleQuoted(script, i, wordEnd)
                     Else
-                        _buffer.Append(word)
+                        _Buffer.Append(word)
                         If Char.IsDigit(c) Then
                             MarkSql(word)
                         Else
@@ -163,23 +163,23 @@ Friend NotInheritable Class DbSqlScriptParser
                         End If
                         i = wordEnd
                     End If
-                ElseIf Not IsWordTerminator AndAlso String.CompareOrdinal(script, i, _terminator, 0, _terminator.Length) = 0 Then
+                ElseIf Not IsWordTerminator AndAlso String.CompareOrdinal(script, i, _Terminator, 0, _Terminator.Length) = 0 Then
                     If IsInsideBlock() Then
-                        _buffer.Append(_terminator)
+                        _Buffer.Append(_Terminator)
                         MarkSql(";")
                     Else
                         Flush()
                     End If
-                    i += _terminator.Length
+                    i += _Terminator.Length
                 Else
-                    _buffer.Append(c)
+                    _Buffer.Append(c)
                     If Not Char.IsWhiteSpace(c) Then MarkSql(c.ToString())
                     i += 1
                 End If
             End While
 
             Flush()
-            Return _commands
+            Return _Commands
         End Function
 
         Private Shared Function FindLineEnd(ByVal script As String, ByVal start As Integer) As Integer
@@ -192,7 +192,7 @@ Friend NotInheritable Class DbSqlScriptParser
         ''' Returns False for any other line.
         ''' </summary>
         Private Function TakeLine(ByVal line As String) As Boolean
-            If IsWordTerminator AndAlso String.Equals(line, _terminator, StringComparison.OrdinalIgnoreCase) Then
+            If IsWordTerminator AndAlso String.Equals(line, _Terminator, StringComparison.OrdinalIgnoreCase) Then
                 Flush()
                 Return True
             End If
@@ -200,16 +200,16 @@ Friend NotInheritable Class DbSqlScriptParser
                 Flush()
                 Return True
             End If
-            If _printCommand.Length = 0 OrElse Not line.StartsWith(_printCommand, StringComparison.OrdinalIgnoreCase) Then Return False
-            If line.Length > _printCommand.Length AndAlso Not Char.IsWhiteSpace(line(_printCommand.Length)) Then Return False
+            If _PrintCommand.Length = 0 OrElse Not line.StartsWith(_PrintCommand, StringComparison.OrdinalIgnoreCase) Then Return False
+            If line.Length > _PrintCommand.Length AndAlso Not Char.IsWhiteSpace(line(_PrintCommand.Length)) Then Return False
 
-            Dim message As String = line.Substring(_printCommand.Length).Trim()
-            If Not IsWordTerminator Then message = message.TrimEnd(_terminator.ToCharArray()).TrimEnd()
-            If Not _hasSql Then
-                _commands.Add(New DbExecuteCommand(message, True, False))
-            ElseIf _printCommand.StartsWith("--", StringComparison.Ordinal) Then
+            Dim message As String = line.Substring(_PrintCommand.Length).Trim()
+            If Not IsWordTerminator Then message = message.TrimEnd(_Terminator.ToCharArray()).TrimEnd()
+            If Not _HasSql Then
+                _Commands.Add(New DbExecuteCommand(message, True, False))
+            ElseIf _PrintCommand.StartsWith("--", StringComparison.Ordinal) Then
                 ' A print comment inside a batch is shown after the batch has run.
-                _queuedMessages.Add(message)
+                _QueuedMessages.Add(message)
             Else
                 ' "prompt" or "echo" inside a statement is a part of it.
                 Return False
@@ -232,7 +232,7 @@ Friend NotInheritable Class DbSqlScriptParser
                     i += 1
                 End If
             End While
-            _buffer.Append(script, start, i - start)
+            _Buffer.Append(script, start, i - start)
             Return i
         End Function
 
@@ -257,7 +257,7 @@ Friend NotInheritable Class DbSqlScriptParser
                 End If
             End While
             If i > script.Length Then i = script.Length
-            _buffer.Append(script, start, i - start)
+            _Buffer.Append(script, start, i - start)
             MarkSql(script(start).ToString())
             Return i
         End Function
@@ -277,80 +277,80 @@ Friend NotInheritable Class DbSqlScriptParser
             End Select
             Dim index As Integer = script.IndexOf(closing & "'", quoteIndex + 2, StringComparison.Ordinal)
             Dim endIndex As Integer = If(index < 0, script.Length, index + 2)
-            _buffer.Append(script, start, endIndex - start)
+            _Buffer.Append(script, start, endIndex - start)
             MarkSql("'")
             Return endIndex
         End Function
 
         Private Sub MarkSql(ByVal token As String)
-            _hasSql = True
-            _previousToken = token
-            _afterEnd = False
+            _HasSql = True
+            _PreviousToken = token
+            _AfterEnd = False
         End Sub
 
         Private Sub ProcessWord(ByVal word As String)
-            If _words.Count < 8 Then _words.Add(word)
-            If Array.IndexOf(RowWords, word) >= 0 Then _returnsRows = True
+            If _Words.Count < 8 Then _Words.Add(word)
+            If Array.IndexOf(RowWords, word) >= 0 Then _ReturnsRows = True
 
             If RoutineBlocks Then
-                If _afterEnd AndAlso (Array.IndexOf(BlockStatements, word) >= 0 OrElse word = "CASE") Then
+                If _AfterEnd AndAlso (Array.IndexOf(BlockStatements, word) >= 0 OrElse word = "CASE") Then
                     ' END IF, END LOOP, END CASE...
-                ElseIf _words.Count = 2 AndAlso _words(0) = "BEGIN" AndAlso (word = "NOT" OrElse word = "ATOMIC") Then
+                ElseIf _Words.Count = 2 AndAlso _Words(0) = "BEGIN" AndAlso (word = "NOT" OrElse word = "ATOMIC") Then
                     ' BEGIN NOT ATOMIC (MariaDB) or BEGIN ATOMIC (DB2) outside a routine.
-                    _depth = 1
+                    _Depth = 1
                 ElseIf IsRoutine() Then
                     If word = "BEGIN" OrElse word = "CASE" Then
-                        _depth += 1
+                        _Depth += 1
                     ElseIf word = "END" Then
-                        If _depth > 0 Then _depth -= 1
-                    ElseIf Array.IndexOf(BlockStatements, word) >= 0 AndAlso Array.IndexOf(StatementStarts, _previousToken) >= 0 Then
-                        _depth += 1
+                        If _Depth > 0 Then _Depth -= 1
+                    ElseIf Array.IndexOf(BlockStatements, word) >= 0 AndAlso Array.IndexOf(StatementStarts, _PreviousToken) >= 0 Then
+                        _Depth += 1
                     End If
                 End If
             End If
 
-            _hasSql = True
-            _afterEnd = (word = "END")
-            _previousToken = word
+            _HasSql = True
+            _AfterEnd = (word = "END")
+            _PreviousToken = word
         End Sub
 
         ''' <summary>
         ''' CREATE [OR REPLACE] ... PROCEDURE, FUNCTION, TRIGGER, EVENT, PACKAGE or TYPE.
         ''' </summary>
         Private Function IsRoutine() As Boolean
-            If _words.Count = 0 OrElse _words(0) <> "CREATE" Then Return False
-            For i As Integer = 1 To _words.Count - 1
-                If Array.IndexOf(RoutineKinds, _words(i)) >= 0 Then Return True
-                If Array.IndexOf(OtherKinds, _words(i)) >= 0 Then Return False
+            If _Words.Count = 0 OrElse _Words(0) <> "CREATE" Then Return False
+            For i As Integer = 1 To _Words.Count - 1
+                If Array.IndexOf(RoutineKinds, _Words(i)) >= 0 Then Return True
+                If Array.IndexOf(OtherKinds, _Words(i)) >= 0 Then Return False
             Next
             Return False
         End Function
 
         Private Function IsInsideBlock() As Boolean
             If OracleBlocks Then
-                If _words.Count = 0 Then Return False
-                Return _words(0) = "BEGIN" OrElse _words(0) = "DECLARE" OrElse IsRoutine()
+                If _Words.Count = 0 Then Return False
+                Return _Words(0) = "BEGIN" OrElse _Words(0) = "DECLARE" OrElse IsRoutine()
             End If
-            Return RoutineBlocks AndAlso _depth > 0
+            Return RoutineBlocks AndAlso _Depth > 0
         End Function
 
         Private Sub Flush()
-            Dim text As String = _buffer.ToString().Trim()
+            Dim text As String = _Buffer.ToString().Trim()
             If text.Length > 0 Then
-                Dim isNonQuery As Boolean = _words.Count > 0 AndAlso Array.IndexOf(NonQueryStarts, _words(0)) >= 0 AndAlso Not _returnsRows
-                _commands.Add(New DbExecuteCommand(text, False, isNonQuery))
+                Dim isNonQuery As Boolean = _Words.Count > 0 AndAlso Array.IndexOf(NonQueryStarts, _Words(0)) >= 0 AndAlso Not _ReturnsRows
+                _Commands.Add(New DbExecuteCommand(text, False, isNonQuery))
             End If
-            _buffer.Clear()
-            _words.Clear()
-            _hasSql = False
-            _returnsRows = False
-            _depth = 0
-            _previousToken = ";"
-            _afterEnd = False
-            For Each message As String In _queuedMessages
-                _commands.Add(New DbExecuteCommand(message, True, False))
+            _Buffer.Clear()
+            _Words.Clear()
+            _HasSql = False
+            _ReturnsRows = False
+            _Depth = 0
+            _PreviousToken = ";"
+            _AfterEnd = False
+            For Each message As String In _QueuedMessages
+                _Commands.Add(New DbExecuteCommand(message, True, False))
             Next
-            _queuedMessages.Clear()
+            _QueuedMessages.Clear()
         End Sub
     End Class
 End Class

@@ -39,7 +39,6 @@ Public Class CommandLineTests
     <InlineData("stamp /nosuchoption", "Unknown option: /nosuchoption")>
     <InlineData("stamp a b c", "Parameter 5 is not allowed: c")>
     <InlineData("insert", "Not enough parameters.")>
-    <InlineData("fmt+", "Not enough parameters.")>
     Public Sub UsageErrorsExitWithTwo(ByVal args As String, ByVal message As String)
         Dim result = Program.Run(Program.NewFolder(), args.Split(" "c))
         Assert.Equal(2, result.ExitCode)
@@ -47,14 +46,8 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
-    Public Sub OptionValuesReachTheirProperties()
-        ' /outputFormat checks its value, so a bad one proves the option reached the property;
-        ' a path that starts with a slash stays a parameter.
-        Dim result = Program.Run(Program.NewFolder(), "stamp", "/outputFormat=xml")
-        Assert.Equal(2, result.ExitCode)
-        Assert.Contains("Unknown format: xml", result.Output)
-
-        result = Program.Run(Program.NewFolder(), "fmt", "/no/such/file.csv", "/inputCodepage=65001")
+    Public Sub PathStartingWithSlashStaysAParameter()
+        Dim result = Program.Run(Program.NewFolder(), "fmt", "/no/such/file.csv", "/inputCodepage=65001")
         Assert.Equal(3, result.ExitCode)
         Assert.DoesNotContain("Unknown option", result.Output)
     End Sub

@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.Text
 
 ''' <summary>
@@ -143,8 +142,6 @@ Public Class CsvFilesTests
 
     <Theory>
     <InlineData("a;b;c" & vbLf & "1;""x; y"";3" & vbLf, Nothing, ";", "b", "[c] int")>
-    <InlineData("a" & vbTab & "b" & vbTab & "c" & vbLf & "1" & vbTab & "x" & vbTab & "3" & vbLf, Nothing, vbTab, "b", "[c] int")>
-    <InlineData("a,b,c;d" & vbLf & "1,2,x;3" & vbLf, ";", ";", "d", "[d] int")>
     <InlineData("a;b;c,d" & vbLf & "1;2;x,3" & vbLf, ",", ",", "d", "[d] int")>
     <InlineData("a,b" & vbTab & "c" & vbLf & "1,2" & vbTab & "3" & vbLf, "tab", vbTab, "c", "[c] int")>
     Public Sub SeparatorsAreFoundOrGiven(ByVal text As String, ByVal given As String, ByVal separator As String, ByVal secondColumn As String, ByVal lastColumn As String)

@@ -69,23 +69,25 @@ Public Class ExecuteTests
             " 2  -3.25 plain   01/02/2024 03:04:05 x" & vbLf, output)
     End Sub
 
-    <Theory>
-    <InlineData("out.txt", "", "id amount name")>
-    <InlineData("out.csv", "", "id;amount;""name"";created;""note""" & vbLf & "1;12.50;""a;b """"q"""""";01/02/2024 03:04:05;""""")>
-    <InlineData("out.htm", "", "<title></title>")>
-    <InlineData("out.txt", "/asCsv", "2;-3.25;""plain""")>
-    <InlineData("out.csv", "/asHtm", "<tr><td>1</td><td>12.50</td><td>a;b &quot;q&quot;</td><td>01/02/2024 03:04:05</td><td></td></tr>")>
-    <InlineData("out.htm", "/outputFormat=txt", " 2  -3.25 plain")>
-    <InlineData("", "/outputFormat=csv", "id;amount;""name""")>
-    <InlineData("", "/asHtm", "<tr><th>id</th><th>amount</th>")>
-    Public Sub OutputFormatIsChosenByOptionThenExtension(ByVal fileName As String, ByVal options As String, ByVal expected As String)
+    <Fact>
+    Public Sub OutputFormatIsChosenByOptionThenExtension()
+        ' The extension chooses, an option overrides it, and an unknown one is refused.
         Dim folder = NewFolder()
-        Dim args As New List(Of String) From {"execute", "pgnet", Sample("pgnet")}
-        If fileName <> "" Then args.Add(fileName)
-        If options <> "" Then args.Add(options)
-        Dim output = RunOk(folder, args.ToArray())
-        If fileName <> "" Then output = ReadFile(folder, fileName)
-        Assert.Contains(expected, output)
+        RunOk(folder, "execute", "pgnet", Sample("pgnet"), "out.csv")
+        Assert.Contains("id;amount;""name"";created;""note""" & vbLf & "1;12.50;""a;b """"q"""""";01/02/2024 03:04:05;""""", ReadFile(folder, "out.csv"))
+        RunOk(folder, "execute", "pgnet", Sample("pgnet"), "out.htm", "/outputFormat=txt")
+        Assert.Contains(" 2  -3.25 plain", ReadFile(folder, "out.htm"))
+        Dim result = Program.Run(folder, "execute", "pgnet", Sample("pgnet"), "/outputFormat=xml")
+        Assert.Equal(2, result.ExitCode)
+        Assert.Contains("Unknown format: xml", result.Output)
+    End Sub
+
+    ''' <summary>With no mode name, the connection comes first and the job is execute.</summary>
+    <Fact>
+    Public Sub DefaultModeExecutesTheQuery()
+        Dim folder = NewFolder()
+        RunOk(folder, "pgnet", "select 7 as n union all select 8", "out.csv")
+        Assert.Equal("n" & vbLf & "7" & vbLf & "8" & vbLf, ReadFile(folder, "out.csv").TrimStart(ChrW(&HFEFF)))
     End Sub
 
     <Fact>

@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.Reflection
 Imports System.Text
 
@@ -54,8 +53,8 @@ End Module
 ''' </summary>
 Public Module Databases
 
-    Public ReadOnly Property PgPort As String = If(Environment.GetEnvironmentVariable("GSQLCMD_PG_PORT"), "5432")
-    Public ReadOnly Property MySqlPort As String = If(Environment.GetEnvironmentVariable("GSQLCMD_MYSQL_PORT"), "3306")
+    Public ReadOnly Property PgPort As String = "5432"
+    Public ReadOnly Property MySqlPort As String = "3306"
 
     Public ReadOnly Property PgNet As String = "Host=127.0.0.1;Port=" & PgPort & ";Database=gsqlcmd;Username=gsqlcmd;Password=gsqlcmd"
     Public ReadOnly Property MyNet As String = "Server=127.0.0.1;Port=" & MySqlPort & ";Database=gsqlcmd;Uid=gsqlcmd;Pwd=gsqlcmd"

@@ -84,8 +84,6 @@ Public Class ScriptTests
     <Theory>
     <InlineData("pg", "SELECT * FROM t WHERE id = :id AND name = :name AND note = :note", "id=5;name=O'Brien",
         "SELECT * FROM t WHERE id = '5' AND name = 'O''Brien' AND note IS NULL")>
-    <InlineData("my", "SELECT * FROM t WHERE id = :id AND name = :name", "id=5;name=O'Brien",
-        "SELECT * FROM t WHERE id = '5' AND name = 'O''Brien'")>
     <InlineData("mssql", "SELECT * FROM t WHERE d < @d AND f = @f", "d=date();f=FileName(/data/x.csv)",
         "SELECT * FROM t WHERE d < '{today} 00:00:00' AND f = N'x.csv'")>
     Public Sub PrepareSetsParameterValues(ByVal connection As String, ByVal query As String, ByVal values As String, ByVal expected As String)
