@@ -136,7 +136,7 @@ Public Class CsvReader
 			Me.ParseNext()
 			If Me.OutputState = CsvReaderState.ColumnEnd Then
 				Me.OutputState = CsvReaderState.ColumnStart
-			ElseIf Me.CurrentState = CsvReaderState.FileEnd Then
+			ElseIf Me.CurrentState = CsvReaderState.FileEnd AndAlso Me.ColumnStart >= Me.ColumnEnd Then
 				Me.OutputState = CsvReaderState.FileEnd
 			ElseIf Me.OutputState = CsvReaderState.RowEnd Then
 				Me.OutputState = CsvReaderState.RowStart
@@ -227,7 +227,7 @@ Public Class CsvReader
 
 			ElseIf c = ControlChars.Cr Then
 				If isInString Then Continue Do
-				If Me.CurrentState <> CsvReaderState.RowEnd Then
+				If Me.CurrentState <> CsvReaderState.RowEnd OrElse pos > Me.ColumnStart Then
 					Me.CurrentState = CsvReaderState.RowEnd
 					Me.ColumnEnd = pos
 					Return
@@ -239,7 +239,7 @@ Public Class CsvReader
 
 			ElseIf c = ControlChars.Lf Then
 				If isInString Then Continue Do
-				If Me.CurrentState <> CsvReaderState.RowEnd Then
+				If Me.CurrentState <> CsvReaderState.RowEnd OrElse pos > Me.ColumnStart Then
 					Me.CurrentState = CsvReaderState.RowEnd
 					Me.ColumnEnd = pos
 					Return

@@ -59,6 +59,16 @@ Public Class CsvFilesTests
         Next
     End Sub
 
+    ' A file of one column has no separator: each line is a row, and the last may have no break.
+    <Theory>
+    <InlineData("id" & vbCrLf & "5" & vbCrLf & "6", "[id] int IDENTITY(1,1) NOT NULL,")>
+    <InlineData("id", "[id] nvarchar(255) NOT NULL,")>
+    Public Sub CreateReadsAFileOfOneColumn(ByVal text As String, ByVal expected As String)
+        Dim output = RunOk(WithCsv("data.csv", text), "create", "data.csv", "/table=t")
+        Assert.Contains(expected, output)
+        Assert.DoesNotContain("[ID]", output)
+    End Sub
+
     <Fact>
     Public Sub BulkInsertsThroughTheFormatFile()
         Dim folder = WithCsv("data.csv", Sample)
