@@ -45,10 +45,17 @@ Public Class CsvToSqlTests
         End If
     End Sub
 
+    ''' <summary>The new table, with the rows of data.csv inserted by the insert job.</summary>
+    Private Shared Sub CreateTableWithRows(ByVal folder As String, ByVal connection As String, ByVal table As String)
+        CreateTable(folder, connection, table)
+        Ok(folder, "insert", connection, "data.csv", "insert.sql", "/table=" & table)
+        Ok(folder, "execute", connection, "insert.sql")
+    End Sub
+
     ''' <summary>The table's rows as CSV lines after the header.</summary>
     Private Shared Function Rows(ByVal folder As String, ByVal connection As String, ByVal table As String) As String()
         Dim output = Ok(folder, "execute", connection, "SELECT id, name, amount, created, note FROM " & table & " ORDER BY id", "/asCsv", "/dateFormat=yyyy-MM-dd")
-        Return output.Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray()
+        Return Lines(output).Skip(1).ToArray()
     End Function
 
     Private Shared Function Lines(ByVal text As String) As String()
@@ -85,9 +92,7 @@ Public Class CsvToSqlTests
     Public Sub UpdateSetsTheColumnsOfEachRowByItsKey(ByVal connection As String)
         Dim folder = NewFolder()
         Dim table = "csvsql_upd_" & connection
-        CreateTable(folder, connection, table)
-        Ok(folder, "insert", connection, "data.csv", "insert.sql", "/table=" & table)
-        Ok(folder, "execute", connection, "insert.sql")
+        CreateTableWithRows(folder, connection, table)
 
         File.WriteAllText(Path.Combine(folder, "update.csv"), "id,name,amount" & vbLf & "2,Smyth,4" & vbLf & "4,Lea,5.5" & vbLf)
         Dim sql = Ok(folder, "update", connection, "update.csv", "/table=" & table)
@@ -107,9 +112,7 @@ Public Class CsvToSqlTests
     Public Sub DeleteRemovesTheRowsByTheirKey(ByVal connection As String)
         Dim folder = NewFolder()
         Dim table = "csvsql_del_" & connection
-        CreateTable(folder, connection, table)
-        Ok(folder, "insert", connection, "data.csv", "insert.sql", "/table=" & table)
-        Ok(folder, "execute", connection, "insert.sql")
+        CreateTableWithRows(folder, connection, table)
 
         File.WriteAllText(Path.Combine(folder, "delete.csv"), "id,name" & vbLf & "1,x" & vbLf & "3,y" & vbLf)
         Ok(folder, "delete", connection, "delete.csv", "delete.sql", "/table=" & table)
@@ -124,9 +127,7 @@ Public Class CsvToSqlTests
     Public Sub MergeUpdatesExistingRowsAndInsertsNewOnes(ByVal connection As String)
         Dim folder = NewFolder()
         Dim table = "csvsql_mrg_" & connection
-        CreateTable(folder, connection, table)
-        Ok(folder, "insert", connection, "data.csv", "insert.sql", "/table=" & table)
-        Ok(folder, "execute", connection, "insert.sql")
+        CreateTableWithRows(folder, connection, table)
 
         File.WriteAllText(Path.Combine(folder, "merge.csv"), "id,name,amount,created" & vbLf & "2,Smithers,1,2024-05-05" & vbLf & "9,New,2,2024-06-06" & vbLf)
         Ok(folder, "merge", connection, "merge.csv", "merge.sql", "/table=" & table, "/insertIdentity", "/set=note=merged")
