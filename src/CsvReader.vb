@@ -158,7 +158,7 @@ Public Class CsvReader
 				Case "", Me.QuotedDelimiter
 					v = Nothing
 				Case Else
-					If v.StartsWith(Me.StringDelimiter, StringComparison.Ordinal) AndAlso
+					If v.Length > 1 AndAlso v.StartsWith(Me.StringDelimiter, StringComparison.Ordinal) AndAlso
 					   v.EndsWith(Me.StringDelimiter, StringComparison.Ordinal) Then
 						v = v.Substring(1, v.Length - 2)
 						v = v.Replace(Me.QuotedDelimiter, Me.StringDelimiter)
@@ -208,12 +208,14 @@ Public Class CsvReader
 				If isInString Then Continue Do
 
 				If Me.ColumnSeparator.Length > 1 Then
-					If pos < Me.Text.Length - Me.ColumnSeparator.Length Then
+					If pos <= Me.Text.Length - Me.ColumnSeparator.Length Then
 						' Reads as (substring = separator) = False: a first-character match that
 						' isn't the whole separator is skipped.
 						If Me.Text.Substring(pos, Me.ColumnSeparator.Length) = Me.ColumnSeparator = False Then
 							Continue Do
 						End If
+						' The next scan starts after the whole separator, not inside it.
+						Me.Current = pos + Me.ColumnSeparator.Length
 					Else
 						Continue Do
 					End If

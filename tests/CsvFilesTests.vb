@@ -69,6 +69,17 @@ Public Class CsvFilesTests
         Assert.DoesNotContain("[ID]", output)
     End Sub
 
+    ' A separator of two characters, empty fields beside it and a lone quote in a field keep each
+    ' value in its own column.
+    <Theory>
+    <InlineData("id||name||n" & vbCrLf & "1||||5" & vbCrLf, "||", "[n] int NULL,")>
+    <InlineData("id||n||name" & vbCrLf & "1||5||", "||", "[n] int NULL,")>
+    <InlineData("id,name" & vbCrLf & "1,""" & vbCrLf, ",", "[name] nvarchar(255) NULL,")>
+    Public Sub CreateReadsTheFieldsOfEachRow(ByVal text As String, ByVal separator As String, ByVal expected As String)
+        Dim output = RunOk(WithCsv("data.csv", text), "create", "data.csv", "/table=t", "/inputSeparator=" & separator)
+        Assert.Contains(expected, output)
+    End Sub
+
     <Fact>
     Public Sub BulkInsertsThroughTheFormatFile()
         Dim folder = WithCsv("data.csv", Sample)
