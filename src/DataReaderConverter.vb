@@ -405,6 +405,8 @@ Public Class DataReaderToTxtConverter
         End Get
         Set(ByVal value As String)
             Me._Result = value
+            ' A line break held back from earlier output is not owed to the new text.
+            Me.IsRemovedLineEnd = False
         End Set
     End Property
 #End Region

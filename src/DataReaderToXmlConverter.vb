@@ -104,12 +104,13 @@ Public Class DataReaderToXmlConverter
         If Me.IsHtml Then
             For c As Integer = 0 To lastCol - 1
                 colFuncs(c) = "<" & Me.Separator & ">"
-                colEnds(c) = "</td>"
+                colEnds(c) = "</" & Me.Separator & ">"
             Next
         Else
             For c As Integer = 0 To lastCol - 1
-                Dim colName As String = reader.GetName(c)
-                ' In XML mode each value is wrapped in an element named after its column.
+                Dim colName As String = System.Xml.XmlConvert.EncodeLocalName(reader.GetName(c))
+                ' In XML mode each value is wrapped in an element named after its column, with
+                ' characters not allowed in a name encoded, so "a b" gives "a_x0020_b".
                 colFuncs(c) = "<" & colName & ">"
                 colEnds(c) = "</" & colName & ">"
             Next
@@ -130,7 +131,7 @@ Public Class DataReaderToXmlConverter
             End If
             For c As Integer = 0 To lastCol - 1
                 colFuncs(c) = "<" & Me.Separator & ">"
-                colEnds(c) = "</td>"
+                colEnds(c) = "</" & Me.Separator & ">"
                 html.Append("<th>")
                 html.Append(SecurityElement.Escape(reader.GetName(c)))
                 html.Append("</th>")

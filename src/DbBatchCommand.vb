@@ -95,8 +95,10 @@ Public Class DbBatchCommand
         If Me._RowCount = 0 Then
             ' Rows are the second dimension because ReDim Preserve can only resize the last one.
             ReDim Me._Data(Me._Parameters.Count - 1, Me._Capacity - 1)
-
-        ElseIf Me._RowCount + 1 = Me._Capacity Then
+        End If
+        ' Grows when the row would be written past the end, which a capacity of 0 or 1 reaches
+        ' at once.
+        If Me._RowCount >= Me._Capacity Then
             Me._Capacity = Me._Capacity + 100
             ReDim Preserve Me._Data(Me._Parameters.Count - 1, Me._Capacity - 1)
         End If

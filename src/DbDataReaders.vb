@@ -114,6 +114,7 @@ Public NotInheritable Class DbDataReaders
         Dim viewText As StringBuilder = DirectCast(CObj(context), StringBuilder)
         Dim rowDiv As StringBuilder = New StringBuilder()
         Dim columnFormulas As List(Of String) = New List(Of String)()
+        Dim columnWidths As List(Of Integer) = New List(Of Integer)()
         ' Each column width is the larger of ColumnSize and the name length, capped at 10.
         ' ColumnSize 4 with the name "Amount" gives width 6 and the formula "{0,6} ".
         ' ColumnSize 255 gives width 10.
@@ -148,6 +149,7 @@ Public NotInheritable Class DbDataReaders
                 End Select
 
                 columnFormulas.Add(columnFormula)
+                columnWidths.Add(columnSize)
                 viewText.Append(String.Format(CultureInfo.InvariantCulture, columnFormula, columnName))
                 ' The rule under each header has the same width plus the separating space, so
                 ' the dashes line up with the values.
@@ -178,9 +180,8 @@ Public NotInheritable Class DbDataReaders
                         newValue = "0x" & BitConverter.ToString(DirectCast(newValue, Byte())).Replace("-", "")
                     End If
 
-                    ' Mid cuts every value to at most 10 characters, the same cap used for the
-                    ' widths.
-                    viewText.AppendFormat(columnFormulas(f), Mid(newValue.ToString(), 1, columnFormulaDefaultMaxLimit))
+                    ' Mid cuts every value to its column width, which is at most 10 characters.
+                    viewText.AppendFormat(columnFormulas(f), Mid(newValue.ToString(), 1, columnWidths(f)))
                 End If
             Next
             viewText.AppendLine()

@@ -411,6 +411,9 @@ Public Class DbDataTypes
                                 ' Shortens a chunk by one when the cut would fall between CR
                                 ' and LF, so the pair stays in one literal.
                                 If i + length < stringValue.Length AndAlso stringValue.Substring(i + length, 1) = vbLf AndAlso stringValue.Substring(i + length - 1, 1) = vbCr Then length -= 1
+                                ' Shortens it by one when the cut would split a doubled quote,
+                                ' that is, after an odd run of quotes.
+                                If i + length < stringValue.Length AndAlso (i + length - stringValue.Substring(0, i + length).TrimEnd("'"c).Length) Mod 2 = 1 Then length -= 1
                                 If builder.Length > 0 Then builder.Append(" || ")
                                 builder.AppendFormat(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat, stringValue.Substring(i, length))
                                 i += length
@@ -427,9 +430,9 @@ Public Class DbDataTypes
                     Select Case Server.ServerType
                         Case DbServerType.Oracle
                             ' Oracle GUID literals are written without dashes.
-                            Return String.Format(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat, excelValue.ToString().Replace("-", ""))
+                            Return String.Format(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat, excelValue.ToString().Replace("-", "").Replace("'", "''"))
                         Case Else
-                            Return String.Format(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat, excelValue.ToString())
+                            Return String.Format(CultureInfo.InvariantCulture, dataTypeProperties.SqlValueFormat, excelValue.ToString().Replace("'", "''"))
                     End Select
                 Case DbExcelType.DateTimeType, DbExcelType.DateType
                     Dim dateTimeValue As DateTime = New DateTime()

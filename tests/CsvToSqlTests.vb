@@ -227,6 +227,15 @@ Public Class CsvToSqlTests
                       start & "(8, '', -0.001, '2024-02-29', 'x', NULL);"}, sql)
     End Sub
 
+    <Fact>
+    Public Sub TextInAGuidColumnHasItsQuotesDoubled()
+        Dim folder = NewFolder()
+        Ok(folder, "execute", "pgnet", "DROP TABLE IF EXISTS csvsql_guid; CREATE TABLE csvsql_guid (id integer PRIMARY KEY, code uuid)")
+        File.WriteAllText(Path.Combine(folder, "g.csv"), "id,code" & vbLf & "1,6f9619ff-8b86-d011-b42d-00c04fc964ff" & vbLf & "2,Pat's code" & vbLf)
+        Assert.Equal({"INSERT INTO ""csvsql_guid"" (""id"", ""code"") VALUES (1, '6f9619ff-8b86-d011-b42d-00c04fc964ff');",
+                      "INSERT INTO ""csvsql_guid"" (""id"", ""code"") VALUES (2, 'Pat''s code');"}, Lines(Ok(folder, "insert", "pgnet", "g.csv", "/table=csvsql_guid")))
+    End Sub
+
     <Theory>
     <InlineData("", "The /table option is required.")>
     <InlineData("/table=csvsql_no_such_table", "Database object csvsql_no_such_table does not exist.")>
