@@ -147,14 +147,14 @@ Public NotInheritable Class DbSqlConnect
                     ' parse batchscript & batchCommands to commands
                     Dim commands = PrepareCommands(provider, query, batchCommands)
                     ' Exit Sub inside these Try blocks still disposes the command and closes the
-                    ' connection.
-                    If commands Is Nothing OrElse commands.Count = 0 Then Exit Sub
+                    ' connection. Batch rows run even when the server has no preamble to parse.
+                    If (commands Is Nothing OrElse commands.Count = 0) AndAlso (batchCommands Is Nothing OrElse batchCommands.Count = 0) Then Exit Sub
 
-                    ' A single command ending in COMMIT runs without the wrapping transaction.
-                    ' UseTransaction is shared and is not set back to True here, so later calls
-                    ' also run without one.
-                    If UseTransaction AndAlso commands.Count = 1 AndAlso commands(0).CommandText.EndsWith("COMMIT", StringComparison.OrdinalIgnoreCase) Then
-                        UseTransaction = False
+                    ' A single command ending in COMMIT runs without the wrapping transaction. The
+                    ' shared UseTransaction is left as it is, so later calls keep their setting.
+                    Dim wrapInTransaction = UseTransaction
+                    If UseTransaction AndAlso commands IsNot Nothing AndAlso commands.Count = 1 AndAlso commands(0).CommandText.EndsWith("COMMIT", StringComparison.OrdinalIgnoreCase) Then
+                        wrapInTransaction = False
                     End If
 
                     If TraceSQL.Enabled Then TraceStopWatch.Restart()
@@ -171,7 +171,7 @@ Public NotInheritable Class DbSqlConnect
                     ' execute all commands
                     Dim transaction As DbTransaction = Nothing
                     Try
-                        If UseTransaction Then
+                        If wrapInTransaction Then
                             ' The transaction covers the parsed commands and all batch rows, so
                             ' they commit or roll back together.
                             transaction = connection.BeginTransaction(IsolationLevel.[ReadCommitted])
@@ -348,10 +348,10 @@ Public NotInheritable Class DbSqlConnect
                                 End If
                             End If
                         Catch ex As Exception
-                            ' Inside a transaction any failure aborts the script, except in a
+                            ' With UseTransaction on any failure aborts the script, except in a
                             ' command made only of comments. Without a transaction the error text
-                            ' goes to the info handler, if there is one, and the next command
-                            ' still runs.
+                            ' goes to the info handler, or with none to the stored status, and
+                            ' the next command still runs.
                             If UseTransaction Then
                                 If Not IsCommentOnlyCommand(commands(i).CommandText) Then
                                     Throw
@@ -359,6 +359,8 @@ Public NotInheritable Class DbSqlConnect
                             Else
                                 If myInfoMessageHandler IsNot Nothing Then
                                     myInfoMessageHandler.InternalInfoMessageHandler(ex.Message)
+                                Else
+                                    DbSqlException.ProcessException(ex, provider, False)
                                 End If
                             End If
                         End Try
@@ -407,11 +409,14 @@ Public NotInheritable Class DbSqlConnect
     ''' <summary>
     ''' Returns the text from the first colon up to the first ")", space or ";", colon included.
     ''' Example: "BEGIN proc(:rc); END;" gives ":rc". With no delimiter, the rest of the text is
-    ''' returned.
+    ''' returned. The colon of ":=" and a colon inside a string literal are skipped.
     ''' </summary>
     Private Shared Function GetOracleOutParameter(commandText As String) As String
         If String.IsNullOrEmpty(commandText) Then Return Nothing
         Dim index = commandText.IndexOf(":"c)
+        Do While index >= 0 AndAlso (commandText.IndexOf(":=", index, StringComparison.Ordinal) = index OrElse commandText.Substring(0, index).Split("'"c).Length Mod 2 = 0)
+            index = commandText.IndexOf(":"c, index + 1)
+        Loop
         If index < 0 Then Return Nothing
         Dim outParameterName = commandText.Substring(index)
         index = outParameterName.IndexOfAny({")"c, " "c, ";"c})

@@ -367,20 +367,26 @@ Public NotInheritable Class DbSqlParser
     Do While ind >= 0
       sb.Append(sql.Substring(curInd, ind - curInd))
       Dim quotesCount As Integer = ind - sql.Substring(0, ind).Replace("'", "").Length
-      ' An odd number of apostrophes before the match means it lies inside a string literal, so it
-      ' is copied unchanged.
-      If quotesCount Mod 2 = 1 Then
-        '"= NULL" is in quotas
+      ' An odd number of apostrophes before the match means it lies inside a string literal. A match
+      ' inside a longer token, such as "!= NULL", ":= NULL" or "= NULLIF(", is no equality with NULL.
+      ' Either is copied unchanged.
+      If quotesCount Mod 2 = 1 OrElse
+         (ind > 0 AndAlso ":!<>".IndexOf(sql(ind - 1)) >= 0) OrElse
+         (ind + patt.Length < sql.Length AndAlso (Char.IsLetterOrDigit(sql(ind + patt.Length)) OrElse sql(ind + patt.Length) = "_"c)) Then
+        '"= NULL" is in quotas or in a longer token
         sb.Append(patt)
       Else
         ' "= NULL" is kept as an assignment when a SET comes before it with no WHERE, FROM or
         ' SELECT in between. Otherwise it becomes "IS NULL". For example, "UPDATE t SET a = NULL
-        ' WHERE b = NULL" becomes "UPDATE t SET a = NULL WHERE b IS NULL".
-        ind2 = sql.LastIndexOf("SET", ind, StringComparison.OrdinalIgnoreCase)
+        ' WHERE b = NULL" becomes "UPDATE t SET a = NULL WHERE b IS NULL". Keywords count only as
+        ' whole words, so a column such as "offset" is no SET.
+        Dim m As Match = Regex.Match(sql.Substring(0, ind), "\bSET\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+        ind2 = If(m.Success, m.Index, -1)
         needReplace = ind2 >= 0
         If needReplace Then
           For Each ss In New String() {"WHERE", "FROM", "SELECT"}
-            If sql.LastIndexOf(ss, ind, StringComparison.OrdinalIgnoreCase) > ind2 Then
+            m = Regex.Match(sql.Substring(0, ind), "\b" & ss & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+            If m.Success AndAlso m.Index > ind2 Then
               needReplace = False
               Exit For
             End If
@@ -544,6 +550,8 @@ Public NotInheritable Class DbSqlParser
     'EXEC[UTE] franchise_data.get_scheduled_invoice_per_person @student_id = 5, @fee_pkey = 4
     If s.IndexOf("["c) < ind AndAlso s.IndexOf("]"c) > ind Then
       ind = s.IndexOf(" "c, s.IndexOf("]"c))
+      ' A bracketed name with a space and no parameters after it.
+      If ind < 0 Then Return
     End If
     s = s.Substring(ind + 1).TrimStart
     If s.Length = 0 Then
@@ -718,7 +726,8 @@ Public NotInheritable Class DbSqlParser
 
         ' "=" adds no prefix. Other operators are kept, so "id >= 5" gives ">=5". "a <> 5" gives
         ' "<> 5", because only "<" is consumed as the operator.
-        values.Add(varName, curOp & phrase.Substring(ind1 + cmdLen).Trim())
+        ' A column tested twice, such as a lower and an upper bound, keeps the last value.
+        values(varName) = curOp & phrase.Substring(ind1 + cmdLen).Trim()
       End If
       phrase = Nothing
     Next
@@ -751,7 +760,7 @@ Public NotInheritable Class DbSqlParser
         values.Remove(i.Key)
         ' Renames the positional key to the text before ":=" and strips any cast. For example,
         ' "p:=5::int" under key "1" becomes {"p": "5"}.
-        values(i.Value.Substring(0, k)) = s.Substring(k + 2).TrimStart()
+        values(i.Value.Substring(0, k).TrimEnd()) = s.Substring(k + 2).TrimStart()
       Else
         ' Only a cast is present, so "5::int" becomes "5".
         values(i.Key) = s

@@ -158,6 +158,7 @@ Public Class ExecuteTests
     <InlineData("mynet", "selec 1", "", 4, "Execution error: You have an error in your SQL syntax")>
     <InlineData("myodbc", "selec 1", "", 4, "You have an error in your SQL syntax")>
     <InlineData("pgnet", "select pg_sleep(3)", "/commandTimeout=1", 4, "Execution error: ")>
+    <InlineData("pgnet", "select * from no_such_table commit", "", 4, "Execution error: 42P01: relation ""no_such_table"" does not exist")>
     Public Sub ErrorsSetTheExitCode(ByVal connection As String, ByVal query As String, ByVal options As String, ByVal exitCode As Integer, ByVal message As String)
         Dim args As New List(Of String) From {"execute", connection, query}
         If options <> "" Then args.Add(options)
