@@ -276,7 +276,8 @@ Friend NotInheritable Class DbConnectionManager
 
         ' aggiunge "Connection Timeout" nella ConnectionString
         If connectionTimeout > -1 AndAlso _
-           connectionString.IndexOf("Connection Timeout=", StringComparison.OrdinalIgnoreCase) < 0 Then
+           connectionString.IndexOf("Connection Timeout=", StringComparison.OrdinalIgnoreCase) < 0 AndAlso _
+           connectionString.IndexOf("Connect Timeout=", StringComparison.OrdinalIgnoreCase) < 0 Then
             Select Case provider.ProviderType
                 Case DbProviderType.SqlServerNet
                     connectionString = String.Format(System.Globalization.CultureInfo.InvariantCulture, _
@@ -333,11 +334,13 @@ Friend NotInheritable Class DbConnectionManager
         Dim varName As String = connectionString.Substring(p1 + 1, p2 - p1 - 1)
         Dim varValue As String = Environment.GetEnvironmentVariable(varName)
 
+        ' The rest of the string is expanded in turn; after an unset variable the search goes on
+        ' from its closing "%".
         If [String].IsNullOrEmpty(varValue) Then
-            Return connectionString
+            Return connectionString.Substring(0, p2) & ExpandConnectionString(connectionString.Substring(p2))
         End If
 
-        Return connectionString.Remove(p1, p2 - p1 + 1).Insert(p1, varValue)
+        Return connectionString.Substring(0, p1) & varValue & ExpandConnectionString(connectionString.Substring(p2 + 1))
     End Function
 #End Region
 
@@ -354,7 +357,7 @@ Friend NotInheritable Class DbConnectionManager
     End Function
     Private Shared Function CorrectConnectionCertificate(connection As DbConnection) As Boolean
         Dim findText As String
-        For Each findText In New String() {";TrustServerCertificate=True", ";Encrypt=Yes", ";SSCE:Encrypt Database=True"}
+        For Each findText In New String() {";TrustServerCertificate=True"}
             If connection.ConnectionString.IndexOf(findText, StringComparison.Ordinal) > 0 Then
                 connection.ConnectionString = connection.ConnectionString.Replace(findText, "")
                 Return True

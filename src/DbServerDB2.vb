@@ -141,8 +141,13 @@ Public Class DbServerDB2
         Next
 
         ' Every column line ends with a comma, so this constraint line is what closes the column
-        ' list. Key columns appear here in the order the fields were enumerated.
-        result.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, primaryKey.ToString))
+        ' list. Key columns appear here in the order the fields were enumerated. With no key
+        ' column, the comma of the last column line is taken off instead.
+        If primaryKey.Length > 0 Then
+            result.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, primaryKey.ToString))
+        ElseIf result.Chars(result.Length - Environment.NewLine.Length - 1) = ","c Then
+            result.Remove(result.Length - Environment.NewLine.Length - 1, 1)
+        End If
         result.AppendLine(");")
         result.AppendLine()
         result.AppendLine(String.Format(CultureInfo.InvariantCulture, "echo Table {0}.{1} has been created", schema, name))

@@ -132,8 +132,13 @@ Public Class DbServerNuoDB
             End With
         Next
 
-        ' Every column line ends with a comma, so this clause must stay last in the list.
-        b.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pk.ToString()))
+        ' Every column line ends with a comma, so this clause must stay last in the list. With
+        ' no key column, the last comma is taken off instead.
+        If pk.Length > 0 Then
+            b.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pk.ToString()))
+        ElseIf b.Chars(b.Length - Environment.NewLine.Length - 1) = ","c Then
+            b.Remove(b.Length - Environment.NewLine.Length - 1, 1)
+        End If
 
         b.AppendLine(");")
         b.AppendLine()
@@ -185,7 +190,7 @@ Public Class DbServerNuoDB
 
         DataTypes.AddDataType("date", DbExcelType.DateType, DbType.Date, "{0}", ColumnNameFormat, True, "'{0}'", "yyyy-MM-dd")
         DataTypes.AddDataType("timestamp", DbExcelType.DateTimeType, DbType.DateTime, "{0}({3})", ColumnNameFormat, True, "'{0}'", "yyyy-MM-dd HH:mm:ss")
-        DataTypes.AddDataType("timestamp{6}", DbExcelType.DateTimeType, DbType.DateTime, "{0}", ColumnNameFormat, True, "'{0}'", "yyyy-MM-dd HH:mm:ss")
+        DataTypes.AddDataType("timestamp(6)", DbExcelType.DateTimeType, DbType.DateTime, "{0}", ColumnNameFormat, True, "'{0}'", "yyyy-MM-dd HH:mm:ss")
         ' As with time(n), fractional timestamps are read as text and written with seven
         ' fraction digits, for example '2020-01-31 12:30:05.1234567'.
         DataTypes.AddDataType("timestamp(1)", DbExcelType.DateTimeType, DbType.DateTime, "{0}", "CAST(""{0}"" AS VARCHAR(255)) AS ""{0}""", True, "'{0}'", "yyyy-MM-dd HH:mm:ss.fffffff")

@@ -163,9 +163,14 @@ Public Class DbServerOracle
 			End With
 		Next fi
 
-		' The constraint is always written, and its list holds only IsPrimaryKey fields. The
-		' name uses the table alone, so table ORDERS gives "PK_ORDERS" in any schema.
-		[script].AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, primaryKeys.ToString()))
+		' The constraint is written when some field is IsPrimaryKey, and its list holds only
+		' those fields. The name uses the table alone, so table ORDERS gives "PK_ORDERS" in any
+		' schema. With no key field, the comma of the last column line is taken off instead.
+		If primaryKeys.Length > 0 Then
+			[script].AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, primaryKeys.ToString()))
+		ElseIf [script].Chars([script].Length - Environment.NewLine.Length - 1) = ","c Then
+			[script].Remove([script].Length - Environment.NewLine.Length - 1, 1)
+		End If
 
 		[script].AppendLine(");")
 		[script].AppendLine()
@@ -233,8 +238,8 @@ Public Class DbServerOracle
 		' Set here before the registrations below, which pass it as their select expression.
 		MyBase.ColumnNameFormat = """{0}"""
 
-		MyBase.DataTypes.AddDataType("FLOAT", DbExcelType.[DoubleType], System.Data.DbType.[Single], "{0}", ColumnNameFormat, True, "{0}", "G")
-		MyBase.DataTypes.AddDataType("BINARY_FLOAT", DbExcelType.[DoubleType], System.Data.DbType.[Double], "{0}", ColumnNameFormat, True, "{0}", "G")
+		MyBase.DataTypes.AddDataType("FLOAT", DbExcelType.[DoubleType], System.Data.DbType.[Double], "{0}", ColumnNameFormat, True, "{0}", "G")
+		MyBase.DataTypes.AddDataType("BINARY_FLOAT", DbExcelType.[DoubleType], System.Data.DbType.[Single], "{0}", ColumnNameFormat, True, "{0}", "G")
 		MyBase.DataTypes.AddDataType("BINARY_DOUBLE", DbExcelType.[DoubleType], System.Data.DbType.[Double], "{0}", ColumnNameFormat, True, "{0}", "G")
 		' NUMBER takes placeholders 2 and 3 in its DDL format, where the character types take
 		' placeholder 1.
@@ -317,7 +322,7 @@ Public Class DbServerOracle
 		MyBase.DataTypes.AddDataType("REF CURSOR", DbExcelType.[RefCursor], System.Data.DbType.[Object], "{0}", ColumnNameFormat, False, "'{0}'", Nothing)
 
 		MyBase.DataTypes.AddDataType("BLOB", DbExcelType.[ImageType], System.Data.DbType.[Binary], "{0}", Nothing, False, Nothing, Nothing)
-		MyBase.DataTypes.AddDataType("LANG RAW", DbExcelType.NotSupported, System.Data.DbType.[Binary], "{0}", Nothing, False, Nothing, Nothing)
+		MyBase.DataTypes.AddDataType("LONG RAW", DbExcelType.NotSupported, System.Data.DbType.[Binary], "{0}", Nothing, False, Nothing, Nothing)
 
 		'Not supported data types
 		MyBase.DataTypes.AddDataType("BFILE", DbExcelType.NotSupported, System.Data.DbType.[Object], "{0}", Nothing, False, Nothing, Nothing)

@@ -165,7 +165,11 @@ Public Class DbServerPostgreSQL : Inherits DbServer
         Next
 
         ' Primary keys
-        fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKeyColumns.ToString()))
+        If (primaryKeyColumns.Length > 0) Then
+            fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKeyColumns.ToString()))
+        ElseIf (fieldsText.Chars(fieldsText.Length - Environment.NewLine.Length - 1) = ","c) Then
+            fieldsText.Remove(fieldsText.Length - Environment.NewLine.Length - 1, 1)
+        End If
 
         fieldsText.AppendLine(");")
         fieldsText.AppendLine()

@@ -149,11 +149,16 @@ Public Class DbServerSqlServer
     Next fieldInfo
 
     ' Every column line above ends with a comma, which this constraint line completes. The
-    ' constraint is named PK_table_schema; for dbo.t that is PK_t_dbo.
-    sb.Append(String.Format(CultureInfo.InvariantCulture, "  CONSTRAINT [PK_{1}_{0}] PRIMARY KEY CLUSTERED", schema, name))
-    sb.AppendLine(" (")
-    sb.AppendLine(sbPrimaryKeys.ToString)
-    sb.AppendLine("  )")
+    ' constraint is named PK_table_schema; for dbo.t that is PK_t_dbo. With no key column, the
+    ' comma of the last column line is taken off instead.
+    If sbPrimaryKeys.Length > 0 Then
+      sb.Append(String.Format(CultureInfo.InvariantCulture, "  CONSTRAINT [PK_{1}_{0}] PRIMARY KEY CLUSTERED", schema, name))
+      sb.AppendLine(" (")
+      sb.AppendLine(sbPrimaryKeys.ToString)
+      sb.AppendLine("  )")
+    ElseIf sb.Chars(sb.Length - Environment.NewLine.Length - 1) = ","c Then
+      sb.Remove(sb.Length - Environment.NewLine.Length - 1, 1)
+    End If
     sb.AppendLine(")")
     sb.AppendLine("GO")
 
@@ -246,7 +251,7 @@ Public Class DbServerSqlServer
     DataTypes.AddDataType("varchar", DbExcelType.StringType, DbType.AnsiString, "{0}({1})", ColumnNameFormat, True, "N'{0}'", Nothing)
     DataTypes.AddDataType("nchar", DbExcelType.StringType, DbType.StringFixedLength, "{0}({1})", ColumnNameFormat, True, "N'{0}'", Nothing)
     DataTypes.AddDataType("char", DbExcelType.StringType, DbType.AnsiStringFixedLength, "{0}({1})", ColumnNameFormat, True, "N'{0}'", Nothing)
-    DataTypes.AddDataType("sysname", DbExcelType.StringType, DbType.String, "{0}", ColumnNameFormat, True, "'{0}'", Nothing)
+    DataTypes.AddDataType("sysname", DbExcelType.StringType, DbType.String, "{0}", ColumnNameFormat, True, "N'{0}'", Nothing)
 
     ' A length of -1 stands for max. The display expression replaces any value longer than 32767
     ' characters, the spreadsheet cell limit, with '<...>'.
@@ -267,8 +272,8 @@ Public Class DbServerSqlServer
     DataTypes.AddDataType("hierarchyid", DbExcelType.StringType, DbType.Binary, "{0}", "CAST([{0}] AS VARCHAR(255)) AS [{0}]", False, "'{0}'", Nothing)
 
     ' A rowversion is eight bytes, so it fits in a BIGINT for display.
-    DataTypes.AddDataType("timestamp", DbExcelType.NotSupported, DbType.Binary, "{0}", "CAST({0} AS BIGINT) AS [{0}]", False, Nothing, Nothing)
-    DataTypes.AddDataType("rowversion", DbExcelType.NotSupported, DbType.Binary, "{0}", "CAST({0} AS BIGINT) AS [{0}]", False, Nothing, Nothing)
+    DataTypes.AddDataType("timestamp", DbExcelType.NotSupported, DbType.Binary, "{0}", "CAST([{0}] AS BIGINT) AS [{0}]", False, Nothing, Nothing)
+    DataTypes.AddDataType("rowversion", DbExcelType.NotSupported, DbType.Binary, "{0}", "CAST([{0}] AS BIGINT) AS [{0}]", False, Nothing, Nothing)
 
     DataTypes.AddDataType("binary", DbExcelType.NotSupported, DbType.Binary, "{0}({1})", Nothing, False, Nothing, Nothing)
     DataTypes.AddDataType("varbinary", DbExcelType.ImageType, DbType.Binary, "{0}({1})", Nothing, False, Nothing, Nothing)

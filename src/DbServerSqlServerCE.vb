@@ -146,13 +146,18 @@ Public Class DbServerSqlServerCE
             End With
         Next
 
-        ' The constraint name is PK_ plus the table name, so table Orders gets PK_Orders.
-        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT [PK_{0}] PRIMARY KEY", name))
-        sql.AppendLine(" (")
+        ' The constraint name is PK_ plus the table name, so table Orders gets PK_Orders. With no
+        ' key column, the comma of the last column line is taken off instead.
+        If pk.Length > 0 Then
+            sql.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT [PK_{0}] PRIMARY KEY", name))
+            sql.AppendLine(" (")
 
-        sql.AppendLine(pk.ToString)
+            sql.AppendLine(pk.ToString)
 
-        sql.AppendLine(" )")
+            sql.AppendLine(" )")
+        ElseIf sql.Chars(sql.Length - Environment.NewLine.Length - 1) = ","c Then
+            sql.Remove(sql.Length - Environment.NewLine.Length - 1, 1)
+        End If
         sql.AppendLine(");")
         sql.AppendLine()
         sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "-- print Table [{0}] has been created;", name))
