@@ -116,8 +116,12 @@ Public Class DbServerMySQL
 		Next
 
 		' Every column line ends with a comma, so this clause must come last inside the
-		' parentheses.
-		sql.AppendLine(String.Format(System.Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pk.ToString()))
+		' parentheses. With no key column, the comma of the last column line is taken off instead.
+		If pk.Length > 0 Then
+			sql.AppendLine(String.Format(System.Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pk.ToString()))
+		ElseIf sql.Chars(sql.Length - Environment.NewLine.Length - 1) = ","c Then
+			sql.Remove(sql.Length - Environment.NewLine.Length - 1, 1)
+		End If
 		sql.AppendLine(");")
 		sql.AppendLine()
 		sql.AppendLine(String.Format(System.Globalization.CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been created;", schema, name))
