@@ -506,7 +506,7 @@ Class DbServerQueriesSqlServerCE : Implements IDbServerQueries
     End Function
 
     Public Function GetQueryForQueryListTranslated() As String Implements IDbServerQueries.GetQueryForQueryListTranslated
-        Return My.Resources.ServerQueries.GetQueryForQueryListTranslated
+        Return My.Resources.ServerQueries.SqlCeGetQueryForQueryListTranslated
     End Function
 
     ''' <summary>

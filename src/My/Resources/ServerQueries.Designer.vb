@@ -311,9 +311,9 @@ Namespace My.Resources
             End Get
         End Property
 
-        Friend Shared ReadOnly Property GetQueryForQueryListTranslated() As String
+        Friend Shared ReadOnly Property SqlCeGetQueryForQueryListTranslated() As String
             Get
-                Return ResourceManager.GetString("GetQueryForQueryListTranslated", resourceCulture)
+                Return ResourceManager.GetString("SqlCeGetQueryForQueryListTranslated", resourceCulture)
             End Get
         End Property
 
