@@ -216,7 +216,7 @@ Public Class ArrayToCsvConverter
                 Continue For            ' no problems with string
             End If
             If TypeOf value Is Double Then
-                If CDbl(value) = CInt(value) Then
+                If CDbl(value) = Math.Floor(CDbl(value)) Then
                     Select Case CDbl(value).ToString("G", CultureInfo.InvariantCulture).Length   ' this works for Int32 also
                         Case 1, 2, 4
                             Continue For    ' ok to consider header for small int
@@ -294,6 +294,7 @@ Public Class ArrayToCsvConverter
                             value = v
                         Catch ex As System.FormatException
                             DateTimeFormat = Nothing
+                            value = String.Format(CultureInfo.InvariantCulture, "{0}", value)
                         Catch ex As System.ArgumentOutOfRangeException
                             ' we just keep the value as-is.
                         End Try

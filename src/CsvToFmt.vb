@@ -390,7 +390,7 @@ Public NotInheritable Class CsvToFmt
                 ' Fields with server order 0 are not in the bulk rowset, so they are left out
                 ' of every column list.
                 If csvData.FieldSkipped(csvData.FieldNames(field)) Then Continue For
-                sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}[{0}]", csvData.FieldNames(field), separator))
+                sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}[{0}]", csvData.FieldNames(field).Replace("]", "]]"), separator))
                 separator = ", "
             Next field
             sb.AppendLine("    )")
@@ -400,7 +400,7 @@ Public NotInheritable Class CsvToFmt
         separator = ""
         For field = 0 To csvData.FieldNames.Count - 1
             If csvData.FieldSkipped(csvData.FieldNames(field)) Then Continue For
-            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}t.[{0}]", csvData.FieldNames(field), separator))
+            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}t.[{0}]", csvData.FieldNames(field).Replace("]", "]]"), separator))
             separator = ", "
         Next field
         sb.AppendLine("FROM")
@@ -409,15 +409,15 @@ Public NotInheritable Class CsvToFmt
         separator = ""
         For field = 0 To csvData.FieldNames.Count - 1
             If csvData.FieldSkipped(csvData.FieldNames(field)) Then Continue For
-            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "        {1}[{0}] AS [{0}]", csvData.FieldNames(field), separator))
+            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "        {1}[{0}] AS [{0}]", csvData.FieldNames(field).Replace("]", "]]"), separator))
             separator = ", "
         Next field
         sb.AppendLine("    FROM")
         sb.AppendLine("        OPENROWSET(")
-        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            BULK '{0}',", IO.Path.GetFullPath(srcFileName)))
+        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            BULK '{0}',", IO.Path.GetFullPath(srcFileName).Replace("'", "''")))
         ' The script always points to a .fmt next to the source file. fmtFileName is read only
         ' for field names and skip flags, so the format file must be saved under that name.
-        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            FORMATFILE = '{0}',", IO.Path.ChangeExtension(IO.Path.GetFullPath(srcFileName), ".fmt")))
+        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            FORMATFILE = '{0}',", IO.Path.ChangeExtension(IO.Path.GetFullPath(srcFileName), ".fmt").Replace("'", "''")))
         sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            CODEPAGE = '{0}',", inputEncoding.CodePage))
         ' FIRSTROW = 2 skips the header row.
         sb.AppendLine("            FIRSTROW = 2) t")
@@ -461,7 +461,7 @@ Public NotInheritable Class CsvToFmt
             separator = "( "
             For field = 0 To csvData.FieldNames.Count - 1
                 If csvData.FieldSkipped(csvData.FieldNames(field)) Then Continue For
-                sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}[{0}]", csvData.FieldNames(field), separator))
+                sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}[{0}]", csvData.FieldNames(field).Replace("]", "]]"), separator))
                 separator = ", "
             Next field
             sb.AppendLine("    )")
@@ -471,7 +471,7 @@ Public NotInheritable Class CsvToFmt
         separator = ""
         For field = 0 To csvData.FieldNames.Count - 1
             If csvData.FieldSkipped(csvData.FieldNames(field)) Then Continue For
-            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}t.[{0}]", csvData.FieldNames(field), separator))
+            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "    {1}t.[{0}]", csvData.FieldNames(field).Replace("]", "]]"), separator))
             separator = ", "
         Next field
         sb.AppendLine("FROM")
@@ -480,15 +480,15 @@ Public NotInheritable Class CsvToFmt
         separator = ""
         For field = 0 To csvData.FieldNames.Count - 1
             If csvData.FieldSkipped(csvData.FieldNames(field)) Then Continue For
-            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "        {1}[{0}] AS [{0}]", csvData.FieldNames(field), separator))
+            sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "        {1}[{0}] AS [{0}]", csvData.FieldNames(field).Replace("]", "]]"), separator))
             separator = ", "
         Next field
         sb.AppendLine("    FROM")
         sb.AppendLine("        OPENROWSET('MICROSOFT.ACE.OLEDB.12.0',")
         ' The text driver treats the folder as the database and the file name as the table.
         ' HDR=Yes takes column names from the header row.
-        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            'Text;Database={0};HDR=Yes;Format=Delimited({1})',", IO.Path.GetDirectoryName(IO.Path.GetFullPath(srcFileName)), csvData.ColumnSeparator))
-        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            'SELECT * FROM [{0}]') t", IO.Path.GetFileName(srcFileName)))
+        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            'Text;Database={0};HDR=Yes;Format=Delimited({1})',", IO.Path.GetDirectoryName(IO.Path.GetFullPath(srcFileName)).Replace("'", "''"), csvData.ColumnSeparator))
+        sb.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "            'SELECT * FROM [{0}]') t", IO.Path.GetFileName(srcFileName).Replace("'", "''")))
         sb.AppendLine("    ) t")
 
         If Not String.IsNullOrEmpty(tableName) Then

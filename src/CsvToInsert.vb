@@ -135,15 +135,14 @@ Public NotInheritable Class CsvToInsert
                 End If
             End If
             ' Integer narrowing is only tried when the first value was a Double. After that,
-            ' any non-Double value or any fractional value, such as 2.5 (CLng gives 2), keeps
-            ' the column Double.
+            ' any non-Double value or any fractional value, such as 2.5, keeps the column Double.
             If maybeDouble Then
                 If maybeInt Then
                     If Not TypeOf val Is Double Then
                         maybeInt = False
                     Else
-                        ' CLng throws OverflowException for a Double outside the Long range.
-                        If CLng(val) <> CDbl(val) Then
+                        ' NaN, infinity and values outside the Long range keep it Double too.
+                        If CDbl(val) <> Math.Floor(CDbl(val)) OrElse Math.Abs(CDbl(val)) >= Long.MaxValue Then
                             maybeInt = False
                         End If
                     End If

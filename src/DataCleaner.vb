@@ -204,14 +204,14 @@ Friend NotInheritable Class DataCleaner
             ElseIf String.Equals(s, "nan", StringComparison.Ordinal) Then
 				dataArray(columnIndex, rowIndex) = Nothing
 			Else
-				' Values with a comma go through the detected culture; others through the
-				' invariant culture with NumberStyles.Number, which allows no currency symbol or
-				' exponent.
+				' Values with a comma go through the detected culture with NumberStyles.Any; others
+				' through it with NumberStyles.Number, which allows no currency symbol or exponent,
+				' so "1.000" in a column of decimal commas is one thousand.
 				IF s.IndexOf(","C) > 0 Then
 					If Double.TryParse(s, NumberStyles.Any, culture, d) Then
 						dataArray(columnIndex, rowIndex) = d
 					End IF
-				Elseif Double.TryParse(s, NumberStyles.Number, CultureInfo.InvariantCulture, d) Then
+				Elseif Double.TryParse(s, NumberStyles.Number, culture, d) Then
 					dataArray(columnIndex, rowIndex) = d
 				End IF
             End If

@@ -102,6 +102,21 @@ Public Class CsvFilesTests
         Assert.DoesNotContain("INSERT", output)
     End Sub
 
+    ' A closing bracket in a column name is doubled, and so is an apostrophe in the path.
+    <Theory>
+    <InlineData("bulk")>
+    <InlineData("ace")>
+    Public Sub BulkAndAceQuoteNamesAndPaths(ByVal job As String)
+        Dim folder = Path.Combine(Program.NewFolder(), "it's")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "data.csv"), "id,a]b" & vbLf & "1,x" & vbLf)
+        Dim output = RunOk(folder, job, "data.csv", "/table=t")
+        Assert.Contains("    , [a]]b]", output)
+        Assert.Contains("[a]]b] AS [a]]b]", output)
+        Assert.Contains("/it''s", output)
+        Assert.DoesNotContain("it's", output)
+    End Sub
+
     <Fact>
     Public Sub FmtPlusWritesTheScriptsBesideTheCsvAndKeepsTheFmt()
         Dim folder = WithCsv("data.csv", Sample)
@@ -146,6 +161,10 @@ Public Class CsvFilesTests
         Assert.Contains("[name] nvarchar(255) NOT NULL,", output)
         Assert.Contains("[p] float NULL,", output)
         Assert.Contains("    [name] ASC", output)
+        ' NaN and infinity after a whole number keep the column float.
+        output = RunOk(WithCsv("d.csv", "id,n,m" & vbLf & "A,1,1" & vbLf & "B,NaN,Infinity" & vbLf), "create", "d.csv", "/table=dbo.t")
+        Assert.Contains("[n] float NULL,", output)
+        Assert.Contains("[m] float NULL,", output)
     End Sub
 
     <Fact>

@@ -236,6 +236,19 @@ Public Class CsvToSqlTests
                       "INSERT INTO ""csvsql_guid"" (""id"", ""code"") VALUES (2, 'Pat''s code');"}, Lines(Ok(folder, "insert", "pgnet", "g.csv", "/table=csvsql_guid")))
     End Sub
 
+    ' Numbers in their column's own format: groups of dots or spaces, a decimal comma or dot.
+    <Theory>
+    <InlineData("1;1,5" & vbLf & "2;1.000" & vbLf & "3;2.000,25", "(1, 1.5)|(2, 1000)|(3, 2000.25)")>
+    <InlineData("1;1 000" & vbLf & "2;2 000,5" & vbLf & "3;3,25", "(1, 1000)|(2, 2000.5)|(3, 3.25)")>
+    <InlineData("1;1 000" & vbLf & "2;2 000.5" & vbLf & "3;3.25", "(1, 1000)|(2, 2000.5)|(3, 3.25)")>
+    Public Sub InsertReadsNumbersInTheirColumnsFormat(ByVal rows As String, ByVal expected As String)
+        Dim folder = NewFolder()
+        Ok(folder, "execute", "pgnet", "DROP TABLE IF EXISTS csvsql_num; CREATE TABLE csvsql_num (id integer PRIMARY KEY, amount numeric(12,2))")
+        File.WriteAllText(Path.Combine(folder, "n.csv"), "id;amount" & vbLf & rows & vbLf)
+        Assert.Equal(expected.Split("|"c).Select(Function(v) "INSERT INTO ""csvsql_num"" (""id"", ""amount"") VALUES " & v & ";"),
+                     Lines(Ok(folder, "insert", "pgnet", "n.csv", "/table=csvsql_num")))
+    End Sub
+
     <Theory>
     <InlineData("", "The /table option is required.")>
     <InlineData("/table=csvsql_no_such_table", "Database object csvsql_no_such_table does not exist.")>
