@@ -121,18 +121,18 @@ Public Class DbServerSqlServer
           ' Identity and primary key are not exclusive: an identity field still falls through to
           ' the key check below.
           If .IsIdentity Then
-            sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} IDENTITY(1,1) NOT NULL,", .FieldName, .DataType))
+            sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} IDENTITY(1,1) NOT NULL,", .FieldName.Replace("]", "]]"), .DataType))
           Else
             If .IsRowGuidCol Then
-              sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} ROWGUIDCOL NOT NULL,", .FieldName, .DataType))
+              sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} ROWGUIDCOL NOT NULL,", .FieldName.Replace("]", "]]"), .DataType))
               ' Brackets are stripped so the name stays a valid bracketed identifier. For schema
               ' dbo, table t and field id the name is DF_t_dbo_id. The constraint runs after
               ' CREATE TABLE in its own batch, and newid() fills the column on insert.
               constraintSql = String.Format(CultureInfo.InvariantCulture, "ALTER TABLE [{0}].[{1}] ADD CONSTRAINT [DF_{1}_{0}_{2}] DEFAULT (newid()) FOR [{2}]", schema, name, .FieldName.Replace("[", "").Replace("]", ""))
             ElseIf .IsPrimaryKey Then
-              sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NOT NULL,", .FieldName, .DataType))
+              sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NOT NULL,", .FieldName.Replace("]", "]]"), .DataType))
             Else
-              sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NULL,", .FieldName, .DataType))
+              sb.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NULL,", .FieldName.Replace("]", "]]"), .DataType))
             End If
           End If
 
@@ -142,7 +142,7 @@ Public Class DbServerSqlServer
             If sbPrimaryKeys.Length > 0 Then
               sbPrimaryKeys.AppendLine(",")
             End If
-            sbPrimaryKeys.Append(String.Format(CultureInfo.InvariantCulture, "    [{0}] ASC", .FieldName))
+            sbPrimaryKeys.Append(String.Format(CultureInfo.InvariantCulture, "    [{0}] ASC", .FieldName.Replace("]", "]]")))
           End If
         End If
       End With

@@ -118,15 +118,15 @@ Public Class DbServerSqlServerCE
                         ' Identity wins over row-GUID and primary-key flags for the column
                         ' definition. The seed sets the start and the step is always 1, so seed
                         ' 100 gives 100, 101, 102.
-                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} IDENTITY({2},1) NOT NULL,", .FieldName, .DataType, seed))
+                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} IDENTITY({2},1) NOT NULL,", .FieldName.Replace("]", "]]"), .DataType, seed))
 
                     ElseIf .IsRowGuidCol Then
-                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} ROWGUIDCOL NOT NULL,", .FieldName, .DataType))
+                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} ROWGUIDCOL NOT NULL,", .FieldName.Replace("]", "]]"), .DataType))
 
                     ElseIf .IsPrimaryKey Then
-                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NOT NULL,", .FieldName, .DataType))
+                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NOT NULL,", .FieldName.Replace("]", "]]"), .DataType))
                     Else
-                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NULL,", .FieldName, .DataType))
+                        sql.AppendLine(String.Format(CultureInfo.InvariantCulture, "    [{0}] {1} NULL,", .FieldName.Replace("]", "]]"), .DataType))
                     End If
 
                     ' Checked apart from the branch above, so an identity or row-GUID column that
@@ -139,7 +139,7 @@ Public Class DbServerSqlServerCE
                             pk.AppendLine(",")
                         End If
 
-                        pk.Append(String.Format(CultureInfo.InvariantCulture, "    [{0}]", .FieldName))
+                        pk.Append(String.Format(CultureInfo.InvariantCulture, "    [{0}]", .FieldName.Replace("]", "]]")))
 
                     End If
                 End If

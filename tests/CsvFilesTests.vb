@@ -70,12 +70,13 @@ Public Class CsvFilesTests
     End Sub
 
     ' A separator of two characters, empty fields beside it and a lone quote in a field keep each
-    ' value in its own column.
+    ' value in its own column, and a closing bracket in a name is doubled.
     <Theory>
     <InlineData("id||name||n" & vbCrLf & "1||||5" & vbCrLf, "||", "[n] int NULL,")>
     <InlineData("id||n||name" & vbCrLf & "1||5||", "||", "[n] int NULL,")>
     <InlineData("id,name" & vbCrLf & "1,""" & vbCrLf, ",", "[name] nvarchar(255) NULL,")>
-    Public Sub CreateReadsTheFieldsOfEachRow(ByVal text As String, ByVal separator As String, ByVal expected As String)
+    <InlineData("id,a]b" & vbCrLf & "1,x" & vbCrLf, ",", "[a]]b] nvarchar(255) NULL,")>
+    Public Sub CreateWritesEachFieldAsAColumn(ByVal text As String, ByVal separator As String, ByVal expected As String)
         Dim output = RunOk(WithCsv("data.csv", text), "create", "data.csv", "/table=t", "/inputSeparator=" & separator)
         Assert.Contains(expected, output)
     End Sub
