@@ -55,7 +55,8 @@ Friend NotInheritable Class DbConfigQuery
         Dim sql30 As New StringBuilder
         Dim sqlOld As New StringBuilder
         Dim sqlUnion As StringBuilder = sqlOld
-        Dim unionCount As Integer = 0
+        ' Each list version counts its own names, as each gets its own select.
+        Dim unionCount As New Dictionary(Of StringBuilder, Integer) From {{sql, 0}, {sql30, 0}, {sqlOld, 0}}
         Do While dataReader.Read
             If Not dataReader.IsDBNull(1) AndAlso Not dataReader.IsDBNull(2) Then
                 Dim sqlQueryListVersion As Integer = CType(dataReader.GetValue(2), Integer)
@@ -67,11 +68,11 @@ Friend NotInheritable Class DbConfigQuery
                     sqlUnion = sqlOld
                 End If
 
-                unionCount += 1
-                If unionCount = 2 Then
+                unionCount(sqlUnion) += 1
+                If unionCount(sqlUnion) = 2 Then
                     sqlUnion.Insert(0, "(SELECT * FROM ")
                 End If
-                If unionCount > 1 Then
+                If unionCount(sqlUnion) > 1 Then
                     sqlUnion.Append(vbNewLine)
                     sqlUnion.Append(" UNION ALL SELECT * FROM ")
                 End If

@@ -83,8 +83,9 @@ Public NotInheritable Class DbQueryBuilderSqlCode
             Return commandText
         End If
 
-        ' sostituisce i parametri con i valori passati
-        Dim newCommandText As New StringBuilder(commandText)
+        ' sostituisce i parametri con i valori passati, in un solo passaggio e solo per nomi
+        ' interi: ":id" non tocca ":id2" né il testo di un valore già inserito
+        Dim sqlValues As New Dictionary(Of String, String)(StringComparer.Ordinal)
         Dim obj As Object
         obj = Nothing
         For Each p As String In parList
@@ -92,12 +93,13 @@ Public NotInheritable Class DbQueryBuilderSqlCode
             variableName = p.Replace("@", "").Replace(":", "")
             If values.TryGetValue(variableName, obj) AndAlso obj IsNot Nothing Then
                 ' sostituisce il parametro con il suo valore
-                newCommandText = newCommandText.Replace(p, server.DataTypes.ExcelValueToSqlValueByType(obj))
+                sqlValues(p) = server.DataTypes.ExcelValueToSqlValueByType(obj)
             Else
                 ' sostituisce il parametro con valore null
-                newCommandText = newCommandText.Replace(p, "NULL")
+                sqlValues(p) = "NULL"
             End If
         Next
+        Dim newCommandText As String = Regex.Replace(commandText, "(?:" & String.Join("|", parList.Select(Function(p) Regex.Escape(p))) & ")(?!(?<=\w)\w)", Function(m2) sqlValues(m2.Value))
 
         ' compila le clausole "IS NULL"
         Dim query As String = DbSqlParser.ReplaceSqlIsNull(newCommandText.ToString())

@@ -328,9 +328,12 @@ Public Class DbQueryBuilderTable
                 criteria.Append(field.SqlName)
                 criteria.Append(" = ")
                 ' With loaded data, key values come from (row, LoadedColumn) and InverseArray is
-                ' ignored. Otherwise the passed array is the grid itself.
+                ' ignored; a key not loaded counts as NULL, as in UpdateQuery. Otherwise the
+                ' passed array is the grid itself, and a key with a common value takes that value.
                 If Me.HasLoadedData Then
-                    criteria.Append(Me.Server.DataTypes.ExcelValueToSqlValue(loadedData(loadedRow, field.LoadedColumn), field.DataTypeProperties, field.IsNullable))
+                    criteria.Append(If(field.LoadedColumn < 1, "NULL", Me.Server.DataTypes.ExcelValueToSqlValue(loadedData(loadedRow, field.LoadedColumn), field.DataTypeProperties, field.IsNullable)))
+                ElseIf field.TableColumn < 0 Then
+                    criteria.Append(field.CommonSQLValue)
                 ElseIf Me.InverseArray Then
                     criteria.Append(Me.Server.DataTypes.ExcelValueToSqlValue(loadedData(field.TableColumn, loadedRow), field.DataTypeProperties, field.IsNullable))
                 Else

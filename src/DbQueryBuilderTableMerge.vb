@@ -242,7 +242,8 @@ Public Class DbQueryBuilderTableMerge
 
         If useBatch Then
             Me.InsertBatchCommand = New DbBatchCommand(server, rowCount)
-            Me.UpdateBatchCommand = New DbBatchCommand(server, rowCount)
+            ' Without a key no update template exists, so no update command is made either.
+            If Not String.IsNullOrEmpty(Me.UpdateCommandFormat) Then Me.UpdateBatchCommand = New DbBatchCommand(server, rowCount)
             Me.GenerateBatchTemplates()
         End If
     End Sub
@@ -312,7 +313,9 @@ Public Class DbQueryBuilderTableMerge
 
         sbTable.AppendFormat("INSERT INTO {0}", Me.QueryObject)
         sbTable.Append(" (")
-        If Me.IsInsertedByRow Then
+        ' A batch row is one parameterized command with every insert column, so only the script
+        ' by row takes the lists of each row in {1} and {2}.
+        If Me.IsInsertedByRow AndAlso Not Me.BatchMode Then
             sbTable.Append("{1}")
         Else
             sbTable.Append(sbInsertFields.ToString())
@@ -320,7 +323,7 @@ Public Class DbQueryBuilderTableMerge
         sbTable.Append(")")
         If isSubqery Then
             sbTable.Append(" SELECT ")
-            If Me.IsInsertedByRow Then
+            If Me.IsInsertedByRow AndAlso Not Me.BatchMode Then
                 sbTable.Append("{2}")
             Else
                 sbTable.Append(sbInsertValues.ToString())
@@ -329,7 +332,12 @@ Public Class DbQueryBuilderTableMerge
             sbTable.Append(" (")
         End If
         sbTable.Append(" SELECT ")
-        sbTable.Append(sbInsertSelect.ToString())
+        ' Without the outer SELECT this list must match the row's column list in {1}.
+        If Me.IsInsertedByRow AndAlso Not Me.BatchMode AndAlso Not isSubqery Then
+            sbTable.Append("{2}")
+        Else
+            sbTable.Append(sbInsertSelect.ToString())
+        End If
         sbTable.Append(" FROM")
         sbTable.Append(" (")
         sbTable.Append("{0}")
@@ -393,7 +401,8 @@ Public Class DbQueryBuilderTableMerge
             Dim binding As FieldBinding = Me.FieldBindings(i)
             If binding.IsSkipField Then Continue For
 
-            If binding.IsInsertField Then
+            ' The source select carries the key columns too, as the template joins on them.
+            If binding.IsInsertField OrElse binding.IsWhereField Then
                 If binding.TableColumn >= 0 Then
                     Me.InsertBatchCommand.AddParameter(binding.SqlName, binding.DataTypeProperties, binding.TableColumn)
                     ' "{{{0}}}" produces a positional placeholder for the parameter just
@@ -411,6 +420,7 @@ Public Class DbQueryBuilderTableMerge
             End If
         Next
         Me.InsertBatchCommand.SqlCommandFormat = String.Format(CultureInfo.InvariantCulture, Me.InsertCommandFormat, sbInsert.ToString())
+        If Me.UpdateBatchCommand Is Nothing Then Return
 
         For i As Integer = 0 To Me.FieldBindings.Count - 1
             Dim binding As FieldBinding = Me.FieldBindings(i)
@@ -493,11 +503,11 @@ Public Class DbQueryBuilderTableMerge
 
     Public ReadOnly Property BatchCommands As IList(Of DbBatchCommand) Implements IDbQueryBuilder.BatchCommands
         Get
-            ' The update command is listed before the insert command, the same order the
-            ' script uses. The list is built once and then reused.
-            If Me._BatchCommands Is Nothing AndAlso Me.UpdateBatchCommand IsNot Nothing Then
+            ' The update command, if there is one, is listed before the insert command, the
+            ' same order the script uses. The list is built once and then reused.
+            If Me._BatchCommands Is Nothing AndAlso Me.InsertBatchCommand IsNot Nothing Then
                 Me._BatchCommands = New List(Of DbBatchCommand)()
-                Me._BatchCommands.Add(Me.UpdateBatchCommand)
+                If Me.UpdateBatchCommand IsNot Nothing Then Me._BatchCommands.Add(Me.UpdateBatchCommand)
                 Me._BatchCommands.Add(Me.InsertBatchCommand)
             End If
             Return Me._BatchCommands
@@ -514,11 +524,11 @@ Public Class DbQueryBuilderTableMerge
             Throw New ArgumentNullException("tableData")
         End If
 
-        ' In batch mode each row goes to both commands unchanged; the NULL-key and empty-row
-        ' checks below are not applied.
+        ' In batch mode each row goes to both commands unchanged, to those that exist; the
+        ' NULL-key and empty-row checks below are not applied.
         If Me.BatchMode Then
-            Me.InsertBatchCommand.AddData(tableData, tableRow)
-            Me.UpdateBatchCommand.AddData(tableData, tableRow)
+            Me.InsertBatchCommand?.AddData(tableData, tableRow)
+            Me.UpdateBatchCommand?.AddData(tableData, tableRow)
             Return
         End If
         If String.IsNullOrEmpty(Me.InsertCommandFormat) Then Return
@@ -636,9 +646,10 @@ Public Class DbQueryBuilderTableMerge
         If Not hasDifferentValues Then Return
 
         Me.TotalCount += 1
-        ' Groups are cut every 1000 counted rows. When the 1001st row arrives (TotalCount =
-        ' 1001), rows 1 to 1000 are flushed, and the current row then starts the next group.
-        If Me.TotalCount Mod 1000 = 1 AndAlso Me.TotalCount > 1 Then
+        ' Groups are cut every GroupSize counted rows (1000 by default). When the 1001st row
+        ' arrives (TotalCount = 1001), rows 1 to 1000 are flushed, and the current row then
+        ' starts the next group. A size of zero or less never splits.
+        If Me.BaseGroupSize > 0 AndAlso (Me.TotalCount - 1) Mod Me.BaseGroupSize = 0 AndAlso Me.TotalCount > 1 Then
             If Me.IsUpdatedByRow Then
                 ' Per-row updates are already in TotalQuery; only the group terminator is
                 ' needed here.
@@ -681,9 +692,9 @@ Public Class DbQueryBuilderTableMerge
             Me.SelectSQL.Append(sbInsertSelect.ToString())
         End If
 
-        ' hasNulls suppresses the update when the identity key is NULL; the INSERT for the row
-        ' was already queued above.
-        If Not String.IsNullOrEmpty(Me.UpdateCommandFormat) AndAlso Not hasNulls AndAlso Me.IsUpdatedByRow Then
+        ' hasNulls suppresses the update when the identity key is NULL, and a row with nothing
+        ' to set gets no update either; the INSERT for the row was already queued above.
+        If Not String.IsNullOrEmpty(Me.UpdateCommandFormat) AndAlso Not hasNulls AndAlso Me.IsUpdatedByRow AndAlso sbUpdateFields.Length > 0 Then
             Me.TotalQuery.AppendFormat(CultureInfo.InvariantCulture, Me.UpdateCommandFormat, sbUpdateFields.ToString(), sbUpdateWhere.ToString())
         End If
     End Sub

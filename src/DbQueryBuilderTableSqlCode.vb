@@ -40,9 +40,8 @@ Public Class DbQueryBuilderTableSqlCode
         Dim value As Object = Nothing
         Dim sqlValue As String = Nothing
 
-        ' Tokens are sorted and walked from the end, so a token that extends another ("@id2" and
-        ' "@id") is replaced before its prefix. Replacing "@id" first would corrupt "@id2".
-        ' Parameters keeps this order for Query.
+        ' Tokens are sorted and walked from the end, and Parameters keeps this order for Query.
+        ' A token is replaced only as a whole name, so "@id" leaves "@id2" as it is.
         For i As Integer = list.Count - 1 To 0 Step -1
             ' Prefixes are stripped to match column and value keys, so "@Name" and ":Name" both
             ' look up "Name".
@@ -64,7 +63,7 @@ Public Class DbQueryBuilderTableSqlCode
                     sqlValue = "NULL"
                 End If
                 'Replacing the command text directly
-                Me.CommandText = Me.CommandText.Replace(list(i), sqlValue)
+                Me.CommandText = Regex.Replace(Me.CommandText, Regex.Escape(list(i)) & "(?!(?<=\w)\w)", Function(m) sqlValue)
             End If
         Next
     End Sub
@@ -75,9 +74,10 @@ Public Class DbQueryBuilderTableSqlCode
 
         Dim sqlCodeText As String = Me.CommandText
         Dim sqlValue As String = Nothing
+        Dim sqlValues As New Dictionary(Of String, String)(StringComparer.Ordinal)
 
-        ' Every occurrence of each token is replaced, in the descending order set up by the
-        ' constructor.
+        ' Every occurrence of each token is replaced as a whole name, all in one pass, so the
+        ' text of an inserted value is not searched for later tokens.
         For i As Integer = 0 To Me.Parameters.Count - 1
             If Me.InverseArray Then
                 ' No column type is known here, so the SQL literal follows the value's own type.
@@ -85,8 +85,9 @@ Public Class DbQueryBuilderTableSqlCode
             Else
                 sqlValue = Me.Server.DataTypes.ExcelValueToSqlValueByType(data(row, Me.Parameters(i).TableColumn))
             End If
-            sqlCodeText = sqlCodeText.Replace(Me.Parameters(i).Name, sqlValue)
+            sqlValues(Me.Parameters(i).Name) = sqlValue
         Next
+        If sqlValues.Count > 0 Then sqlCodeText = Regex.Replace(sqlCodeText, "(?:" & String.Join("|", sqlValues.Keys.Select(Function(p) Regex.Escape(p))) & ")(?!(?<=\w)\w)", Function(m) sqlValues(m.Value))
 
         sqlCodeText = DbSqlParser.ReplaceSqlIsNull(sqlCodeText)
 

@@ -280,4 +280,41 @@ Public Class CsvToSqlTests
         Assert.Equal("Processing more than 500 rows requires the Enterprise Edition.", result.Output.Trim())
     End Sub
 
+    <Theory>
+    <InlineData("pgnet")>
+    <InlineData("mynet")>
+    Public Sub MergeLeavesOutTheNullOfANotNullColumn(ByVal connection As String)
+        Dim folder = NewFolder()
+        Dim table = "csvsql_mnn_" & connection
+        Ok(folder, "execute", connection, "DROP TABLE IF EXISTS " & table & "; CREATE TABLE " & table & " (id int PRIMARY KEY, qty int NOT NULL DEFAULT 0)")
+
+        ' Row 2 has nothing to update, and its insert leaves qty to the default.
+        File.WriteAllText(Path.Combine(folder, "merge.csv"), "id,qty" & vbLf & "1,5" & vbLf & "2," & vbLf)
+        Ok(folder, "merge", connection, "merge.csv", "merge.sql", "/table=" & table)
+        Ok(folder, "execute", connection, "merge.sql")
+        Assert.Equal({"1;5", "2;0"}, Lines(Ok(folder, "execute", connection, "SELECT id, qty FROM " & table & " ORDER BY id", "/asCsv")).Skip(1))
+    End Sub
+
+    <Theory>
+    <InlineData("mynet")>
+    Public Sub DeleteTakesTheKeyFromSet(ByVal connection As String)
+        Dim folder = NewFolder()
+        Dim table = "csvsql_dset_" & connection
+        CreateTableWithRows(folder, connection, table)
+
+        File.WriteAllText(Path.Combine(folder, "name.csv"), "name" & vbLf & "Smith" & vbLf)
+        Ok(folder, "delete", connection, "name.csv", "delete.sql", "/table=" & table, "/set=id=2")
+        Ok(folder, "execute", connection, "delete.sql")
+        Assert.Equal({"1", "3", "4", "5"}, Rows(folder, connection, table).Select(Function(r) r.Split(";"c)(0)))
+    End Sub
+
+    <Theory>
+    <InlineData("pgnet")>
+    Public Sub SqlCodeReplacesAParameterOnlyAsAWholeName(ByVal connection As String)
+        Dim folder = NewFolder()
+        File.WriteAllText(Path.Combine(folder, "prefix.sql"), "SELECT :name, :n;")
+        Dim sql = Lines(Ok(folder, "insert", connection, "data.csv", "/table=prefix.sql", "/set=n=x"))
+        Assert.Equal("SELECT 'Smith', 'x';", sql(1))
+    End Sub
+
 End Class
