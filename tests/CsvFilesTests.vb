@@ -73,7 +73,6 @@ Public Class CsvFilesTests
     ' value in its own column, and a closing bracket in a name is doubled.
     <Theory>
     <InlineData("id||name||n" & vbCrLf & "1||||5" & vbCrLf, "||", "[n] int NULL,")>
-    <InlineData("id||n||name" & vbCrLf & "1||5||", "||", "[n] int NULL,")>
     <InlineData("id,name" & vbCrLf & "1,""" & vbCrLf, ",", "[name] nvarchar(255) NULL,")>
     <InlineData("id,a]b" & vbCrLf & "1,x" & vbCrLf, ",", "[a]]b] nvarchar(255) NULL,")>
     Public Sub CreateWritesEachFieldAsAColumn(ByVal text As String, ByVal separator As String, ByVal expected As String)

@@ -88,6 +88,8 @@ Public Class ScriptTests
         "SELECT * FROM t WHERE d < '{today} 00:00:00' AND f = N'x.csv'")>
     <InlineData("pg", "UPDATE t SET fromdate = :d, a = :w WHERE b = NULLIF(:n, '') AND c != :w AND asset = :v", "n=1",
         "UPDATE t SET fromdate = NULL, a = NULL WHERE b = NULLIF('1', '') AND c != NULL AND asset IS NULL")>
+    <InlineData("pg", "SELECT * FROM t WHERE id = :id AND id2 = :id2", "id=1;id2=2",
+        "SELECT * FROM t WHERE id = '1' AND id2 = '2'")>
     Public Sub PrepareSetsParameterValues(ByVal connection As String, ByVal query As String, ByVal values As String, ByVal expected As String)
         Dim folder As String = NewConfiguredFolder()
         expected = expected.Replace("{today}", DateTime.Now.ToString("yyyyMMdd"))
