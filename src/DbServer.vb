@@ -186,4 +186,13 @@ Public Class DbServer
         Throw New UnsupportedDbFeaturesException(_ServerType)
     End Function
 
+    ''' <summary>
+    ''' Takes the comma off the last column line of a CREATE TABLE script, for a table with no
+    ''' primary key to close the column list.
+    ''' </summary>
+    Protected Shared Sub RemoveLastComma(ByVal sql As StringBuilder)
+        Dim index As Integer = sql.Length - Environment.NewLine.Length - 1
+        If sql.Chars(index) = ","c Then sql.Remove(index, 1)
+    End Sub
+
 End Class

@@ -145,8 +145,8 @@ Public Class DbServerDB2
         ' column, the comma of the last column line is taken off instead.
         If primaryKey.Length > 0 Then
             result.AppendLine(String.Format(CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, primaryKey.ToString))
-        ElseIf result.Chars(result.Length - Environment.NewLine.Length - 1) = ","c Then
-            result.Remove(result.Length - Environment.NewLine.Length - 1, 1)
+        Else
+            RemoveLastComma(result)
         End If
         result.AppendLine(");")
         result.AppendLine()

@@ -119,8 +119,8 @@ Public Class DbServerMySQL
 		' parentheses. With no key column, the comma of the last column line is taken off instead.
 		If pk.Length > 0 Then
 			sql.AppendLine(String.Format(System.Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pk.ToString()))
-		ElseIf sql.Chars(sql.Length - Environment.NewLine.Length - 1) = ","c Then
-			sql.Remove(sql.Length - Environment.NewLine.Length - 1, 1)
+		Else
+			RemoveLastComma(sql)
 		End If
 		sql.AppendLine(");")
 		sql.AppendLine()

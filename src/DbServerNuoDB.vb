@@ -136,8 +136,8 @@ Public Class DbServerNuoDB
         ' no key column, the last comma is taken off instead.
         If pk.Length > 0 Then
             b.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", pk.ToString()))
-        ElseIf b.Chars(b.Length - Environment.NewLine.Length - 1) = ","c Then
-            b.Remove(b.Length - Environment.NewLine.Length - 1, 1)
+        Else
+            RemoveLastComma(b)
         End If
 
         b.AppendLine(");")

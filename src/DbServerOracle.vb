@@ -168,8 +168,8 @@ Public Class DbServerOracle
 		' schema. With no key field, the comma of the last column line is taken off instead.
 		If primaryKeys.Length > 0 Then
 			[script].AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, " CONSTRAINT ""PK_{0}"" PRIMARY KEY ({1})", name, primaryKeys.ToString()))
-		ElseIf [script].Chars([script].Length - Environment.NewLine.Length - 1) = ","c Then
-			[script].Remove([script].Length - Environment.NewLine.Length - 1, 1)
+		Else
+			RemoveLastComma([script])
 		End If
 
 		[script].AppendLine(");")

@@ -167,8 +167,8 @@ Public Class DbServerPostgreSQL : Inherits DbServer
         ' Primary keys
         If (primaryKeyColumns.Length > 0) Then
             fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKeyColumns.ToString()))
-        ElseIf (fieldsText.Chars(fieldsText.Length - Environment.NewLine.Length - 1) = ","c) Then
-            fieldsText.Remove(fieldsText.Length - Environment.NewLine.Length - 1, 1)
+        Else
+            RemoveLastComma(fieldsText)
         End If
 
         fieldsText.AppendLine(");")

@@ -156,8 +156,8 @@ Public Class DbServerSqlServer
       sb.AppendLine(" (")
       sb.AppendLine(sbPrimaryKeys.ToString)
       sb.AppendLine("  )")
-    ElseIf sb.Chars(sb.Length - Environment.NewLine.Length - 1) = ","c Then
-      sb.Remove(sb.Length - Environment.NewLine.Length - 1, 1)
+    Else
+      RemoveLastComma(sb)
     End If
     sb.AppendLine(")")
     sb.AppendLine("GO")

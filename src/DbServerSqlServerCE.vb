@@ -155,8 +155,8 @@ Public Class DbServerSqlServerCE
             sql.AppendLine(pk.ToString)
 
             sql.AppendLine(" )")
-        ElseIf sql.Chars(sql.Length - Environment.NewLine.Length - 1) = ","c Then
-            sql.Remove(sql.Length - Environment.NewLine.Length - 1, 1)
+        Else
+            RemoveLastComma(sql)
         End If
         sql.AppendLine(");")
         sql.AppendLine()
