@@ -99,7 +99,7 @@ Public NotInheritable Class DbQueryBuilderSqlCode
                 sqlValues(p) = "NULL"
             End If
         Next
-        Dim newCommandText As String = Regex.Replace(commandText, "(?:" & String.Join("|", parList.Select(Function(p) Regex.Escape(p))) & ")(?!(?<=\w)\w)", Function(m2) sqlValues(m2.Value))
+        Dim newCommandText As String = DbSqlParser.ReplaceParameterNames(commandText, sqlValues)
 
         ' compila le clausole "IS NULL"
         Dim query As String = DbSqlParser.ReplaceSqlIsNull(newCommandText.ToString())

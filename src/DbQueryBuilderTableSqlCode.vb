@@ -63,7 +63,7 @@ Public Class DbQueryBuilderTableSqlCode
                     sqlValue = "NULL"
                 End If
                 'Replacing the command text directly
-                Me.CommandText = Regex.Replace(Me.CommandText, Regex.Escape(list(i)) & "(?!(?<=\w)\w)", Function(m) sqlValue)
+                Me.CommandText = DbSqlParser.ReplaceParameterNames(Me.CommandText, New Dictionary(Of String, String) From {{list(i), sqlValue}})
             End If
         Next
     End Sub
@@ -87,7 +87,7 @@ Public Class DbQueryBuilderTableSqlCode
             End If
             sqlValues(Me.Parameters(i).Name) = sqlValue
         Next
-        If sqlValues.Count > 0 Then sqlCodeText = Regex.Replace(sqlCodeText, "(?:" & String.Join("|", sqlValues.Keys.Select(Function(p) Regex.Escape(p))) & ")(?!(?<=\w)\w)", Function(m) sqlValues(m.Value))
+        sqlCodeText = DbSqlParser.ReplaceParameterNames(sqlCodeText, sqlValues)
 
         sqlCodeText = DbSqlParser.ReplaceSqlIsNull(sqlCodeText)
 

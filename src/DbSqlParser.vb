@@ -344,6 +344,15 @@ Public NotInheritable Class DbSqlParser
 #End Region
 
 #Region "ReplaceSqlIsNull"
+  ''' <summary>
+  ''' Replaces each parameter name in the text with its value, in one pass and only as a whole
+  ''' name, so ":id" leaves ":id2" and the text of a value already put in as they are.
+  ''' </summary>
+  Friend Shared Function ReplaceParameterNames(ByVal text As String, ByVal values As IDictionary(Of String, String)) As String
+    If values.Count = 0 Then Return text
+    Return Regex.Replace(text, "(?:" & String.Join("|", values.Keys.Select(Function(p) Regex.Escape(p))) & ")(?!(?<=\w)\w)", Function(m) values(m.Value))
+  End Function
+
   Friend Shared Function ReplaceSqlIsNull(ByVal command As String) As String
     If String.IsNullOrEmpty(command) Then
       Return command
