@@ -375,7 +375,8 @@ Public NotInheritable Class DbSqlParser
 
     Do While ind >= 0
       sb.Append(sql.Substring(curInd, ind - curInd))
-      Dim quotesCount As Integer = ind - sql.Substring(0, ind).Replace("'", "").Length
+      Dim before As String = sql.Substring(0, ind)
+      Dim quotesCount As Integer = ind - before.Replace("'", "").Length
       ' An odd number of apostrophes before the match means it lies inside a string literal. A match
       ' inside a longer token, such as "!= NULL", ":= NULL" or "= NULLIF(", is no equality with NULL.
       ' Either is copied unchanged.
@@ -389,12 +390,12 @@ Public NotInheritable Class DbSqlParser
         ' SELECT in between. Otherwise it becomes "IS NULL". For example, "UPDATE t SET a = NULL
         ' WHERE b = NULL" becomes "UPDATE t SET a = NULL WHERE b IS NULL". Keywords count only as
         ' whole words, so a column such as "offset" is no SET.
-        Dim m As Match = Regex.Match(sql.Substring(0, ind), "\bSET\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+        Dim m As Match = Regex.Match(before, "\bSET\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
         ind2 = If(m.Success, m.Index, -1)
         needReplace = ind2 >= 0
         If needReplace Then
           For Each ss In New String() {"WHERE", "FROM", "SELECT"}
-            m = Regex.Match(sql.Substring(0, ind), "\b" & ss & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+            m = Regex.Match(before, "\b" & ss & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             If m.Success AndAlso m.Index > ind2 Then
               needReplace = False
               Exit For
