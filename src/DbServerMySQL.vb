@@ -68,7 +68,7 @@ Public Class DbServerMySQL
 
 		Dim sql As New StringBuilder()
 		Dim pk As New StringBuilder()
-		Dim identity As String = Nothing
+		Dim rowGuidTrigger As String = Nothing
 
 		If isNewSchema Then
 			sql.AppendLine(String.Format(System.Globalization.CultureInfo.InvariantCulture, "CREATE SCHEMA `{0}`;", schema))
@@ -96,7 +96,7 @@ Public Class DbServerMySQL
 					' Each row-GUID column overwrites this text, so the script holds one trigger,
 					' for the last such column in field order. The trigger puts uuid() into the
 					' column only when ASCII() of its value is 0.
-					identity = ControlChars.NewLine & String.Format(System.Globalization.CultureInfo.InvariantCulture, "CREATE TRIGGER `{0}`.`before_insert_{1}` BEFORE INSERT ON `{0}`.`{1}` FOR EACH ROW IF ASCII(new.`{2}`)=0 THEN SET new.`{2}` = uuid(); END IF;", schema, name, f.FieldName) & ControlChars.NewLine & ControlChars.NewLine & String.Format(System.Globalization.CultureInfo.InvariantCulture, "-- print Trigger {0}.before_insert_{1} has been created;", schema, name)
+					rowGuidTrigger = ControlChars.NewLine & String.Format(System.Globalization.CultureInfo.InvariantCulture, "CREATE TRIGGER `{0}`.`before_insert_{1}` BEFORE INSERT ON `{0}`.`{1}` FOR EACH ROW IF ASCII(new.`{2}`)=0 THEN SET new.`{2}` = uuid(); END IF;", schema, name, f.FieldName) & ControlChars.NewLine & ControlChars.NewLine & String.Format(System.Globalization.CultureInfo.InvariantCulture, "-- print Trigger {0}.before_insert_{1} has been created;", schema, name)
 					sql.AppendLine(String.Format(System.Globalization.CultureInfo.InvariantCulture, "    `{0}` {1} NOT NULL,", f.FieldName, f.DataType))
 
 				ElseIf f.IsPrimaryKey Then
@@ -126,7 +126,7 @@ Public Class DbServerMySQL
 		sql.AppendLine()
 		sql.AppendLine(String.Format(System.Globalization.CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been created;", schema, name))
 		' The trigger names the table, so it is appended only after the CREATE TABLE statement.
-		If identity IsNot Nothing Then sql.AppendLine(identity)
+		If rowGuidTrigger IsNot Nothing Then sql.AppendLine(rowGuidTrigger)
 		sql.AppendLine()
 
 		Return sql.ToString()
