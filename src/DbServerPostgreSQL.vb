@@ -110,28 +110,28 @@ Public Class DbServerPostgreSQL : Inherits DbServer
         ' Primary key columns
         Dim primaryKeyColumns As New Text.StringBuilder()
 
-        Dim fieldsText As New Text.StringBuilder()
+        Dim script As New Text.StringBuilder()
 
         ' Schema
         If (isNewSchema) Then
             ' IF NOT EXISTS lets the script run again without failing when the schema is already
             ' there.
-            fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "CREATE SCHEMA IF NOT EXISTS ""{0}"";", schema))
-            fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "-- print Schema {0} has been created;", schema))
-            fieldsText.AppendLine()
+            script.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "CREATE SCHEMA IF NOT EXISTS ""{0}"";", schema))
+            script.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "-- print Schema {0} has been created;", schema))
+            script.AppendLine()
         End If
 
         ' Drop table
         If (Not isNewTable) Then
             ' Dropping first makes the following CREATE TABLE IF NOT EXISTS build the new column
             ' layout instead of silently keeping an existing table.
-            fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "DROP TABLE IF EXISTS ""{0}"".""{1}"";", schema, name))
-            fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been dropped;", schema, name))
-            fieldsText.AppendLine()
+            script.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "DROP TABLE IF EXISTS ""{0}"".""{1}"";", schema, name))
+            script.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been dropped;", schema, name))
+            script.AppendLine()
         End If
 
         ' Create table
-        fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "CREATE TABLE IF NOT EXISTS ""{0}"".""{1}"" (", schema, name))
+        script.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "CREATE TABLE IF NOT EXISTS ""{0}"".""{1}"" (", schema, name))
 
         For Each field As IDbCreateTableFieldInfo In fields
             With field
@@ -141,18 +141,18 @@ Public Class DbServerPostgreSQL : Inherits DbServer
                     ' Identity, row GUID and primary key columns are all declared NOT NULL. The
                     ' data type text is inserted exactly as given.
                     If (.IsIdentity) Then
-                        fieldsText.AppendLine(String.Format(
+                        script.AppendLine(String.Format(
                             Globalization.CultureInfo.InvariantCulture, "    ""{0}"" {1} NOT NULL,", .FieldName, .DataType))
                     ElseIf (.IsRowGuidCol) Then
-                        fieldsText.AppendLine(String.Format(
+                        script.AppendLine(String.Format(
                             Globalization.CultureInfo.InvariantCulture, "    ""{0}"" {1} NOT NULL,", .FieldName, .DataType))
                     ElseIf (.IsPrimaryKey) Then
-                        fieldsText.AppendLine(String.Format(
+                        script.AppendLine(String.Format(
                             Globalization.CultureInfo.InvariantCulture, "    ""{0}"" {1} NOT NULL,", .FieldName, .DataType))
                     Else
                         ' Every column line ends with a comma. The PRIMARY KEY clause written
                         ' after the loop is the last item of the list.
-                        fieldsText.AppendLine(String.Format(
+                        script.AppendLine(String.Format(
                             Globalization.CultureInfo.InvariantCulture, "    ""{0}"" {1},", .FieldName, .DataType))
                     End If
                     If (.IsPrimaryKey) Then
@@ -166,18 +166,18 @@ Public Class DbServerPostgreSQL : Inherits DbServer
 
         ' Primary keys
         If (primaryKeyColumns.Length > 0) Then
-            fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKeyColumns.ToString()))
+            script.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "  PRIMARY KEY ({0})", primaryKeyColumns.ToString()))
         Else
-            RemoveLastComma(fieldsText)
+            RemoveLastComma(script)
         End If
 
-        fieldsText.AppendLine(");")
-        fieldsText.AppendLine()
-        fieldsText.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been created;", schema, name))
-        If (sql IsNot Nothing) Then fieldsText.AppendLine(sql)
-        fieldsText.AppendLine()
+        script.AppendLine(");")
+        script.AppendLine()
+        script.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "-- print Table {0}.{1} has been created;", schema, name))
+        If (sql IsNot Nothing) Then script.AppendLine(sql)
+        script.AppendLine()
 
-        Return fieldsText.ToString()
+        Return script.ToString()
     End Function
 
     ''' <summary>
