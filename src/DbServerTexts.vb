@@ -98,7 +98,7 @@ Class DbServerQueriesSqlServer : Implements IDbServerQueries
     End Function
 
     ''' <summary>
-    ''' Overridable so DbServerQueriesSqlServer2000 can supply its own text. The shown subclass
+    ''' Overridable so DbServerQueriesSqlServer2000 can supply its own text. That subclass
     ''' returns the same entry.
     ''' </summary>
     Public Overridable Function GetDatabases() As String Implements IDbServerQueries.GetDatabases
@@ -522,7 +522,7 @@ Class DbServerQueriesSqlServerCE : Implements IDbServerQueries
     End Function
 
     ''' <summary>
-    ''' Nothing, as in the other two query classes shown.
+    ''' Nothing, as in the other two query classes of this file.
     ''' </summary>
     Public Function GetParamList() As String Implements IDbServerQueries.GetParamList
         Return Nothing
@@ -725,7 +725,7 @@ Class DbServerQueriesOracle : Implements IDbServerQueries
     End Function
 
     ''' <summary>
-    ''' Nothing, the same in all three classes shown. GetParamList never yields text from this
+    ''' Nothing, the same in all three classes of this file. GetParamList never yields text from this
     ''' file.
     ''' </summary>
     Public Function GetParamList() As String Implements IDbServerQueries.GetParamList
