@@ -45,7 +45,7 @@ Public NotInheritable Class DbQueryBuilderSqlCode
             Throw New ArgumentNullException("values")
         End If
 
-        Dim sql As New RegularExpressions.Regex(server.SqlParameterPattern)
+        Dim parameterRegex As New RegularExpressions.Regex(server.SqlParameterPattern)
         Dim m As RegularExpressions.Match
         Dim variableName As String
 
@@ -53,7 +53,7 @@ Public NotInheritable Class DbQueryBuilderSqlCode
         Dim userParNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Dim parList As New List(Of String)
         Dim parNames As New HashSet(Of String)(StringComparer.Ordinal)
-        For Each m In sql.Matches(commandText & " ")
+        For Each m In parameterRegex.Matches(commandText & " ")
             variableName = m.Groups(1).Value
             If userParNames.Contains(variableName) Then
                 ' il parametro è già stato esaminato ed è dichiarato dall'utente
@@ -86,14 +86,14 @@ Public NotInheritable Class DbQueryBuilderSqlCode
         ' sostituisce i parametri con i valori passati, in un solo passaggio e solo per nomi
         ' interi: ":id" non tocca ":id2" né il testo di un valore già inserito
         Dim sqlValues As New Dictionary(Of String, String)(StringComparer.Ordinal)
-        Dim obj As Object
-        obj = Nothing
+        Dim value As Object
+        value = Nothing
         For Each p As String In parList
             ' legge il valore del parametro
             variableName = p.Replace("@", "").Replace(":", "")
-            If values.TryGetValue(variableName, obj) AndAlso obj IsNot Nothing Then
+            If values.TryGetValue(variableName, value) AndAlso value IsNot Nothing Then
                 ' sostituisce il parametro con il suo valore
-                sqlValues(p) = server.DataTypes.ExcelValueToSqlValueByType(obj)
+                sqlValues(p) = server.DataTypes.ExcelValueToSqlValueByType(value)
             Else
                 ' sostituisce il parametro con valore null
                 sqlValues(p) = "NULL"
