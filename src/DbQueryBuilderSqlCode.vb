@@ -102,8 +102,7 @@ Public NotInheritable Class DbQueryBuilderSqlCode
         Dim newCommandText As String = DbSqlParser.ReplaceParameterNames(commandText, sqlValues)
 
         ' compila le clausole "IS NULL"
-        Dim query As String = DbSqlParser.ReplaceSqlIsNull(newCommandText.ToString())
-        Return query
+        Return DbSqlParser.ReplaceSqlIsNull(newCommandText)
     End Function
 
 End Class
