@@ -230,7 +230,7 @@ Public Class DbQueryBuilderTable
         Dim fieldChanged As Boolean
 
         ' True when no loaded data is passed, in which case the WHERE part uses grid values.
-        Dim useLoadedData As Boolean = (loadedData Is Nothing)
+        Dim noLoadedData As Boolean = (loadedData Is Nothing)
 
         For Each field As FieldBinding In Me.Fields
             If Not field.IsUpdateField AndAlso Not field.IsWhereField Then Continue For
@@ -286,7 +286,7 @@ Public Class DbQueryBuilderTable
                 If criteria.Length > 0 Then criteria.Append(" AND ")
                 criteria.Append(field.SqlName)
                 criteria.Append(" = ")
-                If useLoadedData Then
+                If noLoadedData Then
                     'There is no loaded data - comparting the table data with the table data: using table data for the WHERE part
                     criteria.Append(sqlTableValue)
                 Else
