@@ -222,7 +222,7 @@ Public Class DbQueryBuilderTable
 
         Dim changes As New System.Text.StringBuilder
         Dim criteria As New System.Text.StringBuilder
-        Dim insertQueryFlag As Boolean = False
+        Dim insertInstead As Boolean = False
 
         Dim sqlTableValue As String
         Dim tableValue As Object
@@ -294,7 +294,7 @@ Public Class DbQueryBuilderTable
                     criteria.Append(sqlLoadedValue)
                     ' A NULL loaded key means the row is not in the database, so the whole row is
                     ' inserted instead of updated.
-                    If String.Equals(sqlLoadedValue, "NULL", StringComparison.OrdinalIgnoreCase) Then insertQueryFlag = True
+                    If String.Equals(sqlLoadedValue, "NULL", StringComparison.OrdinalIgnoreCase) Then insertInstead = True
                 End If
             End If
         Next
@@ -305,7 +305,7 @@ Public Class DbQueryBuilderTable
         ' Nothing is emitted when no field changed or no key exists. The insert fallback also
         ' requires a change.
         If changes.Length > 0 AndAlso criteria.Length > 0 Then
-            If insertQueryFlag Then
+            If insertInstead Then
                 ' InsertQuery counts the command itself.
                 InsertQuery(tableData, tableRow)
             Else
