@@ -254,7 +254,7 @@ Public Class DbQueryBuilderTableMerge
         ' This is set when a key column is selected for the join but not inserted, for example
         ' an identity key with insertIdentity off. An outer SELECT then passes on only the
         ' insert columns.
-        Dim isSubqery As Boolean = False
+        Dim isSubquery As Boolean = False
 
         Dim sbInsertSelect As StringBuilder = New StringBuilder()
         Dim sbInsertWhere As StringBuilder = New StringBuilder()
@@ -283,7 +283,7 @@ Public Class DbQueryBuilderTableMerge
                 End If
                 sbInsertSelect.AppendFormat("s.{0}", binding.SqlName)
                 If Not binding.IsInsertField Then
-                    isSubqery = True
+                    isSubquery = True
                 End If
             End If
 
@@ -321,7 +321,7 @@ Public Class DbQueryBuilderTableMerge
             sbTable.Append(sbInsertFields.ToString())
         End If
         sbTable.Append(")")
-        If isSubqery Then
+        If isSubquery Then
             sbTable.Append(" SELECT ")
             If Me.IsInsertedByRow AndAlso Not Me.BatchMode Then
                 sbTable.Append("{2}")
@@ -333,7 +333,7 @@ Public Class DbQueryBuilderTableMerge
         End If
         sbTable.Append(" SELECT ")
         ' Without the outer SELECT this list must match the row's column list in {1}.
-        If Me.IsInsertedByRow AndAlso Not Me.BatchMode AndAlso Not isSubqery Then
+        If Me.IsInsertedByRow AndAlso Not Me.BatchMode AndAlso Not isSubquery Then
             sbTable.Append("{2}")
         Else
             sbTable.Append(sbInsertSelect.ToString())
@@ -354,7 +354,7 @@ Public Class DbQueryBuilderTableMerge
         sbTable.Append(sbInsertWhere.ToString())
         sbTable.Append(" WHERE")
         sbTable.AppendFormat(" t.{0} IS NULL", firstWhere)
-        If isSubqery Then
+        If isSubquery Then
             sbTable.Append(") s")
         End If
         sbTable.AppendLine(";")
