@@ -216,25 +216,21 @@ Public Class DbQueryBuilderTableMerge
         If Not hasWhereField Then
             ' Try to use an identity key column as a update key
             If hasIdentityField Then
-                For Each item As FieldBinding In Me.FieldBindings
-                    Dim field As FieldBinding = item
+                For Each field As FieldBinding In Me.FieldBindings
                     If field.IsIdentity AndAlso Not field.IsSkipField Then
                         field.IsWhereField = True
                         hasWhereField = True
                     End If
-                    field = Nothing
                 Next
             End If
         End If
         ' As a last resort every insert field becomes part of the match. hasWhereField stays
         ' False, so no UPDATE is generated.
         If Not hasWhereField Then
-            For Each item As FieldBinding In Me.FieldBindings
-                Dim field As FieldBinding = item
+            For Each field As FieldBinding In Me.FieldBindings
                 If field.IsInsertField Then
                     field.IsWhereField = True
                 End If
-                field = Nothing
             Next
         End If
 
