@@ -528,7 +528,7 @@ Public Class DbQueryBuilderTableMerge
             Return
         End If
         If String.IsNullOrEmpty(Me.InsertCommandFormat) Then Return
-        Dim hasDifferentValues As Boolean = False
+        Dim hasSourceValue As Boolean = False
 
         Dim sbInsertSelect As StringBuilder = New StringBuilder()
         Dim sbInsertFields As StringBuilder = New StringBuilder()
@@ -564,7 +564,7 @@ Public Class DbQueryBuilderTableMerge
                 ' Only values read from the data source can mark the row as carrying data; the
                 ' literal NULL produced by the conversion does not.
                 If Not String.Equals(strValue, "NULL", StringComparison.Ordinal) Then
-                    hasDifferentValues = True
+                    hasSourceValue = True
                 End If
             Else
                 strValue = binding.CommonSQLValue
@@ -639,7 +639,7 @@ Public Class DbQueryBuilderTableMerge
         Next
         ' A row is skipped when every value read from the data source converts to NULL. Common
         ' values do not count, so a row holding only mergedate never gets through.
-        If Not hasDifferentValues Then Return
+        If Not hasSourceValue Then Return
 
         Me.TotalCount += 1
         ' Groups are cut every GroupSize counted rows (1000 by default). When the 1001st row
