@@ -535,7 +535,7 @@ Public Class DbQueryBuilderTableMerge
         Dim sbInsertValues As StringBuilder = New StringBuilder()
         Dim sbUpdateFields As StringBuilder = New StringBuilder()
         Dim sbUpdateWhere As StringBuilder = New StringBuilder()
-        Dim hasNulls As Boolean = False
+        Dim hasNullIdentity As Boolean = False
         Dim strValue As String = Nothing
         Dim value As Object = Nothing
         For i As Integer = 0 To Me.FieldBindings.Count - 1
@@ -626,7 +626,7 @@ Public Class DbQueryBuilderTableMerge
                 ' This check runs only when updating by row.
                 If Not binding.IsNullable AndAlso String.Equals(strValue, "NULL", StringComparison.Ordinal) Then
                     If binding.IsIdentity Then
-                        hasNulls = True
+                        hasNullIdentity = True
                     Else
                         Return
                     End If
@@ -688,9 +688,9 @@ Public Class DbQueryBuilderTableMerge
             Me.SelectSQL.Append(sbInsertSelect.ToString())
         End If
 
-        ' hasNulls suppresses the update when the identity key is NULL, and a row with nothing
+        ' hasNullIdentity suppresses the update when the identity key is NULL, and a row with nothing
         ' to set gets no update either; the INSERT for the row was already queued above.
-        If Not String.IsNullOrEmpty(Me.UpdateCommandFormat) AndAlso Not hasNulls AndAlso Me.IsUpdatedByRow AndAlso sbUpdateFields.Length > 0 Then
+        If Not String.IsNullOrEmpty(Me.UpdateCommandFormat) AndAlso Not hasNullIdentity AndAlso Me.IsUpdatedByRow AndAlso sbUpdateFields.Length > 0 Then
             Me.TotalQuery.AppendFormat(CultureInfo.InvariantCulture, Me.UpdateCommandFormat, sbUpdateFields.ToString(), sbUpdateWhere.ToString())
         End If
     End Sub
