@@ -85,8 +85,8 @@ Public Class DbQueryBuilderTableProcedure
 
         Dim parametersCode As New System.Text.StringBuilder
         Dim sqlValue As String
-        For Each parameterGrid As ParameterBinding In Me.Parameters
-            With parameterGrid
+        For Each binding As ParameterBinding In Me.Parameters
+            With binding
                 ' Output parameters are left out of the call entirely.
                 If .IsOutputParameter Then Continue For
                 If parametersCode.Length > 0 Then
