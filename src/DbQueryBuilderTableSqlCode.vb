@@ -29,28 +29,28 @@ Public Class DbQueryBuilderTableSqlCode
         Dim regex As Regex = New Regex(server.SqlParameterPattern)
         Dim columnIndex As Integer = 0
         Dim paramName As String
-        Dim list As New List(Of String)
+        Dim tokens As New List(Of String)
         ' Each distinct token is kept once. The text gets a trailing space so a token at the very
         ' end still has a following character.
         For Each m As Match In regex.Matches(commandText & " ")
-            If list.IndexOf(m.Groups(1).Value) < 0 Then list.Add(m.Groups(1).Value)
+            If tokens.IndexOf(m.Groups(1).Value) < 0 Then tokens.Add(m.Groups(1).Value)
         Next
-        list.Sort()
+        tokens.Sort()
 
         Dim value As Object = Nothing
         Dim sqlValue As String = Nothing
 
         ' Tokens are sorted and walked from the end, and Parameters keeps this order for Query.
         ' A token is replaced only as a whole name, so "@id" leaves "@id2" as it is.
-        For i As Integer = list.Count - 1 To 0 Step -1
+        For i As Integer = tokens.Count - 1 To 0 Step -1
             ' Prefixes are stripped to match column and value keys, so "@Name" and ":Name" both
             ' look up "Name".
-            paramName = list(i).Replace("@", "").Replace(":", "")
+            paramName = tokens(i).Replace("@", "").Replace(":", "")
             If fieldColumns.TryGetValue(paramName, columnIndex) Then
                 'Parameter, bound to the table column
                 Me.Parameters.Add(New ParameterBinding)
                 With Me.Parameters(Me.Parameters.Count - 1)
-                    .Name = list(i)
+                    .Name = tokens(i)
                     .TableColumn = columnIndex
                 End With
             Else
@@ -63,7 +63,7 @@ Public Class DbQueryBuilderTableSqlCode
                     sqlValue = "NULL"
                 End If
                 'Replacing the command text directly
-                Me.CommandText = DbSqlParser.ReplaceParameterNames(Me.CommandText, New Dictionary(Of String, String) From {{list(i), sqlValue}})
+                Me.CommandText = DbSqlParser.ReplaceParameterNames(Me.CommandText, New Dictionary(Of String, String) From {{tokens(i), sqlValue}})
             End If
         Next
     End Sub
