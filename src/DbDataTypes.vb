@@ -384,8 +384,7 @@ Public Class DbDataTypes
                         Dim stringValue As String = CStr(excelValue)
                         ' "15%" gives 0.15. A lone "%" is not parsed.
                         If stringValue.Length > 1 AndAlso stringValue.EndsWith("%", StringComparison.Ordinal) AndAlso DbSqlHelper.TryParseDouble(stringValue.Substring(0, stringValue.Length - 1), doubleValue) Then
-                            Dim percentDouble As Double = doubleValue / 100
-                            Return percentDouble.ToString("G", CultureInfo.InvariantCulture)
+                            Return (doubleValue / 100).ToString("G", CultureInfo.InvariantCulture)
                         End If
                     End If
                 Case DbExcelType.StringType
