@@ -187,7 +187,7 @@ Public Class DbDataTypes
                 End If
             Case DbProviderType.DB2OleDbMS
                 Dim lengthValue As Integer
-                Dim lengthValue2 As Integer
+                Dim codeUnitLength As Integer
 
                 ' Matching here ignores case because the name is uppercased.
                 Select Case dataType.ToUpperInvariant()
@@ -217,7 +217,7 @@ Public Class DbDataTypes
                         dataTypeProperties = dataTypeProperties.Clone()
                         dataTypeProperties.ExcelType = DbExcelType.NotSupported
                         ' Same as CLOB, measured in UTF-16 code units with a limit of 16336.
-                        If Integer.TryParse(maxLength, lengthValue2) AndAlso lengthValue2 > 0 AndAlso lengthValue2 < 16336 Then
+                        If Integer.TryParse(maxLength, codeUnitLength) AndAlso codeUnitLength > 0 AndAlso codeUnitLength < 16336 Then
                             dataTypeProperties.SelectFieldFormat = "CAST(""{0}"" AS VARGRAPHIC(" & maxLength & ")) AS ""{0}"""
                         Else
                             dataTypeProperties.SelectFieldFormat = "CASE WHEN CHARACTER_LENGTH(""{0}"", CODEUNITS16) > 16336 THEN '<...>' ELSE CAST(""{0}"" AS VARGRAPHIC(16336)) END AS ""{0}"""
