@@ -264,7 +264,7 @@ Public NotInheritable Class DbDataReaders
             data(f, keepRowNum) = reader.GetName(f)
         Next
 
-        Dim dtv As Date
+        Dim dateValue As Date
         Dim dateRef As DateTime = New DateTime(1899, 12, 30)
         Dim timeValue As TimeSpan
         Dim value As Object
@@ -311,12 +311,12 @@ Public NotInheritable Class DbDataReaders
                         ' Values dated 1899-12-30, the OLE Automation day zero, hold only a
                         ' time. ToOADate turns them into a day fraction, so 12:00 becomes 0.5.
                         ' Other dates stay DateTime.
-                        dtv = CDate(value)
+                        dateValue = CDate(value)
                         ' *** excel only knows 1900 as an origin and is off by 1 day
-                        If dtv.Date = dateRef Then
-                            data(f, keepRowNum) = dtv.ToOADate()
+                        If dateValue.Date = dateRef Then
+                            data(f, keepRowNum) = dateValue.ToOADate()
                         Else
-                            data(f, keepRowNum) = dtv
+                            data(f, keepRowNum) = dateValue
                         End If
                     Case "System.String"
                         data(f, keepRowNum) = value
@@ -369,7 +369,7 @@ Public NotInheritable Class DbDataReaders
             data(f + 1, keepRowNum) = reader.GetName(f)
         Next
 
-        Dim dtv As Date
+        Dim dateValue As Date
         Dim dateRef As DateTime = New DateTime(1899, 12, 30)
         Dim timeValue As TimeSpan
         Dim value As Object
@@ -409,12 +409,12 @@ Public NotInheritable Class DbDataReaders
 
                 Select Case value.GetType().ToString()
                     Case "System.DateTime"
-                        dtv = CDate(value)
+                        dateValue = CDate(value)
                         ' *** excel only knows 1900 as an origin and is off by 1 day
-                        If dtv.Date = dateRef Then
-                            data(f + 1, keepRowNum) = dtv.ToOADate()
+                        If dateValue.Date = dateRef Then
+                            data(f + 1, keepRowNum) = dateValue.ToOADate()
                         Else
-                            data(f + 1, keepRowNum) = dtv
+                            data(f + 1, keepRowNum) = dateValue
                         End If
                     Case "System.String"
                         data(f + 1, keepRowNum) = value
