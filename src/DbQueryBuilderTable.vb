@@ -222,7 +222,7 @@ Public Class DbQueryBuilderTable
 
         Dim changes As New System.Text.StringBuilder
         Dim criteria As New System.Text.StringBuilder
-        Dim insertQueryFlag As Boolean = False
+        Dim insertInstead As Boolean = False
 
         Dim sqlTableValue As String
         Dim tableValue As Object
@@ -230,7 +230,7 @@ Public Class DbQueryBuilderTable
         Dim fieldChanged As Boolean
 
         ' True when no loaded data is passed, in which case the WHERE part uses grid values.
-        Dim useLoadedData As Boolean = (loadedData Is Nothing)
+        Dim noLoadedData As Boolean = (loadedData Is Nothing)
 
         For Each field As FieldBinding In Me.Fields
             If Not field.IsUpdateField AndAlso Not field.IsWhereField Then Continue For
@@ -286,7 +286,7 @@ Public Class DbQueryBuilderTable
                 If criteria.Length > 0 Then criteria.Append(" AND ")
                 criteria.Append(field.SqlName)
                 criteria.Append(" = ")
-                If useLoadedData Then
+                If noLoadedData Then
                     'There is no loaded data - comparting the table data with the table data: using table data for the WHERE part
                     criteria.Append(sqlTableValue)
                 Else
@@ -294,7 +294,7 @@ Public Class DbQueryBuilderTable
                     criteria.Append(sqlLoadedValue)
                     ' A NULL loaded key means the row is not in the database, so the whole row is
                     ' inserted instead of updated.
-                    If String.Equals(sqlLoadedValue, "NULL", StringComparison.OrdinalIgnoreCase) Then insertQueryFlag = True
+                    If String.Equals(sqlLoadedValue, "NULL", StringComparison.OrdinalIgnoreCase) Then insertInstead = True
                 End If
             End If
         Next
@@ -305,7 +305,7 @@ Public Class DbQueryBuilderTable
         ' Nothing is emitted when no field changed or no key exists. The insert fallback also
         ' requires a change.
         If changes.Length > 0 AndAlso criteria.Length > 0 Then
-            If insertQueryFlag Then
+            If insertInstead Then
                 ' InsertQuery counts the command itself.
                 InsertQuery(tableData, tableRow)
             Else

@@ -216,25 +216,21 @@ Public Class DbQueryBuilderTableMerge
         If Not hasWhereField Then
             ' Try to use an identity key column as a update key
             If hasIdentityField Then
-                For Each item As FieldBinding In Me.FieldBindings
-                    Dim field As FieldBinding = item
+                For Each field As FieldBinding In Me.FieldBindings
                     If field.IsIdentity AndAlso Not field.IsSkipField Then
                         field.IsWhereField = True
                         hasWhereField = True
                     End If
-                    field = Nothing
                 Next
             End If
         End If
         ' As a last resort every insert field becomes part of the match. hasWhereField stays
         ' False, so no UPDATE is generated.
         If Not hasWhereField Then
-            For Each item As FieldBinding In Me.FieldBindings
-                Dim field As FieldBinding = item
+            For Each field As FieldBinding In Me.FieldBindings
                 If field.IsInsertField Then
                     field.IsWhereField = True
                 End If
-                field = Nothing
             Next
         End If
 
@@ -254,7 +250,7 @@ Public Class DbQueryBuilderTableMerge
         ' This is set when a key column is selected for the join but not inserted, for example
         ' an identity key with insertIdentity off. An outer SELECT then passes on only the
         ' insert columns.
-        Dim isSubqery As Boolean = False
+        Dim isSubquery As Boolean = False
 
         Dim sbInsertSelect As StringBuilder = New StringBuilder()
         Dim sbInsertWhere As StringBuilder = New StringBuilder()
@@ -283,7 +279,7 @@ Public Class DbQueryBuilderTableMerge
                 End If
                 sbInsertSelect.AppendFormat("s.{0}", binding.SqlName)
                 If Not binding.IsInsertField Then
-                    isSubqery = True
+                    isSubquery = True
                 End If
             End If
 
@@ -321,7 +317,7 @@ Public Class DbQueryBuilderTableMerge
             sbTable.Append(sbInsertFields.ToString())
         End If
         sbTable.Append(")")
-        If isSubqery Then
+        If isSubquery Then
             sbTable.Append(" SELECT ")
             If Me.IsInsertedByRow AndAlso Not Me.BatchMode Then
                 sbTable.Append("{2}")
@@ -333,7 +329,7 @@ Public Class DbQueryBuilderTableMerge
         End If
         sbTable.Append(" SELECT ")
         ' Without the outer SELECT this list must match the row's column list in {1}.
-        If Me.IsInsertedByRow AndAlso Not Me.BatchMode AndAlso Not isSubqery Then
+        If Me.IsInsertedByRow AndAlso Not Me.BatchMode AndAlso Not isSubquery Then
             sbTable.Append("{2}")
         Else
             sbTable.Append(sbInsertSelect.ToString())
@@ -354,7 +350,7 @@ Public Class DbQueryBuilderTableMerge
         sbTable.Append(sbInsertWhere.ToString())
         sbTable.Append(" WHERE")
         sbTable.AppendFormat(" t.{0} IS NULL", firstWhere)
-        If isSubqery Then
+        If isSubquery Then
             sbTable.Append(") s")
         End If
         sbTable.AppendLine(";")
@@ -532,14 +528,14 @@ Public Class DbQueryBuilderTableMerge
             Return
         End If
         If String.IsNullOrEmpty(Me.InsertCommandFormat) Then Return
-        Dim hasDifferentValues As Boolean = False
+        Dim hasSourceValue As Boolean = False
 
         Dim sbInsertSelect As StringBuilder = New StringBuilder()
         Dim sbInsertFields As StringBuilder = New StringBuilder()
         Dim sbInsertValues As StringBuilder = New StringBuilder()
         Dim sbUpdateFields As StringBuilder = New StringBuilder()
         Dim sbUpdateWhere As StringBuilder = New StringBuilder()
-        Dim hasNulls As Boolean = False
+        Dim hasNullIdentity As Boolean = False
         Dim strValue As String = Nothing
         Dim value As Object = Nothing
         For i As Integer = 0 To Me.FieldBindings.Count - 1
@@ -568,7 +564,7 @@ Public Class DbQueryBuilderTableMerge
                 ' Only values read from the data source can mark the row as carrying data; the
                 ' literal NULL produced by the conversion does not.
                 If Not String.Equals(strValue, "NULL", StringComparison.Ordinal) Then
-                    hasDifferentValues = True
+                    hasSourceValue = True
                 End If
             Else
                 strValue = binding.CommonSQLValue
@@ -630,7 +626,7 @@ Public Class DbQueryBuilderTableMerge
                 ' This check runs only when updating by row.
                 If Not binding.IsNullable AndAlso String.Equals(strValue, "NULL", StringComparison.Ordinal) Then
                     If binding.IsIdentity Then
-                        hasNulls = True
+                        hasNullIdentity = True
                     Else
                         Return
                     End If
@@ -643,7 +639,7 @@ Public Class DbQueryBuilderTableMerge
         Next
         ' A row is skipped when every value read from the data source converts to NULL. Common
         ' values do not count, so a row holding only mergedate never gets through.
-        If Not hasDifferentValues Then Return
+        If Not hasSourceValue Then Return
 
         Me.TotalCount += 1
         ' Groups are cut every GroupSize counted rows (1000 by default). When the 1001st row
@@ -692,9 +688,9 @@ Public Class DbQueryBuilderTableMerge
             Me.SelectSQL.Append(sbInsertSelect.ToString())
         End If
 
-        ' hasNulls suppresses the update when the identity key is NULL, and a row with nothing
+        ' hasNullIdentity suppresses the update when the identity key is NULL, and a row with nothing
         ' to set gets no update either; the INSERT for the row was already queued above.
-        If Not String.IsNullOrEmpty(Me.UpdateCommandFormat) AndAlso Not hasNulls AndAlso Me.IsUpdatedByRow AndAlso sbUpdateFields.Length > 0 Then
+        If Not String.IsNullOrEmpty(Me.UpdateCommandFormat) AndAlso Not hasNullIdentity AndAlso Me.IsUpdatedByRow AndAlso sbUpdateFields.Length > 0 Then
             Me.TotalQuery.AppendFormat(CultureInfo.InvariantCulture, Me.UpdateCommandFormat, sbUpdateFields.ToString(), sbUpdateWhere.ToString())
         End If
     End Sub
