@@ -281,15 +281,15 @@ Public Class DataLoader
         If dataArray Is Nothing Then Throw New ArgumentNullException("dataArray")
         If dt Is Nothing Then Throw New ArgumentNullException("dt")
 
-        Dim cc As Integer = dataArray.GetLength(1) - 1
-        Dim rc As Integer = dataArray.GetLength(0) - 1
-        For i As Integer = 1 To rc
+        Dim recordCount As Integer = dataArray.GetLength(1) - 1
+        Dim columnCount As Integer = dataArray.GetLength(0) - 1
+        For i As Integer = 1 To columnCount
             dt.Columns.Add(CStr(dataArray(i, 0)))
         Next
         ' Each column takes the type of its first non-Nothing value. A column holding only Nothing
         ' keeps the default String type. Types must be set here, before any row is added.
-        For i As Integer = 1 To rc
-            For j As Integer = 1 To cc
+        For i As Integer = 1 To columnCount
+            For j As Integer = 1 To recordCount
                 Dim v As Object = dataArray(i, j)
                 If v IsNot Nothing Then
                     dt.Columns(i - 1).DataType = v.GetType
@@ -298,9 +298,9 @@ Public Class DataLoader
             Next
         Next
         ' Holds one record in column order and is refilled for each record.
-        Dim values(rc - 1) As Object
-        For i As Integer = 1 To cc
-            For j As Integer = 1 To rc
+        Dim values(columnCount - 1) As Object
+        For i As Integer = 1 To recordCount
+            For j As Integer = 1 To columnCount
                 values(j - 1) = dataArray(j, i)
             Next
             ' A record whose values do not fit the column types is skipped silently, and loading
