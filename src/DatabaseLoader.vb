@@ -476,7 +476,7 @@ Public Class DatabaseLoader
   End Sub
 
   Private Shared Sub ReadObjectMetaInfo(ByVal reader As IDataReader, info As IDbObjectInfo)
-    Dim objectType As String
+    Dim editProcedureType As String
     Dim insertProcedure As String
     Dim updateProcedure As String
     Dim deleteProcedure As String
@@ -484,12 +484,12 @@ Public Class DatabaseLoader
     insertProcedure = GetConfigString(reader, 4)
     updateProcedure = GetConfigString(reader, 5)
     deleteProcedure = GetConfigString(reader, 6)
-    objectType = GetConfigString(reader, 7)
+    editProcedureType = GetConfigString(reader, 7)
     ' The edit procedure type comes from the three edit procedures. If insert, update and delete
     ' all name the same object, such as "dbo.t", the type is TABLE. If they differ, it is
     ' PROCEDURE. With no insert procedure the type is Nothing, except for updatable and
     ' triggered views.
-    If String.IsNullOrEmpty(insertProcedure) AndAlso (String.Equals(objectType, "UPDATABLE VIEW", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(objectType, "TRIGGERED VIEW", StringComparison.OrdinalIgnoreCase)) Then
+    If String.IsNullOrEmpty(insertProcedure) AndAlso (String.Equals(editProcedureType, "UPDATABLE VIEW", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(editProcedureType, "TRIGGERED VIEW", StringComparison.OrdinalIgnoreCase)) Then
       ' updatable view and triggered view may have no insert query defined
       If Not String.IsNullOrEmpty(objectCode) Then
         ' For such views, the object parsed from the view's code becomes the insert, update and
@@ -499,18 +499,18 @@ Public Class DatabaseLoader
           insertProcedure = table
           updateProcedure = table
           deleteProcedure = table
-          objectType = "TABLE"
+          editProcedureType = "TABLE"
         End If
         ' The object code is cleared whenever it was non-empty, even when no table could be
         ' parsed from it.
         objectCode = Nothing
       End If
     ElseIf String.IsNullOrEmpty(insertProcedure) Then
-      objectType = Nothing
+      editProcedureType = Nothing
     ElseIf String.Equals(insertProcedure, updateProcedure, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(insertProcedure, deleteProcedure, StringComparison.OrdinalIgnoreCase) Then
-      objectType = "TABLE"
+      editProcedureType = "TABLE"
     Else
-      objectType = "PROCEDURE"
+      editProcedureType = "PROCEDURE"
     End If
     info.ObjectType.TypeName = GetConfigString(reader, 2)
     info.ObjectCode = objectCode
@@ -519,7 +519,7 @@ Public Class DatabaseLoader
     info.InsertProcedure = insertProcedure
     info.UpdateProcedure = updateProcedure
     info.DeleteProcedure = deleteProcedure
-    info.EditProcedureType = objectType
+    info.EditProcedureType = editProcedureType
 
     info.TranslatedName = GetConfigString(reader, 8)
     info.TranslatedDescription = GetConfigString(reader, 9)
