@@ -57,7 +57,7 @@ Friend NotInheritable Class DbConnectionStrings
         Return GetValue(connectionString, "CodePage", "Code Page")
     End Function
 
-    Friend Shared Function IntergatedSecurity(ByVal connectionString As String) As Boolean
+    Friend Shared Function IntegratedSecurity(ByVal connectionString As String) As Boolean
         Return IsTrue(GetValue(connectionString, "Integrated Security", "Trusted_Connection", "OSAuthent"))
     End Function
 
