@@ -192,7 +192,7 @@ Friend NotInheritable Class DbConfigQuery
         End If
 
         If sql.Length > 3 Then
-            Dim queryListVersion As String = CType(sql.Chars(0), Char) & CType(sql.Chars(1), Char)
+            Dim queryListVersion As String = sql.Chars(0) & sql.Chars(1)
             If queryListVersion = "50" Then
                 sql.Replace("SELECT * FROM",
                     "SELECT TABLE_SCHEMA, TABLE_NAME, COLUMN_NAME, EVENT_NAME, " &
@@ -237,7 +237,7 @@ Friend NotInheritable Class DbConfigQuery
         End If
 
         If sql.Length > 3 Then
-            Dim queryListVersion As String = CType(sql.Chars(0), Char) & CType(sql.Chars(1), Char)
+            Dim queryListVersion As String = sql.Chars(0) & sql.Chars(1)
             If queryListVersion = "50" Then
                 sql.Replace("SELECT * FROM",
                     "SELECT TABLE_SCHEMA, TABLE_NAME, PARAMETER_NAME, " &
