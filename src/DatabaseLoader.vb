@@ -287,7 +287,7 @@ Public Class DatabaseLoader
     If String.IsNullOrEmpty(paramListQuery) Then Return True   ' return true, but no parameters have been found
     Dim paramList As Object = Nothing
     If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, paramListQuery, AddressOf DbDataReaders.DbDataReaderToObject(Of Object), paramList) Then Return False
-    ' No row or a null value means the object has no parameters. An empty parser result at 264
+    ' No row or a null value means the object has no parameters. An empty parser result
     ' means the same.
     If paramList Is Nothing Then
       hasParameters = False
@@ -651,7 +651,7 @@ Public Class DatabaseLoader
       ' itself is turned into the name.
       If item.HasValueNames AndAlso Not reader.IsDBNull(1) Then valueName = DbSqlHelper.ExcelValueToRibbonValue(reader.GetValue(1)) Else valueName = DbSqlHelper.ExcelValueToRibbonValue(value)
       ' However many empty rows appear, and wherever they appear, they collapse into one empty
-      ' entry that is inserted first, at 587. A row whose name is Nothing but whose value is not
+      ' entry that is inserted first. A row whose name is Nothing but whose value is not
       ' Nothing is dropped.
       If value Is Nothing AndAlso String.IsNullOrEmpty(valueName) Then
         ' the first empty value row is the one displayed
