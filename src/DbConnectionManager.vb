@@ -232,7 +232,7 @@ Friend NotInheritable Class DbConnectionManager
 
 
     Private Shared Function CreateDbConnectionByConnectionString(provider As DbProvider, connectionString As String) As DbConnection
-        Dim connection2 As DbConnection = Nothing
+        Dim result As DbConnection = Nothing
         Dim connection As DbConnection = Nothing
         Try
             If connectionString.StartsWith("Provider=", StringComparison.OrdinalIgnoreCase) Then
@@ -250,7 +250,7 @@ Friend NotInheritable Class DbConnectionManager
             If connection IsNot Nothing Then
                 DbLastExecuteStatus.LastStatus = DbExecuteStatus.Ok
                 DbLastExecuteStatus.LastMessage = "OK"
-                connection2 = connection
+                result = connection
                 connection = Nothing
             End If
         Catch ex1 As DbException
@@ -265,7 +265,7 @@ Friend NotInheritable Class DbConnectionManager
             End If
         End Try
 
-        Return connection2
+        Return result
     End Function
 #End Region
 
