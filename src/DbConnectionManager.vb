@@ -184,10 +184,8 @@ Friend NotInheritable Class DbConnectionManager
     End Function
 
     Private Shared Function GetFactory(provider As DbProvider) As DbProviderFactory
-        Dim factory As DbProviderFactory = Nothing
         Try
-            factory = DbProviderFactories.GetFactory(provider.ProviderName)
-            Return factory
+            Return DbProviderFactories.GetFactory(provider.ProviderName)
         Catch ex1 As DbException
             DbLastExecuteStatus.LastMessage = ex1.Message
         Catch ex2 As ArgumentException
@@ -196,7 +194,6 @@ Friend NotInheritable Class DbConnectionManager
             MsgBox(ex.GetType().ToString() + ":" + vbCrLf + ex.Message, MsgBoxStyle.Critical)
             Throw
         End Try
-        factory = Nothing
         DbLastExecuteStatus.LastStatus = DbExecuteStatus.UnknownProviderName
         Return Nothing
     End Function
