@@ -287,7 +287,7 @@ Public Class DatabaseLoader
     If String.IsNullOrEmpty(paramListQuery) Then Return True   ' return true, but no parameters have been found
     Dim paramList As Object = Nothing
     If Not DbSqlConnect.DbExecuteReader(Connection.DatabaseProvider, Connection.DatabaseConnectionString, paramListQuery, AddressOf DbDataReaders.DbDataReaderToObject(Of Object), paramList) Then Return False
-    ' No row or a null value means the object has no parameters. An empty parser result at 264
+    ' No row or a null value means the object has no parameters. An empty parser result
     ' means the same.
     If paramList Is Nothing Then
       hasParameters = False
@@ -476,7 +476,7 @@ Public Class DatabaseLoader
   End Sub
 
   Private Shared Sub ReadObjectMetaInfo(ByVal reader As IDataReader, info As IDbObjectInfo)
-    Dim objectType As String
+    Dim editProcedureType As String
     Dim insertProcedure As String
     Dim updateProcedure As String
     Dim deleteProcedure As String
@@ -484,12 +484,12 @@ Public Class DatabaseLoader
     insertProcedure = GetConfigString(reader, 4)
     updateProcedure = GetConfigString(reader, 5)
     deleteProcedure = GetConfigString(reader, 6)
-    objectType = GetConfigString(reader, 7)
+    editProcedureType = GetConfigString(reader, 7)
     ' The edit procedure type comes from the three edit procedures. If insert, update and delete
     ' all name the same object, such as "dbo.t", the type is TABLE. If they differ, it is
     ' PROCEDURE. With no insert procedure the type is Nothing, except for updatable and
     ' triggered views.
-    If String.IsNullOrEmpty(insertProcedure) AndAlso (String.Equals(objectType, "UPDATABLE VIEW", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(objectType, "TRIGGERED VIEW", StringComparison.OrdinalIgnoreCase)) Then
+    If String.IsNullOrEmpty(insertProcedure) AndAlso (String.Equals(editProcedureType, "UPDATABLE VIEW", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(editProcedureType, "TRIGGERED VIEW", StringComparison.OrdinalIgnoreCase)) Then
       ' updatable view and triggered view may have no insert query defined
       If Not String.IsNullOrEmpty(objectCode) Then
         ' For such views, the object parsed from the view's code becomes the insert, update and
@@ -499,18 +499,18 @@ Public Class DatabaseLoader
           insertProcedure = table
           updateProcedure = table
           deleteProcedure = table
-          objectType = "TABLE"
+          editProcedureType = "TABLE"
         End If
         ' The object code is cleared whenever it was non-empty, even when no table could be
         ' parsed from it.
         objectCode = Nothing
       End If
     ElseIf String.IsNullOrEmpty(insertProcedure) Then
-      objectType = Nothing
+      editProcedureType = Nothing
     ElseIf String.Equals(insertProcedure, updateProcedure, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(insertProcedure, deleteProcedure, StringComparison.OrdinalIgnoreCase) Then
-      objectType = "TABLE"
+      editProcedureType = "TABLE"
     Else
-      objectType = "PROCEDURE"
+      editProcedureType = "PROCEDURE"
     End If
     info.ObjectType.TypeName = GetConfigString(reader, 2)
     info.ObjectCode = objectCode
@@ -519,7 +519,7 @@ Public Class DatabaseLoader
     info.InsertProcedure = insertProcedure
     info.UpdateProcedure = updateProcedure
     info.DeleteProcedure = deleteProcedure
-    info.EditProcedureType = objectType
+    info.EditProcedureType = editProcedureType
 
     info.TranslatedName = GetConfigString(reader, 8)
     info.TranslatedDescription = GetConfigString(reader, 9)
@@ -651,7 +651,7 @@ Public Class DatabaseLoader
       ' itself is turned into the name.
       If item.HasValueNames AndAlso Not reader.IsDBNull(1) Then valueName = DbSqlHelper.ExcelValueToRibbonValue(reader.GetValue(1)) Else valueName = DbSqlHelper.ExcelValueToRibbonValue(value)
       ' However many empty rows appear, and wherever they appear, they collapse into one empty
-      ' entry that is inserted first, at 587. A row whose name is Nothing but whose value is not
+      ' entry that is inserted first. A row whose name is Nothing but whose value is not
       ' Nothing is dropped.
       If value Is Nothing AndAlso String.IsNullOrEmpty(valueName) Then
         ' the first empty value row is the one displayed

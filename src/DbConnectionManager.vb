@@ -184,10 +184,8 @@ Friend NotInheritable Class DbConnectionManager
     End Function
 
     Private Shared Function GetFactory(provider As DbProvider) As DbProviderFactory
-        Dim factory As DbProviderFactory = Nothing
         Try
-            factory = DbProviderFactories.GetFactory(provider.ProviderName)
-            Return factory
+            Return DbProviderFactories.GetFactory(provider.ProviderName)
         Catch ex1 As DbException
             DbLastExecuteStatus.LastMessage = ex1.Message
         Catch ex2 As ArgumentException
@@ -196,7 +194,6 @@ Friend NotInheritable Class DbConnectionManager
             MsgBox(ex.GetType().ToString() + ":" + vbCrLf + ex.Message, MsgBoxStyle.Critical)
             Throw
         End Try
-        factory = Nothing
         DbLastExecuteStatus.LastStatus = DbExecuteStatus.UnknownProviderName
         Return Nothing
     End Function
@@ -232,7 +229,7 @@ Friend NotInheritable Class DbConnectionManager
 
 
     Private Shared Function CreateDbConnectionByConnectionString(provider As DbProvider, connectionString As String) As DbConnection
-        Dim connection2 As DbConnection = Nothing
+        Dim result As DbConnection = Nothing
         Dim connection As DbConnection = Nothing
         Try
             If connectionString.StartsWith("Provider=", StringComparison.OrdinalIgnoreCase) Then
@@ -250,7 +247,7 @@ Friend NotInheritable Class DbConnectionManager
             If connection IsNot Nothing Then
                 DbLastExecuteStatus.LastStatus = DbExecuteStatus.Ok
                 DbLastExecuteStatus.LastMessage = "OK"
-                connection2 = connection
+                result = connection
                 connection = Nothing
             End If
         Catch ex1 As DbException
@@ -265,7 +262,7 @@ Friend NotInheritable Class DbConnectionManager
             End If
         End Try
 
-        Return connection2
+        Return result
     End Function
 #End Region
 
