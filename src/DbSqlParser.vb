@@ -152,8 +152,8 @@ Public NotInheritable Class DbSqlParser
     ss = ss.Trim()
 
     Dim ind As Integer
-    Dim ind1, ind2, ind3, ind4, ind5, ind6, ind7, ind8 As Integer
-    Dim ind9, ind10 As Integer
+    Dim firstQuote, lastSpace As Integer
+    Dim spaceIndex, nameEnd As Integer
 
     Select Case GetQueryType(ss)
         '"CALL PROCNAME(1, 2)"
@@ -178,18 +178,18 @@ Public NotInheritable Class DbSqlParser
           ss = ss.Substring(0, ss.IndexOf(" ORDER BY ", StringComparison.OrdinalIgnoreCase)).TrimEnd
         End If
 
-        ind2 = ss.LastIndexOf(" "c)
-        ind1 = ss.IndexOfAny(New Char() {"]"c, "`"c, Chr(34)})
+        lastSpace = ss.LastIndexOf(" "c)
+        firstQuote = ss.IndexOfAny(New Char() {"]"c, "`"c, Chr(34)})
         ' Words after the last space are dropped while that space comes before the first "]", "`"
         ' or double quote, or when none of those exists. For example, "t x" becomes "t".
-        Do While ind2 > 0 AndAlso (ind2 < ind1 OrElse ind1 < 0)
-          ss = ss.Substring(0, ind2)
-          ind2 = ss.LastIndexOf(" "c)
+        Do While lastSpace > 0 AndAlso (lastSpace < firstQuote OrElse firstQuote < 0)
+          ss = ss.Substring(0, lastSpace)
+          lastSpace = ss.LastIndexOf(" "c)
         Loop
         ' Drops one more trailing word when the text before the last space holds exactly four
         ' backticks. For example, "`db`.`t` x" becomes "`db`.`t`".
-        If ind2 > 0 AndAlso ss.Substring(0, ind2).Replace("`", "").Length = ind2 - 4 Then
-          ss = ss.Substring(0, ind2)
+        If lastSpace > 0 AndAlso ss.Substring(0, lastSpace).Replace("`", "").Length = lastSpace - 4 Then
+          ss = ss.Substring(0, lastSpace)
         End If
 
       Case QueryTypes.SelectFromFunction
@@ -202,71 +202,71 @@ Public NotInheritable Class DbSqlParser
       Case QueryTypes.Execute
         '"EXEC PROCNAME 'invalid char/' @Value = 4, @ID = 8"
         '----------------------------------------------
-        ind1 = ss.IndexOf(" "c)
+        spaceIndex = ss.IndexOf(" "c)
         ' The procedure name ends at the first "(" or "@" parameter.
-        ind2 = ss.IndexOfAny(New Char() {"("c, "@"c}, ind1 + 1)
-        If ind2 > 0 Then
-          ss = ss.Substring(ind1 + 1, ind2 - ind1 - 1).Trim
+        nameEnd = ss.IndexOfAny(New Char() {"("c, "@"c}, spaceIndex + 1)
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind1 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
-        ind1 = ss.IndexOf(" "c)
+        spaceIndex = ss.IndexOf(" "c)
         ' A bracketed name containing spaces, such as "[my proc]", runs to the first space after
         ' "]".
-        If ss.IndexOf("["c) < ind1 AndAlso ss.IndexOf("]"c) > ind1 Then
-          ind1 = ss.IndexOf(" "c, ss.IndexOf("]"c))
+        If ss.IndexOf("["c) < spaceIndex AndAlso ss.IndexOf("]"c) > spaceIndex Then
+          spaceIndex = ss.IndexOf(" "c, ss.IndexOf("]"c))
         End If
-        If ind1 > 0 Then
-          ss = ss.Substring(0, ind1)
+        If spaceIndex > 0 Then
+          ss = ss.Substring(0, spaceIndex)
         End If
 
       Case QueryTypes.BeginEnd
         '"BEGIN PROCNAME(?, ?); END;"
         '----------------------------------------------
-        ind3 = ss.IndexOf(" "c)
-        ind4 = ss.IndexOfAny(New Char() {"("c}, ind3 + 1)
-        If ind4 < 0 Then
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c}, spaceIndex + 1)
+        If nameEnd < 0 Then
           ' With no "(" the name ends at " END".
-          ind4 = ss.IndexOf(" END", StringComparison.OrdinalIgnoreCase)
+          nameEnd = ss.IndexOf(" END", StringComparison.OrdinalIgnoreCase)
         End If
-        If ind4 > 0 Then
-          ss = ss.Substring(ind3 + 1, ind4 - ind3 - 1).Trim
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind3 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case QueryTypes.SelectFunction, QueryTypes.CallFunction
         '"CALL PROCNAME(1, 2)"
         '----------------------------------------------
-        ind5 = ss.IndexOf(" "c)
-        ind6 = ss.IndexOfAny(New Char() {"("c, ";"c}, ind5 + 1)
-        If ind6 > 0 Then
-          ss = ss.Substring(ind5 + 1, ind6 - ind5 - 1).Trim
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c, ";"c}, spaceIndex + 1)
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind5 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case QueryTypes.SelectFunctionFrom
-        ind7 = ss.IndexOf(" "c)
-        ind8 = ss.IndexOfAny(New Char() {"("c}, ind7 + 1)
-        If ind8 < 0 Then
-          ind8 = ss.IndexOf(" FROM ", StringComparison.OrdinalIgnoreCase)
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c}, spaceIndex + 1)
+        If nameEnd < 0 Then
+          nameEnd = ss.IndexOf(" FROM ", StringComparison.OrdinalIgnoreCase)
         End If
-        If ind8 > 0 Then
-          ss = ss.Substring(ind7 + 1, ind8 - ind7 - 1).Trim
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind7 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case QueryTypes.CallOdbc
         '"{CALL PROCNAME(?, ?)}"
         '----------------------------------------------
-        ind9 = ss.IndexOf(" "c)
-        ind10 = ss.IndexOfAny(New Char() {"("c, "}"c}, ind9 + 1)
-        If ind10 > 0 Then
-          ss = ss.Substring(ind9 + 1, ind10 - ind9 - 1).Trim
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c, "}"c}, spaceIndex + 1)
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind9 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case Else
