@@ -644,13 +644,13 @@ Public NotInheritable Class DbSqlParser
       ' Uses the text between the first "(" and the last ")". Without "(" nothing is added.
       s = s.Substring(i + 1, j - i - 1).Trim
 
-      Dim ind1 As Integer = s.IndexOf("=>", StringComparison.Ordinal)
-      Dim ind2 As Integer = s.IndexOf("'"c)
+      Dim arrowIndex As Integer = s.IndexOf("=>", StringComparison.Ordinal)
+      Dim quoteIndex As Integer = s.IndexOf("'"c)
 
       ' Named parsing is used only when "=>" appears before any apostrophe, so an "=>" inside a
       ' string literal does not switch modes.
-      If ind1 > 0 AndAlso
-          (ind2 < 0 OrElse ind1 < ind2) Then
+      If arrowIndex > 0 AndAlso
+          (quoteIndex < 0 OrElse arrowIndex < quoteIndex) Then
         ParseOracleNamedParameters(s, values)
       Else
         ParsePositionParameters(s, values)
