@@ -367,8 +367,8 @@ Public NotInheritable Class DbSqlParser
 
     Const IsNullPhrase As String = "IS NULL"
 
-    Dim ind2 As Integer
-    Dim ss As String
+    Dim setIndex As Integer
+    Dim keyword As String
     Dim needReplace As Boolean
     Dim curInd As Integer = 0
     Dim sb As New StringBuilder()
@@ -391,12 +391,12 @@ Public NotInheritable Class DbSqlParser
         ' WHERE b = NULL" becomes "UPDATE t SET a = NULL WHERE b IS NULL". Keywords count only as
         ' whole words, so a column such as "offset" is no SET.
         Dim m As Match = Regex.Match(before, "\bSET\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-        ind2 = If(m.Success, m.Index, -1)
-        needReplace = ind2 >= 0
+        setIndex = If(m.Success, m.Index, -1)
+        needReplace = setIndex >= 0
         If needReplace Then
-          For Each ss In New String() {"WHERE", "FROM", "SELECT"}
-            m = Regex.Match(before, "\b" & ss & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-            If m.Success AndAlso m.Index > ind2 Then
+          For Each keyword In New String() {"WHERE", "FROM", "SELECT"}
+            m = Regex.Match(before, "\b" & keyword & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+            If m.Success AndAlso m.Index > setIndex Then
               needReplace = False
               Exit For
             End If
