@@ -369,7 +369,7 @@ Public NotInheritable Class DbSqlParser
 
     Dim setIndex As Integer
     Dim keyword As String
-    Dim needReplace As Boolean
+    Dim isAssignment As Boolean
     Dim curInd As Integer = 0
     Dim sb As New StringBuilder()
 
@@ -392,18 +392,18 @@ Public NotInheritable Class DbSqlParser
         ' whole words, so a column such as "offset" is no SET.
         Dim m As Match = Regex.Match(before, "\bSET\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
         setIndex = If(m.Success, m.Index, -1)
-        needReplace = setIndex >= 0
-        If needReplace Then
+        isAssignment = setIndex >= 0
+        If isAssignment Then
           For Each keyword In New String() {"WHERE", "FROM", "SELECT"}
             m = Regex.Match(before, "\b" & keyword & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
             If m.Success AndAlso m.Index > setIndex Then
-              needReplace = False
+              isAssignment = False
               Exit For
             End If
           Next
         End If
 
-        If needReplace Then
+        If isAssignment Then
           sb.Append(patt)
         Else
           sb.Append(IsNullPhrase)
