@@ -1026,9 +1026,9 @@ Public NotInheritable Class DbSqlParser
     End If
 
     Dim removeList As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-    Dim defaultValue As String
+    Dim paramName As String
     Dim varName As String
-    Dim varNames1 As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Dim addedNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Dim reg As New Regex(parameterPattern)
     Dim m As Match
     ' Group 1 of parameterPattern must hold the name. The appended space lets patterns that need a
@@ -1046,23 +1046,23 @@ Public NotInheritable Class DbSqlParser
           commandFormat.Substring(0, m.Groups(1).Index - 1).TrimEnd.EndsWith("DECLARE", StringComparison.OrdinalIgnoreCase) Then
         removeList.Add(varName)
 
-      ElseIf Not varNames1.Contains(varName) Then
-        varNames1.Add(varName)
+      ElseIf Not addedNames.Contains(varName) Then
+        addedNames.Add(varName)
 
         ' "{id=5}" gives the name "id" with default "5". "id=" gives "id" with no default.
         If varName.IndexOf("="c) < 0 Then
-          defaultValue = varName
+          paramName = varName
         ElseIf varName.IndexOf("="c) = varName.Length - 1 Then
-          defaultValue = varName.Substring(0, varName.Length - 1)
+          paramName = varName.Substring(0, varName.Length - 1)
         Else
-          defaultValue = varName.Substring(0, varName.IndexOf("="c))
+          paramName = varName.Substring(0, varName.IndexOf("="c))
           If defaultValues IsNot Nothing Then
             Dim value = varName.Substring(varName.IndexOf("="c) + 1)
-            defaultValues(defaultValue) = value
+            defaultValues(paramName) = value
           End If
         End If
 
-        parameterNames.Add(defaultValue)
+        parameterNames.Add(paramName)
       End If
     Next
   End Sub
