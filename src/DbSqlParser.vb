@@ -745,35 +745,35 @@ Public NotInheritable Class DbSqlParser
 #End Region
 
   Private Shared Sub ParsePostgreSqlValues(ByVal values As IDictionary(Of String, String))
-    Dim k As Integer
-    Dim j As Integer
+    Dim assignIndex As Integer
+    Dim castIndex As Integer
     ' Iterates a snapshot because entries are renamed or rewritten inside the loop. This covers
     ' the whole dictionary, including entries present before this call.
-    For Each i In values.ToArray()
-      If i.Value Is Nothing Then
+    For Each entry In values.ToArray()
+      If entry.Value Is Nothing Then
         Continue For
       End If
-      k = i.Value.IndexOf(":=", StringComparison.Ordinal)
-      j = i.Value.IndexOf("::", StringComparison.Ordinal)
-      If k < 0 AndAlso
-          j < 0 Then
+      assignIndex = entry.Value.IndexOf(":=", StringComparison.Ordinal)
+      castIndex = entry.Value.IndexOf("::", StringComparison.Ordinal)
+      If assignIndex < 0 AndAlso
+          castIndex < 0 Then
         Continue For
       End If
       ' A ":=" that comes after a "::" cast is left as it is.
-      If j > 0 AndAlso
-          k > j + 1 Then
+      If castIndex > 0 AndAlso
+          assignIndex > castIndex + 1 Then
         Continue For
       End If
 
-      Dim s As String = If(j <= 0, i.Value, i.Value.Substring(0, j))
-      If k > 0 Then
-        values.Remove(i.Key)
+      Dim s As String = If(castIndex <= 0, entry.Value, entry.Value.Substring(0, castIndex))
+      If assignIndex > 0 Then
+        values.Remove(entry.Key)
         ' Renames the positional key to the text before ":=" and strips any cast. For example,
         ' "p:=5::int" under key "1" becomes {"p": "5"}.
-        values(i.Value.Substring(0, k).TrimEnd()) = s.Substring(k + 2).TrimStart()
+        values(entry.Value.Substring(0, assignIndex).TrimEnd()) = s.Substring(assignIndex + 2).TrimStart()
       Else
         ' Only a cast is present, so "5::int" becomes "5".
-        values(i.Key) = s
+        values(entry.Key) = s
       End If
     Next
   End Sub
