@@ -694,38 +694,38 @@ Public NotInheritable Class DbSqlParser
       If i < 0 Then
         i = phrase.Length - 1
       End If
-      Dim ind1 As Integer = -1
-      Dim cmdLen As Integer = 1
+      Dim opIndex As Integer = -1
+      Dim opLength As Integer = 1
       Dim curOp As String = Nothing
-      Dim ind2 As Integer = phrase.IndexOfAny(New Char() {">"c, "<"c, "="c})
-      ' The operator must come before the first apostrophe, which makes phrase(ind2 + 1) always a
-      ' valid index.
-      If ind2 > 0 AndAlso ind2 < i Then
-        ind1 = ind2
-        cmdLen = 1
-        If phrase(ind2) <> "="c Then
-          If phrase(ind2) = ">"c AndAlso phrase(ind2 + 1) = "="c Then
+      Dim opCharIndex As Integer = phrase.IndexOfAny(New Char() {">"c, "<"c, "="c})
+      ' The operator must come before the first apostrophe, which makes phrase(opCharIndex + 1)
+      ' always a valid index.
+      If opCharIndex > 0 AndAlso opCharIndex < i Then
+        opIndex = opCharIndex
+        opLength = 1
+        If phrase(opCharIndex) <> "="c Then
+          If phrase(opCharIndex) = ">"c AndAlso phrase(opCharIndex + 1) = "="c Then
             curOp = ">="
-            cmdLen = 2
-          ElseIf phrase(ind2) = "<"c AndAlso phrase(ind2 + 1) = "="c Then
+            opLength = 2
+          ElseIf phrase(opCharIndex) = "<"c AndAlso phrase(opCharIndex + 1) = "="c Then
             curOp = "<="
-            cmdLen = 2
-          ElseIf phrase(ind2) = ">"c Then
+            opLength = 2
+          ElseIf phrase(opCharIndex) = ">"c Then
             curOp = ">"
-          ElseIf phrase(ind2) = "<"c Then
+          ElseIf phrase(opCharIndex) = "<"c Then
             curOp = "<"
           End If
         End If
       End If
 
       ' With no comparison operator, " IS " is tried, so "x IS NULL" gives {"x": "NULL"}.
-      If ind1 < 0 Then
-        ind1 = phrase.IndexOf(" IS ", StringComparison.OrdinalIgnoreCase)
-        cmdLen = 4
+      If opIndex < 0 Then
+        opIndex = phrase.IndexOf(" IS ", StringComparison.OrdinalIgnoreCase)
+        opLength = 4
       End If
 
-      If ind1 > 0 Then
-        varName = phrase.Substring(0, ind1).Trim()
+      If opIndex > 0 Then
+        varName = phrase.Substring(0, opIndex).Trim()
         If varName.StartsWith("[", StringComparison.Ordinal) OrElse
            varName.StartsWith(Chr(34), StringComparison.Ordinal) OrElse
            varName.StartsWith("`", StringComparison.Ordinal) Then
@@ -737,7 +737,7 @@ Public NotInheritable Class DbSqlParser
         ' "=" adds no prefix. Other operators are kept, so "id >= 5" gives ">=5". "a <> 5" gives
         ' "<> 5", because only "<" is consumed as the operator.
         ' A column tested twice, such as a lower and an upper bound, keeps the last value.
-        values(varName) = curOp & phrase.Substring(ind1 + cmdLen).Trim()
+        values(varName) = curOp & phrase.Substring(opIndex + opLength).Trim()
       End If
       phrase = Nothing
     Next
