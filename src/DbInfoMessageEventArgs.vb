@@ -46,7 +46,7 @@ Public Class DbInfoMessageEventArgs
                     Dim sb As StringBuilder = New StringBuilder()
 
                     ' Every error is kept, one per line. An empty array gives an empty string.
-                    For i = 0 To CInt(errors.Length - 1)
+                    For i = 0 To errors.Length - 1
                         sb.AppendLine(CStr(CallByName(errors(i), "Message", CallType.Get)))
                     Next
 
