@@ -156,8 +156,7 @@ Public Class DbBatchCommand
             Dim value As Object = Me._Data(p, row)
             ' Each value is rendered as SQL literal text by the server's data types, then
             ' substituted into the format with invariant culture.
-            Dim colValue As String = Me._Server.DataTypes.ExcelValueToSqlValue(value, Me._Parameters(p).DataTypeProperties, True)
-            colValues.Add(colValue)
+            colValues.Add(Me._Server.DataTypes.ExcelValueToSqlValue(value, Me._Parameters(p).DataTypeProperties, True))
         Next
         Return String.Format(CultureInfo.InvariantCulture, Me._SqlCommandFormat, colValues.ToArray())
     End Function

@@ -94,16 +94,14 @@ Friend NotInheritable Class DbSqlException
 
 		ElseIf ex.GetType().ToString().StartsWith("System.Data.SqlServerCe.SqlCeException", StringComparison.OrdinalIgnoreCase) Then
 			Dim errorCode As Integer = CInt(CallByName(ex, "NativeError", CallType.Get))
-			Dim errorMessage As String = ex.Message
-			DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(errorCode), errorMessage, IsConnectionOpening)
+			DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(errorCode), ex.Message, IsConnectionOpening)
 
 		ElseIf TypeOf ex Is System.Data.Common.DbException Then
 			' Exact full type names are compared, so a derived exception type falls to Case Else.
 			Select Case ex.GetType().ToString()
 				Case "MySql.Data.MySqlClient.MySqlException"
 					Dim errorCode As Integer = CInt(CallByName(ex, "Number", CallType.Get))
-					Dim errorMessage As String = ex.Message
-					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(errorCode), errorMessage, IsConnectionOpening)
+					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(errorCode), ex.Message, IsConnectionOpening)
 
 				Case "NuoDb.Data.Client.NuoDbSqlException"
 					' NuoDB's Code property is an object whose own Code is the number. A missing

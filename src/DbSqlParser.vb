@@ -290,8 +290,7 @@ Public NotInheritable Class DbSqlParser
   End Function
 
   Public Shared Function GetObjectTypeFromCommandText(ByVal commandText As String) As String
-    Dim tp As QueryTypes = GetQueryType(commandText)
-    Select Case tp
+    Select Case GetQueryType(commandText)
       ' Insert, Update, Delete, Empty and Unknown give Nothing.
       Case QueryTypes.NoSpaces, QueryTypes.SelectComplex, QueryTypes.SelectFrom
         Return "VIEW"
@@ -1057,8 +1056,7 @@ Public NotInheritable Class DbSqlParser
         Else
           paramName = varName.Substring(0, varName.IndexOf("="c))
           If defaultValues IsNot Nothing Then
-            Dim value = varName.Substring(varName.IndexOf("="c) + 1)
-            defaultValues(paramName) = value
+            defaultValues(paramName) = varName.Substring(varName.IndexOf("="c) + 1)
           End If
         End If
 
