@@ -24,7 +24,7 @@ Friend NotInheritable Class DbSqlException
 
 		' Splitting on CR and LF with empty entries removed means a CRLF pair and blank lines
 		' leave no empty items.
-		Dim lst As String() = text.Split(New Char() {Chr(10), Chr(13)}, StringSplitOptions.RemoveEmptyEntries)
+		Dim lst As String() = text.Split(New Char() {ControlChars.Lf, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
 		Dim prev As String = Nothing
 		Dim cnt As Integer = 0
 		Dim sbText As New StringBuilder

@@ -179,7 +179,7 @@ Public NotInheritable Class DbSqlParser
         End If
 
         lastSpace = ss.LastIndexOf(" "c)
-        firstQuote = ss.IndexOfAny(New Char() {"]"c, "`"c, Chr(34)})
+        firstQuote = ss.IndexOfAny(New Char() {"]"c, "`"c, ControlChars.Quote})
         ' Words after the last space are dropped while that space comes before the first "]", "`"
         ' or double quote, or when none of those exists. For example, "t x" becomes "t".
         Do While lastSpace > 0 AndAlso (lastSpace < firstQuote OrElse firstQuote < 0)
@@ -285,7 +285,7 @@ Public NotInheritable Class DbSqlParser
     '----------------------------------------------
     Return ss.Replace("[", "").
               Replace("]", "").
-              Replace(Chr(34), "").
+              Replace(ControlChars.Quote, "").
               Replace("`", "")
   End Function
 
@@ -726,7 +726,7 @@ Public NotInheritable Class DbSqlParser
       If opIndex > 0 Then
         varName = phrase.Substring(0, opIndex).Trim()
         If varName.StartsWith("[", StringComparison.Ordinal) OrElse
-           varName.StartsWith(Chr(34), StringComparison.Ordinal) OrElse
+           varName.StartsWith(ControlChars.Quote, StringComparison.Ordinal) OrElse
            varName.StartsWith("`", StringComparison.Ordinal) Then
 
           ' A quoted name loses its first and last characters, so "[id]" becomes "id".
@@ -942,7 +942,7 @@ Public NotInheritable Class DbSqlParser
         Continue Do
       End If
 
-      If brackets(ChrW(BracketCharacters.Dq)) > 0 AndAlso ch <> Chr(34) Then
+      If brackets(ChrW(BracketCharacters.Dq)) > 0 AndAlso ch <> ControlChars.Quote Then
         Continue Do
       End If
 
