@@ -24,13 +24,13 @@ Friend NotInheritable Class DbSqlException
 
 		' Splitting on CR and LF with empty entries removed means a CRLF pair and blank lines
 		' leave no empty items.
-		Dim lst As String() = text.Split(New Char() {ControlChars.Lf, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
+		Dim lines As String() = text.Split(New Char() {ControlChars.Lf, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
 		Dim prev As String = Nothing
 		Dim cnt As Integer = 0
 		Dim sbText As New StringBuilder
 		' Runs of identical lines (ordinal, case-sensitive) collapse into one line with a count.
 		' For example "A\nA\nA\nB" becomes "A (3)" and "B", each ending with a line break.
-		For Each line As String In lst
+		For Each line As String In lines
 			If String.Equals(line, prev, StringComparison.Ordinal) Then
 				cnt += 1
 			ElseIf cnt > 1 Then
