@@ -152,8 +152,8 @@ Public NotInheritable Class DbSqlParser
     ss = ss.Trim()
 
     Dim ind As Integer
-    Dim ind1, ind2, ind3, ind4, ind5, ind6, ind7, ind8 As Integer
-    Dim ind9, ind10 As Integer
+    Dim firstQuote, lastSpace As Integer
+    Dim spaceIndex, nameEnd As Integer
 
     Select Case GetQueryType(ss)
         '"CALL PROCNAME(1, 2)"
@@ -178,18 +178,18 @@ Public NotInheritable Class DbSqlParser
           ss = ss.Substring(0, ss.IndexOf(" ORDER BY ", StringComparison.OrdinalIgnoreCase)).TrimEnd
         End If
 
-        ind2 = ss.LastIndexOf(" "c)
-        ind1 = ss.IndexOfAny(New Char() {"]"c, "`"c, Chr(34)})
+        lastSpace = ss.LastIndexOf(" "c)
+        firstQuote = ss.IndexOfAny(New Char() {"]"c, "`"c, ControlChars.Quote})
         ' Words after the last space are dropped while that space comes before the first "]", "`"
         ' or double quote, or when none of those exists. For example, "t x" becomes "t".
-        Do While ind2 > 0 AndAlso (ind2 < ind1 OrElse ind1 < 0)
-          ss = ss.Substring(0, ind2)
-          ind2 = ss.LastIndexOf(" "c)
+        Do While lastSpace > 0 AndAlso (lastSpace < firstQuote OrElse firstQuote < 0)
+          ss = ss.Substring(0, lastSpace)
+          lastSpace = ss.LastIndexOf(" "c)
         Loop
         ' Drops one more trailing word when the text before the last space holds exactly four
         ' backticks. For example, "`db`.`t` x" becomes "`db`.`t`".
-        If ind2 > 0 AndAlso ss.Substring(0, ind2).Replace("`", "").Length = ind2 - 4 Then
-          ss = ss.Substring(0, ind2)
+        If lastSpace > 0 AndAlso ss.Substring(0, lastSpace).Replace("`", "").Length = lastSpace - 4 Then
+          ss = ss.Substring(0, lastSpace)
         End If
 
       Case QueryTypes.SelectFromFunction
@@ -202,71 +202,71 @@ Public NotInheritable Class DbSqlParser
       Case QueryTypes.Execute
         '"EXEC PROCNAME 'invalid char/' @Value = 4, @ID = 8"
         '----------------------------------------------
-        ind1 = ss.IndexOf(" "c)
+        spaceIndex = ss.IndexOf(" "c)
         ' The procedure name ends at the first "(" or "@" parameter.
-        ind2 = ss.IndexOfAny(New Char() {"("c, "@"c}, ind1 + 1)
-        If ind2 > 0 Then
-          ss = ss.Substring(ind1 + 1, ind2 - ind1 - 1).Trim
+        nameEnd = ss.IndexOfAny(New Char() {"("c, "@"c}, spaceIndex + 1)
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind1 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
-        ind1 = ss.IndexOf(" "c)
+        spaceIndex = ss.IndexOf(" "c)
         ' A bracketed name containing spaces, such as "[my proc]", runs to the first space after
         ' "]".
-        If ss.IndexOf("["c) < ind1 AndAlso ss.IndexOf("]"c) > ind1 Then
-          ind1 = ss.IndexOf(" "c, ss.IndexOf("]"c))
+        If ss.IndexOf("["c) < spaceIndex AndAlso ss.IndexOf("]"c) > spaceIndex Then
+          spaceIndex = ss.IndexOf(" "c, ss.IndexOf("]"c))
         End If
-        If ind1 > 0 Then
-          ss = ss.Substring(0, ind1)
+        If spaceIndex > 0 Then
+          ss = ss.Substring(0, spaceIndex)
         End If
 
       Case QueryTypes.BeginEnd
         '"BEGIN PROCNAME(?, ?); END;"
         '----------------------------------------------
-        ind3 = ss.IndexOf(" "c)
-        ind4 = ss.IndexOfAny(New Char() {"("c}, ind3 + 1)
-        If ind4 < 0 Then
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c}, spaceIndex + 1)
+        If nameEnd < 0 Then
           ' With no "(" the name ends at " END".
-          ind4 = ss.IndexOf(" END", StringComparison.OrdinalIgnoreCase)
+          nameEnd = ss.IndexOf(" END", StringComparison.OrdinalIgnoreCase)
         End If
-        If ind4 > 0 Then
-          ss = ss.Substring(ind3 + 1, ind4 - ind3 - 1).Trim
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind3 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case QueryTypes.SelectFunction, QueryTypes.CallFunction
         '"CALL PROCNAME(1, 2)"
         '----------------------------------------------
-        ind5 = ss.IndexOf(" "c)
-        ind6 = ss.IndexOfAny(New Char() {"("c, ";"c}, ind5 + 1)
-        If ind6 > 0 Then
-          ss = ss.Substring(ind5 + 1, ind6 - ind5 - 1).Trim
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c, ";"c}, spaceIndex + 1)
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind5 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case QueryTypes.SelectFunctionFrom
-        ind7 = ss.IndexOf(" "c)
-        ind8 = ss.IndexOfAny(New Char() {"("c}, ind7 + 1)
-        If ind8 < 0 Then
-          ind8 = ss.IndexOf(" FROM ", StringComparison.OrdinalIgnoreCase)
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c}, spaceIndex + 1)
+        If nameEnd < 0 Then
+          nameEnd = ss.IndexOf(" FROM ", StringComparison.OrdinalIgnoreCase)
         End If
-        If ind8 > 0 Then
-          ss = ss.Substring(ind7 + 1, ind8 - ind7 - 1).Trim
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind7 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case QueryTypes.CallOdbc
         '"{CALL PROCNAME(?, ?)}"
         '----------------------------------------------
-        ind9 = ss.IndexOf(" "c)
-        ind10 = ss.IndexOfAny(New Char() {"("c, "}"c}, ind9 + 1)
-        If ind10 > 0 Then
-          ss = ss.Substring(ind9 + 1, ind10 - ind9 - 1).Trim
+        spaceIndex = ss.IndexOf(" "c)
+        nameEnd = ss.IndexOfAny(New Char() {"("c, "}"c}, spaceIndex + 1)
+        If nameEnd > 0 Then
+          ss = ss.Substring(spaceIndex + 1, nameEnd - spaceIndex - 1).Trim
         Else
-          ss = ss.Substring(ind9 + 1).TrimStart
+          ss = ss.Substring(spaceIndex + 1).TrimStart
         End If
 
       Case Else
@@ -285,13 +285,12 @@ Public NotInheritable Class DbSqlParser
     '----------------------------------------------
     Return ss.Replace("[", "").
               Replace("]", "").
-              Replace(Chr(34), "").
+              Replace(ControlChars.Quote, "").
               Replace("`", "")
   End Function
 
   Public Shared Function GetObjectTypeFromCommandText(ByVal commandText As String) As String
-    Dim tp As QueryTypes = GetQueryType(commandText)
-    Select Case tp
+    Select Case GetQueryType(commandText)
       ' Insert, Update, Delete, Empty and Unknown give Nothing.
       Case QueryTypes.NoSpaces, QueryTypes.SelectComplex, QueryTypes.SelectFrom
         Return "VIEW"
@@ -367,9 +366,9 @@ Public NotInheritable Class DbSqlParser
 
     Const IsNullPhrase As String = "IS NULL"
 
-    Dim ind2 As Integer
-    Dim ss As String
-    Dim needReplace As Boolean
+    Dim setIndex As Integer
+    Dim keyword As String
+    Dim isAssignment As Boolean
     Dim curInd As Integer = 0
     Dim sb As New StringBuilder()
 
@@ -391,19 +390,19 @@ Public NotInheritable Class DbSqlParser
         ' WHERE b = NULL" becomes "UPDATE t SET a = NULL WHERE b IS NULL". Keywords count only as
         ' whole words, so a column such as "offset" is no SET.
         Dim m As Match = Regex.Match(before, "\bSET\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-        ind2 = If(m.Success, m.Index, -1)
-        needReplace = ind2 >= 0
-        If needReplace Then
-          For Each ss In New String() {"WHERE", "FROM", "SELECT"}
-            m = Regex.Match(before, "\b" & ss & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
-            If m.Success AndAlso m.Index > ind2 Then
-              needReplace = False
+        setIndex = If(m.Success, m.Index, -1)
+        isAssignment = setIndex >= 0
+        If isAssignment Then
+          For Each keyword In New String() {"WHERE", "FROM", "SELECT"}
+            m = Regex.Match(before, "\b" & keyword & "\b", RegexOptions.IgnoreCase Or RegexOptions.RightToLeft)
+            If m.Success AndAlso m.Index > setIndex Then
+              isAssignment = False
               Exit For
             End If
           Next
         End If
 
-        If needReplace Then
+        If isAssignment Then
           sb.Append(patt)
         Else
           sb.Append(IsNullPhrase)
@@ -644,13 +643,13 @@ Public NotInheritable Class DbSqlParser
       ' Uses the text between the first "(" and the last ")". Without "(" nothing is added.
       s = s.Substring(i + 1, j - i - 1).Trim
 
-      Dim ind1 As Integer = s.IndexOf("=>", StringComparison.Ordinal)
-      Dim ind2 As Integer = s.IndexOf("'"c)
+      Dim arrowIndex As Integer = s.IndexOf("=>", StringComparison.Ordinal)
+      Dim quoteIndex As Integer = s.IndexOf("'"c)
 
       ' Named parsing is used only when "=>" appears before any apostrophe, so an "=>" inside a
       ' string literal does not switch modes.
-      If ind1 > 0 AndAlso
-          (ind2 < 0 OrElse ind1 < ind2) Then
+      If arrowIndex > 0 AndAlso
+          (quoteIndex < 0 OrElse arrowIndex < quoteIndex) Then
         ParseOracleNamedParameters(s, values)
       Else
         ParsePositionParameters(s, values)
@@ -694,40 +693,40 @@ Public NotInheritable Class DbSqlParser
       If i < 0 Then
         i = phrase.Length - 1
       End If
-      Dim ind1 As Integer = -1
-      Dim cmdLen As Integer = 1
+      Dim opIndex As Integer = -1
+      Dim opLength As Integer = 1
       Dim curOp As String = Nothing
-      Dim ind2 As Integer = phrase.IndexOfAny(New Char() {">"c, "<"c, "="c})
-      ' The operator must come before the first apostrophe, which makes phrase(ind2 + 1) always a
-      ' valid index.
-      If ind2 > 0 AndAlso ind2 < i Then
-        ind1 = ind2
-        cmdLen = 1
-        If phrase(ind2) <> "="c Then
-          If phrase(ind2) = ">"c AndAlso phrase(ind2 + 1) = "="c Then
+      Dim opCharIndex As Integer = phrase.IndexOfAny(New Char() {">"c, "<"c, "="c})
+      ' The operator must come before the first apostrophe, which makes phrase(opCharIndex + 1)
+      ' always a valid index.
+      If opCharIndex > 0 AndAlso opCharIndex < i Then
+        opIndex = opCharIndex
+        opLength = 1
+        If phrase(opCharIndex) <> "="c Then
+          If phrase(opCharIndex) = ">"c AndAlso phrase(opCharIndex + 1) = "="c Then
             curOp = ">="
-            cmdLen = 2
-          ElseIf phrase(ind2) = "<"c AndAlso phrase(ind2 + 1) = "="c Then
+            opLength = 2
+          ElseIf phrase(opCharIndex) = "<"c AndAlso phrase(opCharIndex + 1) = "="c Then
             curOp = "<="
-            cmdLen = 2
-          ElseIf phrase(ind2) = ">"c Then
+            opLength = 2
+          ElseIf phrase(opCharIndex) = ">"c Then
             curOp = ">"
-          ElseIf phrase(ind2) = "<"c Then
+          ElseIf phrase(opCharIndex) = "<"c Then
             curOp = "<"
           End If
         End If
       End If
 
       ' With no comparison operator, " IS " is tried, so "x IS NULL" gives {"x": "NULL"}.
-      If ind1 < 0 Then
-        ind1 = phrase.IndexOf(" IS ", StringComparison.OrdinalIgnoreCase)
-        cmdLen = 4
+      If opIndex < 0 Then
+        opIndex = phrase.IndexOf(" IS ", StringComparison.OrdinalIgnoreCase)
+        opLength = 4
       End If
 
-      If ind1 > 0 Then
-        varName = phrase.Substring(0, ind1).Trim()
+      If opIndex > 0 Then
+        varName = phrase.Substring(0, opIndex).Trim()
         If varName.StartsWith("[", StringComparison.Ordinal) OrElse
-           varName.StartsWith(Chr(34), StringComparison.Ordinal) OrElse
+           varName.StartsWith(ControlChars.Quote, StringComparison.Ordinal) OrElse
            varName.StartsWith("`", StringComparison.Ordinal) Then
 
           ' A quoted name loses its first and last characters, so "[id]" becomes "id".
@@ -737,7 +736,7 @@ Public NotInheritable Class DbSqlParser
         ' "=" adds no prefix. Other operators are kept, so "id >= 5" gives ">=5". "a <> 5" gives
         ' "<> 5", because only "<" is consumed as the operator.
         ' A column tested twice, such as a lower and an upper bound, keeps the last value.
-        values(varName) = curOp & phrase.Substring(ind1 + cmdLen).Trim()
+        values(varName) = curOp & phrase.Substring(opIndex + opLength).Trim()
       End If
       phrase = Nothing
     Next
@@ -745,35 +744,35 @@ Public NotInheritable Class DbSqlParser
 #End Region
 
   Private Shared Sub ParsePostgreSqlValues(ByVal values As IDictionary(Of String, String))
-    Dim k As Integer
-    Dim j As Integer
+    Dim assignIndex As Integer
+    Dim castIndex As Integer
     ' Iterates a snapshot because entries are renamed or rewritten inside the loop. This covers
     ' the whole dictionary, including entries present before this call.
-    For Each i In values.ToArray()
-      If i.Value Is Nothing Then
+    For Each entry In values.ToArray()
+      If entry.Value Is Nothing Then
         Continue For
       End If
-      k = i.Value.IndexOf(":=", StringComparison.Ordinal)
-      j = i.Value.IndexOf("::", StringComparison.Ordinal)
-      If k < 0 AndAlso
-          j < 0 Then
+      assignIndex = entry.Value.IndexOf(":=", StringComparison.Ordinal)
+      castIndex = entry.Value.IndexOf("::", StringComparison.Ordinal)
+      If assignIndex < 0 AndAlso
+          castIndex < 0 Then
         Continue For
       End If
       ' A ":=" that comes after a "::" cast is left as it is.
-      If j > 0 AndAlso
-          k > j + 1 Then
+      If castIndex > 0 AndAlso
+          assignIndex > castIndex + 1 Then
         Continue For
       End If
 
-      Dim s As String = If(j <= 0, i.Value, i.Value.Substring(0, j))
-      If k > 0 Then
-        values.Remove(i.Key)
+      Dim s As String = If(castIndex <= 0, entry.Value, entry.Value.Substring(0, castIndex))
+      If assignIndex > 0 Then
+        values.Remove(entry.Key)
         ' Renames the positional key to the text before ":=" and strips any cast. For example,
         ' "p:=5::int" under key "1" becomes {"p": "5"}.
-        values(i.Value.Substring(0, k).TrimEnd()) = s.Substring(k + 2).TrimStart()
+        values(entry.Value.Substring(0, assignIndex).TrimEnd()) = s.Substring(assignIndex + 2).TrimStart()
       Else
         ' Only a cast is present, so "5::int" becomes "5".
-        values(i.Key) = s
+        values(entry.Key) = s
       End If
     Next
   End Sub
@@ -943,7 +942,7 @@ Public NotInheritable Class DbSqlParser
         Continue Do
       End If
 
-      If brackets(ChrW(BracketCharacters.Dq)) > 0 AndAlso ch <> Chr(34) Then
+      If brackets(ChrW(BracketCharacters.Dq)) > 0 AndAlso ch <> ControlChars.Quote Then
         Continue Do
       End If
 
@@ -1026,9 +1025,9 @@ Public NotInheritable Class DbSqlParser
     End If
 
     Dim removeList As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-    Dim defaultValue As String
+    Dim paramName As String
     Dim varName As String
-    Dim varNames1 As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Dim addedNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Dim reg As New Regex(parameterPattern)
     Dim m As Match
     ' Group 1 of parameterPattern must hold the name. The appended space lets patterns that need a
@@ -1046,23 +1045,22 @@ Public NotInheritable Class DbSqlParser
           commandFormat.Substring(0, m.Groups(1).Index - 1).TrimEnd.EndsWith("DECLARE", StringComparison.OrdinalIgnoreCase) Then
         removeList.Add(varName)
 
-      ElseIf Not varNames1.Contains(varName) Then
-        varNames1.Add(varName)
+      ElseIf Not addedNames.Contains(varName) Then
+        addedNames.Add(varName)
 
         ' "{id=5}" gives the name "id" with default "5". "id=" gives "id" with no default.
         If varName.IndexOf("="c) < 0 Then
-          defaultValue = varName
+          paramName = varName
         ElseIf varName.IndexOf("="c) = varName.Length - 1 Then
-          defaultValue = varName.Substring(0, varName.Length - 1)
+          paramName = varName.Substring(0, varName.Length - 1)
         Else
-          defaultValue = varName.Substring(0, varName.IndexOf("="c))
+          paramName = varName.Substring(0, varName.IndexOf("="c))
           If defaultValues IsNot Nothing Then
-            Dim value = varName.Substring(varName.IndexOf("="c) + 1)
-            defaultValues(defaultValue) = value
+            defaultValues(paramName) = varName.Substring(varName.IndexOf("="c) + 1)
           End If
         End If
 
-        parameterNames.Add(defaultValue)
+        parameterNames.Add(paramName)
       End If
     Next
   End Sub
