@@ -66,17 +66,17 @@ Friend NotInheritable Class DbSqlException
 
 		If TypeOf ex Is SqlException Then
 			Dim sqlex As SqlException = DirectCast(ex, SqlException)
-			DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(sqlex.Number), sqlex.Message, IsConnectionOpening)
+			DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, sqlex.Number, sqlex.Message, IsConnectionOpening)
 			sqlex = Nothing
 
 		ElseIf TypeOf ex Is System.Data.OleDb.OleDbException Then
 			Dim oleex As System.Data.OleDb.OleDbException = DirectCast(ex, System.Data.OleDb.OleDbException)
 			If oleex.Errors.Count = 0 Then
-				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(oleex.ErrorCode), oleex.Message, IsConnectionOpening)
+				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, oleex.ErrorCode, oleex.Message, IsConnectionOpening)
 			Else
 				' Uses the first error's native code and falls back to the HRESULT when that code
 				' is 0. The first error's message is passed instead of ex.Message.
-				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(If(oleex.Errors(0).NativeError = 0, oleex.ErrorCode, oleex.Errors(0).NativeError)), oleex.Errors(0).Message, IsConnectionOpening)
+				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, If(oleex.Errors(0).NativeError = 0, oleex.ErrorCode, oleex.Errors(0).NativeError), oleex.Errors(0).Message, IsConnectionOpening)
 			End If
 			oleex = Nothing
 
@@ -85,23 +85,23 @@ Friend NotInheritable Class DbSqlException
 			If odbcex.Errors.Count > 0 Then
 				' Uses the last error in the collection and replaces LastMessage with its raw,
 				' unreformatted text.
-				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(odbcex.Errors(odbcex.Errors.Count - 1).NativeError), odbcex.Message, IsConnectionOpening)
+				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, odbcex.Errors(odbcex.Errors.Count - 1).NativeError, odbcex.Message, IsConnectionOpening)
 				DbLastExecuteStatus.LastMessage = odbcex.Errors(odbcex.Errors.Count - 1).Message
 			Else
-				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(odbcex.ErrorCode), odbcex.Message, IsConnectionOpening)
+				DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, odbcex.ErrorCode, odbcex.Message, IsConnectionOpening)
 			End If
 			odbcex = Nothing
 
 		ElseIf ex.GetType().ToString().StartsWith("System.Data.SqlServerCe.SqlCeException", StringComparison.OrdinalIgnoreCase) Then
 			Dim errorCode As Integer = CInt(CallByName(ex, "NativeError", CallType.Get))
-			DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(errorCode), ex.Message, IsConnectionOpening)
+			DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, errorCode, ex.Message, IsConnectionOpening)
 
 		ElseIf TypeOf ex Is System.Data.Common.DbException Then
 			' Exact full type names are compared, so a derived exception type falls to Case Else.
 			Select Case ex.GetType().ToString()
 				Case "MySql.Data.MySqlClient.MySqlException"
 					Dim errorCode As Integer = CInt(CallByName(ex, "Number", CallType.Get))
-					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(errorCode), ex.Message, IsConnectionOpening)
+					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, errorCode, ex.Message, IsConnectionOpening)
 
 				Case "NuoDb.Data.Client.NuoDbSqlException"
 					' NuoDB's Code property is an object whose own Code is the number. A missing
@@ -111,11 +111,11 @@ Friend NotInheritable Class DbSqlException
 					If status IsNot Nothing Then
 						statusCode = CInt(CallByName(status, "Code", CallType.Get))
 					End If
-					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(statusCode), ex.Message, IsConnectionOpening)
+					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, statusCode, ex.Message, IsConnectionOpening)
 
 				Case "IBM.Data.DB2.DB2Exception"
 					Dim dbex As System.Data.Common.DbException = DirectCast(ex, System.Data.Common.DbException)
-					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(dbex.ErrorCode), dbex.Message, IsConnectionOpening)
+					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, dbex.ErrorCode, dbex.Message, IsConnectionOpening)
 					dbex = Nothing
 
 				Case "Npgsql.PostgresException"
@@ -126,7 +126,7 @@ Friend NotInheritable Class DbSqlException
 
 				Case Else
 					Dim dbex As System.Data.Common.DbException = DirectCast(ex, System.Data.Common.DbException)
-					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, CObj(dbex.ErrorCode), dbex.Message, IsConnectionOpening)
+					DbLastExecuteStatus.LastStatus = DbSqlException.GetExecuteStatus(provider.ProviderType, dbex.ErrorCode, dbex.Message, IsConnectionOpening)
 					dbex = Nothing
 			End Select
 
