@@ -335,8 +335,8 @@ Public NotInheritable Class SqlExec
     ' The converter's method travels as the state object to DbDataReaderByAction, which feeds it
     ' each reader.
     Dim read As New Action(Of IDataReader)(AddressOf converter.ConvertDataReader)
-    Dim haveRecords As Boolean = False
-    Dim shouldClose As Boolean = True
+    Dim encrypt As Boolean = False
+    Dim trustServerCertificate As Boolean = True
     Dim readState As Object
 
     DbSqlConnect.ConnectionTimeout = If(formatter.ConnectionTimeout >= 0, formatter.ConnectionTimeout, ConfigurationHelper.GetAppSettingsInteger("ConnectionTimeout", -1))
@@ -352,7 +352,7 @@ Public NotInheritable Class SqlExec
     End If
 
     readState = read
-    DbSqlConnect.DbExecute(Of Object)(provider, connectionString, query, AddressOf DbDataReaders.DbDataReaderByAction(Of Object), readState, Nothing, AddressOf InfoMessageHandler, haveRecords, shouldClose)
+    DbSqlConnect.DbExecute(Of Object)(provider, connectionString, query, AddressOf DbDataReaders.DbDataReaderByAction(Of Object), readState, Nothing, AddressOf InfoMessageHandler, encrypt, trustServerCertificate)
 
     ' On failure, no output is written. A file deleted above stays deleted.
     If DbLastExecuteStatus.LastStatus <> DbExecuteStatus.Ok Then
