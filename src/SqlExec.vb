@@ -47,14 +47,14 @@ Public NotInheritable Class SqlExec
           Dim exeFileMap As New ExeConfigurationFileMap()
           exeFileMap.ExeConfigFilename = fileName
           Dim config As Configuration = ConfigurationManager.OpenMappedExeConfiguration(exeFileMap, ConfigurationUserLevel.None)
-          Dim css As ConnectionStringsSection = config.ConnectionStrings
-          If css IsNot Nothing Then
-            Dim csss As ConnectionStringSettingsCollection = css.ConnectionStrings
+          Dim connSection As ConnectionStringsSection = config.ConnectionStrings
+          If connSection IsNot Nothing Then
+            Dim connStrings As ConnectionStringSettingsCollection = connSection.ConnectionStrings
             ' A missing name gives Nothing here, so the search moves on to the next file.
-            Dim css0 As ConnectionStringSettings = csss(name)
-            If css0 IsNot Nothing Then
-              providerName = css0.ProviderName
-              connectionString = css0.ConnectionString
+            Dim connString As ConnectionStringSettings = connStrings(name)
+            If connString IsNot Nothing Then
+              providerName = connString.ProviderName
+              connectionString = connString.ConnectionString
               Return True
             End If
           End If
