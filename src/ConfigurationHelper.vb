@@ -245,16 +245,14 @@ Friend NotInheritable Class ConfigurationHelper
     Friend Shared Function GetLocalConfigurationFileName() As String
         ' The path is built on the current directory, not the assembly folder: app.exe run from
         ' D:\work maps to D:\work\app.exe.config.
-        Dim s As String = IO.Path.Combine(
+        Return IO.Path.Combine(
                               Environment.CurrentDirectory,
                               System.IO.Path.GetFileName(
                                   Assembly.GetExecutingAssembly.Location) & ".config")
-        Return s
     End Function
 
     Friend Shared Function GetConfigurationFileName() As String
-        Dim s As String = System.Reflection.Assembly.GetExecutingAssembly.Location & ".config"
-        Return s
+        Return System.Reflection.Assembly.GetExecutingAssembly.Location & ".config"
     End Function
 
     Friend Shared Function GetUserConfigurationFileName(ByVal appRoot As String) As String

@@ -189,8 +189,7 @@ Public NotInheritable Class SqlExec
       If Not String.IsNullOrEmpty(query) AndAlso
          (query.IndexOfAny(Path.GetInvalidPathChars()) < 0) AndAlso
          File.Exists(query) Then
-        Dim text As String = CommandLine.ReadAllText(query, inputEncoding)
-        query = text
+        query = CommandLine.ReadAllText(query, inputEncoding)
       End If
     Catch e As Exception
       ' do nothing
@@ -269,8 +268,7 @@ Public NotInheritable Class SqlExec
       If Not String.IsNullOrEmpty(query) AndAlso
          (query.IndexOfAny(Path.GetInvalidPathChars()) < 0) AndAlso
          File.Exists(query) Then
-        Dim text As String = CommandLine.ReadAllText(query, inputEncoding)
-        query = text
+        query = CommandLine.ReadAllText(query, inputEncoding)
       End If
     Catch e As Exception
       ' do nothing
