@@ -89,15 +89,11 @@ Friend Class gsqlcmd
     End Function
 
     Private Shared Sub ShowShortHelp()
-        Dim asm As Version = Assembly.GetExecutingAssembly.GetName.Version
         Console.WriteLine(HelpShort, GetVersion())
-        asm = Nothing
     End Sub
 
     Private Shared Sub ShowHelp()
-        Dim asm As Version = Assembly.GetExecutingAssembly.GetName.Version
         Console.WriteLine(Help, GetVersion())
-        asm = Nothing
     End Sub
 
     Private Shared Sub ShowChmHelp()
