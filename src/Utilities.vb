@@ -27,24 +27,24 @@ Public NotInheritable Class Utilities
     If String.IsNullOrEmpty(url) Then Return Nothing
     Dim i As Integer = url.IndexOf("?"c)
     If i < 0 Then Return Nothing
-    Dim limitId As Integer = GetIndexOfAny(url, New String() {"$limit=", "$top=", "max-results=", "toIndex="}, i)
-    If limitId < 0 Then Return Nothing
-    Dim startId As Integer = GetIndexOfAny(url, New String() {"$start=", "$offset=", "$skip=", "start-index=", "fromIndex="}, i)
-    If startId < 0 Then Return Nothing
+    Dim limitIndex As Integer = GetIndexOfAny(url, New String() {"$limit=", "$top=", "max-results=", "toIndex="}, i)
+    If limitIndex < 0 Then Return Nothing
+    Dim startIndex As Integer = GetIndexOfAny(url, New String() {"$start=", "$offset=", "$skip=", "start-index=", "fromIndex="}, i)
+    If startIndex < 0 Then Return Nothing
     Dim limitValue As Integer
     Dim startValue As Integer
-    Dim index1 As Integer = url.IndexOf("="c, limitId)
-    Dim index2 As Integer = url.IndexOf("&"c, index1)
-    If index2 = -1 Then index2 = url.Length
+    Dim equalsIndex As Integer = url.IndexOf("="c, limitIndex)
+    Dim endIndex As Integer = url.IndexOf("&"c, equalsIndex)
+    If endIndex = -1 Then endIndex = url.Length
     limitValue = 0
-    If Not Integer.TryParse(url.Substring(index1 + 1, index2 - index1 - 1), NumberStyles.Integer, CultureInfo.InvariantCulture, limitValue) Then Return Nothing
-    index1 = url.IndexOf("="c, startId)
-    index2 = url.IndexOf("&"c, index1)
-    If index2 = -1 Then index2 = url.Length
+    If Not Integer.TryParse(url.Substring(equalsIndex + 1, endIndex - equalsIndex - 1), NumberStyles.Integer, CultureInfo.InvariantCulture, limitValue) Then Return Nothing
+    equalsIndex = url.IndexOf("="c, startIndex)
+    endIndex = url.IndexOf("&"c, equalsIndex)
+    If endIndex = -1 Then endIndex = url.Length
     startValue = 0
-    If Not Integer.TryParse(url.Substring(index1 + 1, index2 - index1 - 1), NumberStyles.Integer, CultureInfo.InvariantCulture, startValue) Then Return Nothing
+    If Not Integer.TryParse(url.Substring(equalsIndex + 1, endIndex - equalsIndex - 1), NumberStyles.Integer, CultureInfo.InvariantCulture, startValue) Then Return Nothing
     startValue += limitValue
-    ' Only the start value's text is replaced, because index1 and index2 still bound it here.
-    Return url.Remove(index1 + 1, index2 - index1 - 1).Insert(index1 + 1, startValue.ToString("G", CultureInfo.InvariantCulture))
+    ' Only the start value's text is replaced, because equalsIndex and endIndex still bound it here.
+    Return url.Remove(equalsIndex + 1, endIndex - equalsIndex - 1).Insert(equalsIndex + 1, startValue.ToString("G", CultureInfo.InvariantCulture))
   End Function
 End Class
