@@ -26,22 +26,22 @@ Class OutputFormatter
         End Get
     End Property
     Private _CommandValues As Dictionary(Of String, Object)
-    Private Sub ParseCommandValues(ByVal [add] As String)
+    Private Sub ParseCommandValues(ByVal values As String)
         _CommandValues.Clear()
-        If String.IsNullOrEmpty([add]) Then Exit Sub
+        If String.IsNullOrEmpty(values) Then Exit Sub
         ' Entries are "name=value" pairs separated by ";". For "a=1;b;c=", a gets the expanded
         ' "1", and b and c get Nothing.
-        Dim addedData() As String = [add].Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
-        For i As Integer = 0 To addedData.Length - 1
-            Dim index As Integer = addedData(i).IndexOf("="c)
+        Dim entries() As String = values.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        For i As Integer = 0 To entries.Length - 1
+            Dim index As Integer = entries(i).IndexOf("="c)
             If index < 0 Then
-                _CommandValues.Item(addedData(i)) = Nothing
-            ElseIf index = addedData(i).Length - 1 Then
-                _CommandValues.Item(addedData(i).Substring(0, index)) = Nothing
+                _CommandValues.Item(entries(i)) = Nothing
+            ElseIf index = entries(i).Length - 1 Then
+                _CommandValues.Item(entries(i).Substring(0, index)) = Nothing
             Else
                 ' Only the first "=" splits the entry, so "x=a=b" gives key x the expanded value
                 ' "a=b".
-                _CommandValues.Item(addedData(i).Substring(0, index)) = CommandLineFunctions.GetExpandedParameterValue(addedData(i).Substring(index + 1), Nothing, OutputEncoding)
+                _CommandValues.Item(entries(i).Substring(0, index)) = CommandLineFunctions.GetExpandedParameterValue(entries(i).Substring(index + 1), Nothing, OutputEncoding)
             End If
         Next
     End Sub
