@@ -141,11 +141,11 @@ Class OutputFormatter
         converter.Separator = OutputSeparator
         ' Row numbers are turned off so that no extra column enters the header.
         converter.AddRowNumber = False
-        Dim firstRowAsString As String = converter.ConvertTransposedArrayToCsv(dataArray, Nothing).Replace(Environment.NewLine, vbCrLf)
-        If firstRowAsString.IndexOf(vbCrLf, StringComparison.Ordinal) > 0 Then
-            addHeader = firstRowAsString.Substring(0, firstRowAsString.IndexOf(vbCrLf, StringComparison.Ordinal))
+        Dim headerAndData As String = converter.ConvertTransposedArrayToCsv(dataArray, Nothing).Replace(Environment.NewLine, vbCrLf)
+        If headerAndData.IndexOf(vbCrLf, StringComparison.Ordinal) > 0 Then
+            addHeader = headerAndData.Substring(0, headerAndData.IndexOf(vbCrLf, StringComparison.Ordinal))
             ' The text after the first CRLF is the data line, with trailing whitespace trimmed.
-            addData = firstRowAsString.Substring(firstRowAsString.IndexOf(vbCrLf, StringComparison.Ordinal) + 2).TrimEnd()
+            addData = headerAndData.Substring(headerAndData.IndexOf(vbCrLf, StringComparison.Ordinal) + 2).TrimEnd()
         End If
     End Sub
 #End Region
