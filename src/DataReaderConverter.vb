@@ -159,7 +159,7 @@ Public Class DataReaderToCsvConverter
         Dim index As Integer
         Dim value As Object
         Dim CsvString As StringBuilder = New StringBuilder()
-        Dim MacthFieldName As New List(Of String)
+        Dim fieldFormats As New List(Of String)
         Dim schemaTable As DataTable = reader.GetSchemaTable()
         Dim baseDate As Date = New Date(1899, 12, 30)
         ' Per column: 0 means no hint, 1 a date-only column and 2 a time-only column, taken
@@ -182,8 +182,8 @@ Public Class DataReaderToCsvConverter
             For Each schemaRow As System.Data.DataRow In schemaTable.Rows
                 i += 1
                 Dim columnName As String = CType(schemaRow("ColumnName"), String)
-                Dim value0 As Object = schemaRow("DataType")
-                Dim datatypeName As String = If(TypeOf value0 Is Type, DirectCast(value0, Type).FullName, CStr(value0))
+                Dim dataType As Object = schemaRow("DataType")
+                Dim datatypeName As String = If(TypeOf dataType Is Type, DirectCast(dataType, Type).FullName, CStr(dataType))
                 Dim providerType As Object
                 ' The DataRow indexer throws ArgumentException when the schema table has no
                 ' ProviderType column. That column is then treated as having no hint.
@@ -197,10 +197,10 @@ Public Class DataReaderToCsvConverter
                 Catch ex As ArgumentException
                     providerType = Nothing
                 End Try
-                Dim Formatered As String = "{0}"
+                Dim fieldFormat As String = "{0}"
                 Select Case datatypeName
                     Case "System.String", "System.Byte[]"
-                        Formatered = Me.QuoteChar & "{0}" & Me.QuoteChar
+                        fieldFormat = Me.QuoteChar & "{0}" & Me.QuoteChar
                     Case "System.Double", "System.Decimal", "System.Single"
                     Case "System.DateTime"
                         If providerType IsNot Nothing Then
@@ -215,10 +215,10 @@ Public Class DataReaderToCsvConverter
 
                 ' One format per schema row, later read by field ordinal in the row loop. Its
                 ' count must match FieldCount.
-                MacthFieldName.Add(Formatered)
+                fieldFormats.Add(fieldFormat)
 
                 If Not Me.SkipHeaderOutput Then
-                    CsvString.Append(String.Format(CultureInfo.InvariantCulture, Formatered, columnName))
+                    CsvString.Append(String.Format(CultureInfo.InvariantCulture, fieldFormat, columnName))
                     CsvString.Append(Me.Separator)
                 End If
             Next
@@ -233,17 +233,17 @@ Public Class DataReaderToCsvConverter
         End If
 
         ' Counts data rows from 0, so the row numbers written in CSV start at 0.
-        Dim resultset As Integer = 0
+        Dim rowNumber As Integer = 0
         Do While reader.Read
             If Not SkipRowNumber Then
-                CsvString.Append(resultset)
+                CsvString.Append(rowNumber)
                 CsvString.Append(Me.Separator)
             End If
             If Not String.IsNullOrEmpty(Me.AddData) Then
                 CsvString.Append(Me.AddData)
                 CsvString.Append(Me.Separator)
             End If
-            resultset += 1
+            rowNumber += 1
             For index = 0 To reader.FieldCount - 1
                 If index > 0 Then
                     CsvString.Append(Me.Separator)
@@ -252,7 +252,7 @@ Public Class DataReaderToCsvConverter
                 If reader.IsDBNull(index) Then
                     ' For a quoted column a NULL becomes two quote characters. For any other
                     ' column it becomes nothing.
-                    CsvString.AppendFormat(MacthFieldName(index), "")
+                    CsvString.AppendFormat(fieldFormats(index), "")
                     Continue For
                 End If
 
@@ -306,7 +306,7 @@ Public Class DataReaderToCsvConverter
                             value = String.Format(CultureInfo.InvariantCulture, "{0}", value)
                     End Select
                 End If
-                CsvString.AppendFormat(MacthFieldName(index), value)
+                CsvString.AppendFormat(fieldFormats(index), value)
             Next
             CsvString.AppendLine()
         Loop
