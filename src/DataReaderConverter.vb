@@ -296,11 +296,10 @@ Public Class DataReaderToCsvConverter
                             End If
 
                         Case "System.TimeSpan"
-                            Dim tmpValue As TimeSpan = CType(value, TimeSpan)
                             ' A TimeSpan is shifted onto a fixed base date so that DateTime
                             ' format strings can be applied. Only the time of day is shown:
                             ' 1:30:00 gives 01:30:00, and 26 hours gives 02:00:00.
-                            Dim dtValue As Date = baseDate.Add(tmpValue)
+                            Dim dtValue As Date = baseDate.Add(CType(value, TimeSpan))
                             value = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
                         Case Else
                             value = String.Format(CultureInfo.InvariantCulture, "{0}", value)
@@ -489,13 +488,11 @@ Public Class DataReaderToTxtConverter
                         datas(column, resultset) = CStr(value)
 
                     Case "System.TimeSpan"
-                        Dim tmpValue As TimeSpan = CType(value, TimeSpan)
-                        Dim dtValue As Date = baseDate.Add(tmpValue)
+                        Dim dtValue As Date = baseDate.Add(CType(value, TimeSpan))
                         datas(column, resultset) = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
 
                     Case "System.Guid"
-                        Dim tmpValue As Guid = CType(value, Guid)
-                        datas(column, resultset) = tmpValue.ToString
+                        datas(column, resultset) = CType(value, Guid).ToString
 
                     Case "System.Byte[]"
                         datas(column, resultset) = "0x" & BitConverter.ToString(CType(value, Byte())).Replace("-", "")
