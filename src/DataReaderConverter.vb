@@ -431,15 +431,15 @@ Public Class DataReaderToTxtConverter
             Return
         End If
 
-        Dim resultset As Integer = 0
+        Dim lastRow As Integer = 0
         Dim columns As Integer
         Dim ColumnWidth() As Integer
         Dim IsInvariant() As Boolean
         Dim MacthFieldName() As String
         Dim datas(,) As String
-        Dim MaxResultSet As Integer
+        Dim rowCapacity As Integer
         Dim column As Integer
-        Dim resultElementList As Integer
+        Dim rowCount As Integer
         Dim rowid As Integer
 
         columns = reader.FieldCount
@@ -447,27 +447,27 @@ Public Class DataReaderToTxtConverter
         ReDim IsInvariant(reader.FieldCount - 1)
         ReDim MacthFieldName(reader.FieldCount - 1)
 
-        resultset = -1
-        MaxResultSet = 1000
+        lastRow = -1
+        rowCapacity = 1000
         ' Rows are the last dimension because ReDim Preserve can only resize the last
         ' dimension of an array.
-        ReDim datas(columns - 1, MaxResultSet - 1)
+        ReDim datas(columns - 1, rowCapacity - 1)
 
         ' Row 0 holds the column names, so data rows start at index 1. Each width starts at
         ' the length of its name.
-        resultset += 1
+        lastRow += 1
         For column = 0 To columns - 1
-            datas(column, resultset) = reader.GetName(column)
+            datas(column, lastRow) = reader.GetName(column)
             ColumnWidth(column) = reader.GetName(column).Length
         Next
 
         Dim baseDate As New Date(1899, 12, 30)
         Do While reader.Read
-            resultset += 1
+            lastRow += 1
             ' Grows in steps of 1000 rows when the next row index would be past the end.
-            If resultset = MaxResultSet Then
-                MaxResultSet += 1000
-                ReDim Preserve datas(columns - 1, MaxResultSet - 1)
+            If lastRow = rowCapacity Then
+                rowCapacity += 1000
+                ReDim Preserve datas(columns - 1, rowCapacity - 1)
             End If
             For column = 0 To columns - 1
                 ' A NULL leaves the cell as Nothing, which is later written as padding only.
@@ -482,41 +482,41 @@ Public Class DataReaderToTxtConverter
 
                 Select Case value.GetType.ToString
                     Case "System.DateTime"
-                        datas(column, resultset) = CType(value, Date).ToString(Me.DateTimeFormat, CultureInfo.InvariantCulture)
+                        datas(column, lastRow) = CType(value, Date).ToString(Me.DateTimeFormat, CultureInfo.InvariantCulture)
 
                     Case "System.String"
-                        datas(column, resultset) = CStr(value)
+                        datas(column, lastRow) = CStr(value)
 
                     Case "System.TimeSpan"
                         Dim dtValue As Date = baseDate.Add(CType(value, TimeSpan))
-                        datas(column, resultset) = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
+                        datas(column, lastRow) = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
 
                     Case "System.Guid"
-                        datas(column, resultset) = CType(value, Guid).ToString
+                        datas(column, lastRow) = CType(value, Guid).ToString
 
                     Case "System.Byte[]"
-                        datas(column, resultset) = "0x" & BitConverter.ToString(CType(value, Byte())).Replace("-", "")
+                        datas(column, lastRow) = "0x" & BitConverter.ToString(CType(value, Byte())).Replace("-", "")
 
                     Case Else
                         ' Any value of another type, such as a number, makes the whole column
                         ' right-aligned from then on.
                         IsInvariant(column) = True
-                        datas(column, resultset) = String.Format(CultureInfo.InvariantCulture, "{0}", value)
+                        datas(column, lastRow) = String.Format(CultureInfo.InvariantCulture, "{0}", value)
                 End Select
                 ' The width is the longest text in the column, header included.
-                If datas(column, resultset).Length > ColumnWidth(column) Then
-                    ColumnWidth(column) = datas(column, resultset).Length
+                If datas(column, lastRow).Length > ColumnWidth(column) Then
+                    ColumnWidth(column) = datas(column, lastRow).Length
                 End If
             Next
         Loop
 
         ' When this returns True, nothing is written for this result set.
-        If DbSqlConnect.IsRefcursorNameSelect(reader, columns, resultset, datas(0, 0)) Then
+        If DbSqlConnect.IsRefcursorNameSelect(reader, columns, lastRow, datas(0, 0)) Then
             Return
         End If
 
         ' Row count including the header row.
-        resultElementList = resultset + 1
+        rowCount = lastRow + 1
 
         For column = 0 To columns - 2
             If IsInvariant(column) Then
@@ -530,14 +530,14 @@ Public Class DataReaderToTxtConverter
 
         ' Width of the row-number column is the digit count of the row total. For example,
         ' 1000 data rows plus the header give 1001, so the width is 4.
-        Dim formatterRowId As String = "{0,-" & resultElementList.ToString("G", CultureInfo.InvariantCulture).Length.ToString("G", CultureInfo.InvariantCulture) & "}"
+        Dim formatterRowId As String = "{0,-" & rowCount.ToString("G", CultureInfo.InvariantCulture).Length.ToString("G", CultureInfo.InvariantCulture) & "}"
         Dim isOutputRowID As Boolean = Not (Me.SkipRowNumber OrElse Me.SkipHeaderOutput)
         Dim isOutputRowNumberChar As Boolean = (Not Me.SkipRowNumber) AndAlso Me.SkipHeaderOutput
         ' Without a header the loop starts at row 1, so data rows are numbered from 1 either
         ' way.
-        Dim resultsetIndex As Integer = If(Me.SkipHeaderOutput, 1, 0)
+        Dim firstRow As Integer = If(Me.SkipHeaderOutput, 1, 0)
         Dim txt As New StringBuilder()
-        For rowid = resultsetIndex To resultElementList - 1
+        For rowid = firstRow To rowCount - 1
             If isOutputRowNumberChar Then
                 txt.AppendFormat(formatterRowId, rowid)
                 txt.Append(" ")
@@ -557,7 +557,7 @@ Public Class DataReaderToTxtConverter
         Next
 
         ' Skip last line break
-        If resultElementList = 2 AndAlso columns = 1 AndAlso String.IsNullOrEmpty(Me._Result) AndAlso txt.Length > 1 Then
+        If rowCount = 2 AndAlso columns = 1 AndAlso String.IsNullOrEmpty(Me._Result) AndAlso txt.Length > 1 Then
             ' A single value (one column, one data row) written first leaves out its line break.
             ' For example, a scalar query prints with no line break.
             txt.Remove(txt.Length - Environment.NewLine.Length, Environment.NewLine.Length)
