@@ -434,8 +434,8 @@ Public Class DataReaderToTxtConverter
         Dim lastRow As Integer = 0
         Dim columns As Integer
         Dim ColumnWidth() As Integer
-        Dim IsInvariant() As Boolean
-        Dim MacthFieldName() As String
+        Dim alignRight() As Boolean
+        Dim columnFormats() As String
         Dim datas(,) As String
         Dim rowCapacity As Integer
         Dim column As Integer
@@ -444,8 +444,8 @@ Public Class DataReaderToTxtConverter
 
         columns = reader.FieldCount
         ReDim ColumnWidth(reader.FieldCount - 1)
-        ReDim IsInvariant(reader.FieldCount - 1)
-        ReDim MacthFieldName(reader.FieldCount - 1)
+        ReDim alignRight(reader.FieldCount - 1)
+        ReDim columnFormats(reader.FieldCount - 1)
 
         lastRow = -1
         rowCapacity = 1000
@@ -500,7 +500,7 @@ Public Class DataReaderToTxtConverter
                     Case Else
                         ' Any value of another type, such as a number, makes the whole column
                         ' right-aligned from then on.
-                        IsInvariant(column) = True
+                        alignRight(column) = True
                         datas(column, lastRow) = String.Format(CultureInfo.InvariantCulture, "{0}", value)
                 End Select
                 ' The width is the longest text in the column, header included.
@@ -519,14 +519,14 @@ Public Class DataReaderToTxtConverter
         rowCount = lastRow + 1
 
         For column = 0 To columns - 2
-            If IsInvariant(column) Then
-                MacthFieldName(column) = "{0," & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
+            If alignRight(column) Then
+                columnFormats(column) = "{0," & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
             Else
-                MacthFieldName(column) = "{0,-" & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
+                columnFormats(column) = "{0,-" & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
             End If
         Next
         ' The last column is not padded, so lines carry no trailing spaces.
-        MacthFieldName(columns - 1) = "{0}"
+        columnFormats(columns - 1) = "{0}"
 
         ' Width of the row-number column is the digit count of the row total. For example,
         ' 1000 data rows plus the header give 1001, so the width is 4.
@@ -549,10 +549,10 @@ Public Class DataReaderToTxtConverter
                 isOutputRowNumberChar = True
             End If
             For column = 0 To columns - 2
-                txt.AppendFormat(MacthFieldName(column), datas(column, rowid))
+                txt.AppendFormat(columnFormats(column), datas(column, rowid))
                 txt.Append(" ")
             Next
-            txt.AppendFormat(MacthFieldName(columns - 1), datas(columns - 1, rowid))
+            txt.AppendFormat(columnFormats(columns - 1), datas(columns - 1, rowid))
             txt.AppendLine()
         Next
 
