@@ -98,20 +98,20 @@ Public Class DataReaderToXmlConverter
         If reader Is Nothing OrElse reader.FieldCount = 0 Then
             Return
         End If
-        Dim lastCol As Integer = reader.FieldCount
-        Dim colFuncs(lastCol - 1) As String
-        Dim colEnds(lastCol - 1) As String
+        Dim columnCount As Integer = reader.FieldCount
+        Dim colStarts(columnCount - 1) As String
+        Dim colEnds(columnCount - 1) As String
         If Me.IsHtml Then
-            For c As Integer = 0 To lastCol - 1
-                colFuncs(c) = "<" & Me.Separator & ">"
+            For c As Integer = 0 To columnCount - 1
+                colStarts(c) = "<" & Me.Separator & ">"
                 colEnds(c) = "</" & Me.Separator & ">"
             Next
         Else
-            For c As Integer = 0 To lastCol - 1
+            For c As Integer = 0 To columnCount - 1
                 Dim colName As String = System.Xml.XmlConvert.EncodeLocalName(reader.GetName(c))
                 ' In XML mode each value is wrapped in an element named after its column, with
                 ' characters not allowed in a name encoded, so "a b" gives "a_x0020_b".
-                colFuncs(c) = "<" & colName & ">"
+                colStarts(c) = "<" & colName & ">"
                 colEnds(c) = "</" & colName & ">"
             Next
         End If
@@ -129,8 +129,8 @@ Public Class DataReaderToXmlConverter
                 html.Append("#")
                 html.Append("</th>")
             End If
-            For c As Integer = 0 To lastCol - 1
-                colFuncs(c) = "<" & Me.Separator & ">"
+            For c As Integer = 0 To columnCount - 1
+                colStarts(c) = "<" & Me.Separator & ">"
                 colEnds(c) = "</" & Me.Separator & ">"
                 html.Append("<th>")
                 html.Append(SecurityElement.Escape(reader.GetName(c)))
@@ -154,7 +154,7 @@ Public Class DataReaderToXmlConverter
                 html.Append(rowNumber)
                 html.Append("</td>")
             End If
-            For c As Integer = 0 To lastCol - 1
+            For c As Integer = 0 To columnCount - 1
                 Dim field As Object
                 Dim colValue As String
                 If Not reader.IsDBNull(c) Then
@@ -196,7 +196,7 @@ Public Class DataReaderToXmlConverter
                         colValue = Nothing
                     End If
                 End If
-                html.Append(colFuncs(c))
+                html.Append(colStarts(c))
                 html.Append(colValue)
                 html.Append(colEnds(c))
             Next
