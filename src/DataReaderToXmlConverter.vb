@@ -36,7 +36,7 @@ Public Class DataReaderToXmlConverter
             ' The format is tried on the current time first. An invalid format is ignored and the
             ' previous value stays in effect.
             Try
-                Dim s As String = DateTime.Now.ToString(value, CultureInfo.InvariantCulture)
+                DateTime.Now.ToString(value, CultureInfo.InvariantCulture)
                 Me._DateTimeFormat = value
             Catch ex As FormatException
             Catch ex As ArgumentOutOfRangeException
