@@ -22,32 +22,32 @@ Friend NotInheritable Class CommandLineFunctions
         If String.IsNullOrEmpty(value) Then
             Return value
         End If
-        Dim cu As String = value.ToUpperInvariant()
-        If cu = "UTCNOW()" OrElse cu = "UTCDATETIME()" Then
+        Dim upperValue As String = value.ToUpperInvariant()
+        If upperValue = "UTCNOW()" OrElse upperValue = "UTCDATETIME()" Then
             Return DateTime.UtcNow
         End If
-        If cu = "UTCDATE()" Then
+        If upperValue = "UTCDATE()" Then
             Return DateTime.UtcNow.Date
         End If
-        If cu = "UTCTIME()" Then
+        If upperValue = "UTCTIME()" Then
             Return DateTime.UtcNow.TimeOfDay
         End If
-        If cu = "NOW()" OrElse cu = "DATETIME()" Then
+        If upperValue = "NOW()" OrElse upperValue = "DATETIME()" Then
             Return DateTime.Now
         End If
-        If cu = "DATE()" Then
+        If upperValue = "DATE()" Then
             Return DateTime.Now.Date
         End If
-        If cu = "TIME()" Then
+        If upperValue = "TIME()" Then
             Return DateTime.Now.TimeOfDay
         End If
-        If cu = "NYSEDATETIME()" Then
+        If upperValue = "NYSEDATETIME()" Then
             Return GetNyseDateTime(DateTime.Now)
         End If
-        If cu = "NYSEDATE()" Then
+        If upperValue = "NYSEDATE()" Then
             Return GetNyseDateTime(DateTime.Now).Date
         End If
-        If cu = "NYSETIME()" Then
+        If upperValue = "NYSETIME()" Then
             Return GetNyseDateTime(DateTime.Now).TimeOfDay
         End If
         ' Anything that starts with "File" and ends with ")" is handed over, so an unknown name
