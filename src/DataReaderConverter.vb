@@ -164,7 +164,7 @@ Public Class DataReaderToCsvConverter
         Dim baseDate As Date = New Date(1899, 12, 30)
         ' Per column: 0 means no hint, 1 a date-only column and 2 a time-only column, taken
         ' from the provider type in the schema.
-        Dim isDateTimeColumn(reader.FieldCount - 1) As Integer
+        Dim dateTimeHint(reader.FieldCount - 1) As Integer
         Dim i As Integer
 
         If schemaTable IsNot Nothing Then
@@ -206,9 +206,9 @@ Public Class DataReaderToCsvConverter
                         If providerType IsNot Nothing Then
                             Select Case providerType.ToString().ToLowerInvariant()
                                 Case "date"
-                                    isDateTimeColumn(i) = 1
+                                    dateTimeHint(i) = 1
                                 Case "time"
-                                    isDateTimeColumn(i) = 2
+                                    dateTimeHint(i) = 2
                             End Select
                         End If
                 End Select
@@ -275,9 +275,9 @@ Public Class DataReaderToCsvConverter
                             ' Any value at exactly midnight is written with DateFormat, even
                             ' in a plain datetime column. When DateFormat and DateTimeFormat
                             ' are both empty, the general invariant format is used.
-                            If isDateTimeColumn(index) = 1 OrElse (dtValue.TimeOfDay = TimeSpan.Zero) Then
+                            If dateTimeHint(index) = 1 OrElse (dtValue.TimeOfDay = TimeSpan.Zero) Then
                                 value = dtValue.ToString(Me.DateFormat, CultureInfo.InvariantCulture)
-                            ElseIf isDateTimeColumn(index) = 2 OrElse (dtValue.Date = DateTime.MinValue) Then
+                            ElseIf dateTimeHint(index) = 2 OrElse (dtValue.Date = DateTime.MinValue) Then
                                 value = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
                             ElseIf Not String.IsNullOrEmpty(Me.DateTimeFormat) Then
                                 Try
