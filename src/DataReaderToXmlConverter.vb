@@ -15,7 +15,7 @@ Public Class DataReaderToXmlConverter
         Me.IsHtml = True
         Me.TableTag = "table"
         Me.RowTag = "tr"
-        Me.Separator = "td"
+        Me.CellTag = "td"
     End Sub
 
     Public Property IsHtml() As Boolean
@@ -24,7 +24,7 @@ Public Class DataReaderToXmlConverter
 
     Public Property RowTag() As String
 
-    Public Property Separator() As String
+    Public Property CellTag() As String
 
 
     Private _DateTimeFormat As String = "G"
@@ -103,8 +103,8 @@ Public Class DataReaderToXmlConverter
         Dim colEnds(columnCount - 1) As String
         If Me.IsHtml Then
             For c As Integer = 0 To columnCount - 1
-                colStarts(c) = "<" & Me.Separator & ">"
-                colEnds(c) = "</" & Me.Separator & ">"
+                colStarts(c) = "<" & Me.CellTag & ">"
+                colEnds(c) = "</" & Me.CellTag & ">"
             Next
         Else
             For c As Integer = 0 To columnCount - 1
@@ -130,8 +130,8 @@ Public Class DataReaderToXmlConverter
                 html.Append("</th>")
             End If
             For c As Integer = 0 To columnCount - 1
-                colStarts(c) = "<" & Me.Separator & ">"
-                colEnds(c) = "</" & Me.Separator & ">"
+                colStarts(c) = "<" & Me.CellTag & ">"
+                colEnds(c) = "</" & Me.CellTag & ">"
                 html.Append("<th>")
                 html.Append(SecurityElement.Escape(reader.GetName(c)))
                 html.Append("</th>")
