@@ -159,12 +159,12 @@ Public Class DataReaderToCsvConverter
         Dim index As Integer
         Dim value As Object
         Dim CsvString As StringBuilder = New StringBuilder()
-        Dim MacthFieldName As New List(Of String)
+        Dim fieldFormats As New List(Of String)
         Dim schemaTable As DataTable = reader.GetSchemaTable()
         Dim baseDate As Date = New Date(1899, 12, 30)
         ' Per column: 0 means no hint, 1 a date-only column and 2 a time-only column, taken
         ' from the provider type in the schema.
-        Dim isDateTimeColumn(reader.FieldCount - 1) As Integer
+        Dim dateTimeHint(reader.FieldCount - 1) As Integer
         Dim i As Integer
 
         If schemaTable IsNot Nothing Then
@@ -182,8 +182,8 @@ Public Class DataReaderToCsvConverter
             For Each schemaRow As System.Data.DataRow In schemaTable.Rows
                 i += 1
                 Dim columnName As String = CType(schemaRow("ColumnName"), String)
-                Dim value0 As Object = schemaRow("DataType")
-                Dim datatypeName As String = If(TypeOf value0 Is Type, DirectCast(value0, Type).FullName, CStr(value0))
+                Dim dataType As Object = schemaRow("DataType")
+                Dim datatypeName As String = If(TypeOf dataType Is Type, DirectCast(dataType, Type).FullName, CStr(dataType))
                 Dim providerType As Object
                 ' The DataRow indexer throws ArgumentException when the schema table has no
                 ' ProviderType column. That column is then treated as having no hint.
@@ -197,28 +197,28 @@ Public Class DataReaderToCsvConverter
                 Catch ex As ArgumentException
                     providerType = Nothing
                 End Try
-                Dim Formatered As String = "{0}"
+                Dim fieldFormat As String = "{0}"
                 Select Case datatypeName
                     Case "System.String", "System.Byte[]"
-                        Formatered = Me.QuoteChar & "{0}" & Me.QuoteChar
+                        fieldFormat = Me.QuoteChar & "{0}" & Me.QuoteChar
                     Case "System.Double", "System.Decimal", "System.Single"
                     Case "System.DateTime"
                         If providerType IsNot Nothing Then
                             Select Case providerType.ToString().ToLowerInvariant()
                                 Case "date"
-                                    isDateTimeColumn(i) = 1
+                                    dateTimeHint(i) = 1
                                 Case "time"
-                                    isDateTimeColumn(i) = 2
+                                    dateTimeHint(i) = 2
                             End Select
                         End If
                 End Select
 
                 ' One format per schema row, later read by field ordinal in the row loop. Its
                 ' count must match FieldCount.
-                MacthFieldName.Add(Formatered)
+                fieldFormats.Add(fieldFormat)
 
                 If Not Me.SkipHeaderOutput Then
-                    CsvString.Append(String.Format(CultureInfo.InvariantCulture, Formatered, columnName))
+                    CsvString.Append(String.Format(CultureInfo.InvariantCulture, fieldFormat, columnName))
                     CsvString.Append(Me.Separator)
                 End If
             Next
@@ -233,17 +233,17 @@ Public Class DataReaderToCsvConverter
         End If
 
         ' Counts data rows from 0, so the row numbers written in CSV start at 0.
-        Dim resultset As Integer = 0
+        Dim rowNumber As Integer = 0
         Do While reader.Read
             If Not SkipRowNumber Then
-                CsvString.Append(resultset)
+                CsvString.Append(rowNumber)
                 CsvString.Append(Me.Separator)
             End If
             If Not String.IsNullOrEmpty(Me.AddData) Then
                 CsvString.Append(Me.AddData)
                 CsvString.Append(Me.Separator)
             End If
-            resultset += 1
+            rowNumber += 1
             For index = 0 To reader.FieldCount - 1
                 If index > 0 Then
                     CsvString.Append(Me.Separator)
@@ -252,7 +252,7 @@ Public Class DataReaderToCsvConverter
                 If reader.IsDBNull(index) Then
                     ' For a quoted column a NULL becomes two quote characters. For any other
                     ' column it becomes nothing.
-                    CsvString.AppendFormat(MacthFieldName(index), "")
+                    CsvString.AppendFormat(fieldFormats(index), "")
                     Continue For
                 End If
 
@@ -275,9 +275,9 @@ Public Class DataReaderToCsvConverter
                             ' Any value at exactly midnight is written with DateFormat, even
                             ' in a plain datetime column. When DateFormat and DateTimeFormat
                             ' are both empty, the general invariant format is used.
-                            If isDateTimeColumn(index) = 1 OrElse (dtValue.TimeOfDay = TimeSpan.Zero) Then
+                            If dateTimeHint(index) = 1 OrElse (dtValue.TimeOfDay = TimeSpan.Zero) Then
                                 value = dtValue.ToString(Me.DateFormat, CultureInfo.InvariantCulture)
-                            ElseIf isDateTimeColumn(index) = 2 OrElse (dtValue.Date = DateTime.MinValue) Then
+                            ElseIf dateTimeHint(index) = 2 OrElse (dtValue.Date = DateTime.MinValue) Then
                                 value = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
                             ElseIf Not String.IsNullOrEmpty(Me.DateTimeFormat) Then
                                 Try
@@ -296,17 +296,16 @@ Public Class DataReaderToCsvConverter
                             End If
 
                         Case "System.TimeSpan"
-                            Dim tmpValue As TimeSpan = CType(value, TimeSpan)
                             ' A TimeSpan is shifted onto a fixed base date so that DateTime
                             ' format strings can be applied. Only the time of day is shown:
                             ' 1:30:00 gives 01:30:00, and 26 hours gives 02:00:00.
-                            Dim dtValue As Date = baseDate.Add(tmpValue)
+                            Dim dtValue As Date = baseDate.Add(CType(value, TimeSpan))
                             value = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
                         Case Else
                             value = String.Format(CultureInfo.InvariantCulture, "{0}", value)
                     End Select
                 End If
-                CsvString.AppendFormat(MacthFieldName(index), value)
+                CsvString.AppendFormat(fieldFormats(index), value)
             Next
             CsvString.AppendLine()
         Loop
@@ -432,43 +431,43 @@ Public Class DataReaderToTxtConverter
             Return
         End If
 
-        Dim resultset As Integer = 0
+        Dim lastRow As Integer = 0
         Dim columns As Integer
         Dim ColumnWidth() As Integer
-        Dim IsInvariant() As Boolean
-        Dim MacthFieldName() As String
+        Dim alignRight() As Boolean
+        Dim columnFormats() As String
         Dim datas(,) As String
-        Dim MaxResultSet As Integer
+        Dim rowCapacity As Integer
         Dim column As Integer
-        Dim resultElementList As Integer
+        Dim rowCount As Integer
         Dim rowid As Integer
 
         columns = reader.FieldCount
         ReDim ColumnWidth(reader.FieldCount - 1)
-        ReDim IsInvariant(reader.FieldCount - 1)
-        ReDim MacthFieldName(reader.FieldCount - 1)
+        ReDim alignRight(reader.FieldCount - 1)
+        ReDim columnFormats(reader.FieldCount - 1)
 
-        resultset = -1
-        MaxResultSet = 1000
+        lastRow = -1
+        rowCapacity = 1000
         ' Rows are the last dimension because ReDim Preserve can only resize the last
         ' dimension of an array.
-        ReDim datas(columns - 1, MaxResultSet - 1)
+        ReDim datas(columns - 1, rowCapacity - 1)
 
         ' Row 0 holds the column names, so data rows start at index 1. Each width starts at
         ' the length of its name.
-        resultset += 1
+        lastRow += 1
         For column = 0 To columns - 1
-            datas(column, resultset) = reader.GetName(column)
+            datas(column, lastRow) = reader.GetName(column)
             ColumnWidth(column) = reader.GetName(column).Length
         Next
 
         Dim baseDate As New Date(1899, 12, 30)
         Do While reader.Read
-            resultset += 1
+            lastRow += 1
             ' Grows in steps of 1000 rows when the next row index would be past the end.
-            If resultset = MaxResultSet Then
-                MaxResultSet += 1000
-                ReDim Preserve datas(columns - 1, MaxResultSet - 1)
+            If lastRow = rowCapacity Then
+                rowCapacity += 1000
+                ReDim Preserve datas(columns - 1, rowCapacity - 1)
             End If
             For column = 0 To columns - 1
                 ' A NULL leaves the cell as Nothing, which is later written as padding only.
@@ -483,64 +482,62 @@ Public Class DataReaderToTxtConverter
 
                 Select Case value.GetType.ToString
                     Case "System.DateTime"
-                        datas(column, resultset) = CType(value, Date).ToString(Me.DateTimeFormat, CultureInfo.InvariantCulture)
+                        datas(column, lastRow) = CType(value, Date).ToString(Me.DateTimeFormat, CultureInfo.InvariantCulture)
 
                     Case "System.String"
-                        datas(column, resultset) = CStr(value)
+                        datas(column, lastRow) = CStr(value)
 
                     Case "System.TimeSpan"
-                        Dim tmpValue As TimeSpan = CType(value, TimeSpan)
-                        Dim dtValue As Date = baseDate.Add(tmpValue)
-                        datas(column, resultset) = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
+                        Dim dtValue As Date = baseDate.Add(CType(value, TimeSpan))
+                        datas(column, lastRow) = dtValue.ToString(Me.TimeFormat, CultureInfo.InvariantCulture)
 
                     Case "System.Guid"
-                        Dim tmpValue As Guid = CType(value, Guid)
-                        datas(column, resultset) = tmpValue.ToString
+                        datas(column, lastRow) = CType(value, Guid).ToString
 
                     Case "System.Byte[]"
-                        datas(column, resultset) = "0x" & BitConverter.ToString(CType(value, Byte())).Replace("-", "")
+                        datas(column, lastRow) = "0x" & BitConverter.ToString(CType(value, Byte())).Replace("-", "")
 
                     Case Else
                         ' Any value of another type, such as a number, makes the whole column
                         ' right-aligned from then on.
-                        IsInvariant(column) = True
-                        datas(column, resultset) = String.Format(CultureInfo.InvariantCulture, "{0}", value)
+                        alignRight(column) = True
+                        datas(column, lastRow) = String.Format(CultureInfo.InvariantCulture, "{0}", value)
                 End Select
                 ' The width is the longest text in the column, header included.
-                If datas(column, resultset).Length > ColumnWidth(column) Then
-                    ColumnWidth(column) = datas(column, resultset).Length
+                If datas(column, lastRow).Length > ColumnWidth(column) Then
+                    ColumnWidth(column) = datas(column, lastRow).Length
                 End If
             Next
         Loop
 
         ' When this returns True, nothing is written for this result set.
-        If DbSqlConnect.IsRefcursorNameSelect(reader, columns, resultset, datas(0, 0)) Then
+        If DbSqlConnect.IsRefcursorNameSelect(reader, columns, lastRow, datas(0, 0)) Then
             Return
         End If
 
         ' Row count including the header row.
-        resultElementList = resultset + 1
+        rowCount = lastRow + 1
 
         For column = 0 To columns - 2
-            If IsInvariant(column) Then
-                MacthFieldName(column) = "{0," & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
+            If alignRight(column) Then
+                columnFormats(column) = "{0," & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
             Else
-                MacthFieldName(column) = "{0,-" & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
+                columnFormats(column) = "{0,-" & ColumnWidth(column).ToString("G", CultureInfo.InvariantCulture) & "}"
             End If
         Next
         ' The last column is not padded, so lines carry no trailing spaces.
-        MacthFieldName(columns - 1) = "{0}"
+        columnFormats(columns - 1) = "{0}"
 
         ' Width of the row-number column is the digit count of the row total. For example,
         ' 1000 data rows plus the header give 1001, so the width is 4.
-        Dim formatterRowId As String = "{0,-" & resultElementList.ToString("G", CultureInfo.InvariantCulture).Length.ToString("G", CultureInfo.InvariantCulture) & "}"
+        Dim formatterRowId As String = "{0,-" & rowCount.ToString("G", CultureInfo.InvariantCulture).Length.ToString("G", CultureInfo.InvariantCulture) & "}"
         Dim isOutputRowID As Boolean = Not (Me.SkipRowNumber OrElse Me.SkipHeaderOutput)
         Dim isOutputRowNumberChar As Boolean = (Not Me.SkipRowNumber) AndAlso Me.SkipHeaderOutput
         ' Without a header the loop starts at row 1, so data rows are numbered from 1 either
         ' way.
-        Dim resultsetIndex As Integer = If(Me.SkipHeaderOutput, 1, 0)
+        Dim firstRow As Integer = If(Me.SkipHeaderOutput, 1, 0)
         Dim txt As New StringBuilder()
-        For rowid = resultsetIndex To resultElementList - 1
+        For rowid = firstRow To rowCount - 1
             If isOutputRowNumberChar Then
                 txt.AppendFormat(formatterRowId, rowid)
                 txt.Append(" ")
@@ -552,15 +549,15 @@ Public Class DataReaderToTxtConverter
                 isOutputRowNumberChar = True
             End If
             For column = 0 To columns - 2
-                txt.AppendFormat(MacthFieldName(column), datas(column, rowid))
+                txt.AppendFormat(columnFormats(column), datas(column, rowid))
                 txt.Append(" ")
             Next
-            txt.AppendFormat(MacthFieldName(columns - 1), datas(columns - 1, rowid))
+            txt.AppendFormat(columnFormats(columns - 1), datas(columns - 1, rowid))
             txt.AppendLine()
         Next
 
         ' Skip last line break
-        If resultElementList = 2 AndAlso columns = 1 AndAlso String.IsNullOrEmpty(Me._Result) AndAlso txt.Length > 1 Then
+        If rowCount = 2 AndAlso columns = 1 AndAlso String.IsNullOrEmpty(Me._Result) AndAlso txt.Length > 1 Then
             ' A single value (one column, one data row) written first leaves out its line break.
             ' For example, a scalar query prints with no line break.
             txt.Remove(txt.Length - Environment.NewLine.Length, Environment.NewLine.Length)

@@ -47,14 +47,14 @@ Public NotInheritable Class SqlExec
           Dim exeFileMap As New ExeConfigurationFileMap()
           exeFileMap.ExeConfigFilename = fileName
           Dim config As Configuration = ConfigurationManager.OpenMappedExeConfiguration(exeFileMap, ConfigurationUserLevel.None)
-          Dim css As ConnectionStringsSection = config.ConnectionStrings
-          If css IsNot Nothing Then
-            Dim csss As ConnectionStringSettingsCollection = css.ConnectionStrings
+          Dim connSection As ConnectionStringsSection = config.ConnectionStrings
+          If connSection IsNot Nothing Then
+            Dim connStrings As ConnectionStringSettingsCollection = connSection.ConnectionStrings
             ' A missing name gives Nothing here, so the search moves on to the next file.
-            Dim css0 As ConnectionStringSettings = csss(name)
-            If css0 IsNot Nothing Then
-              providerName = css0.ProviderName
-              connectionString = css0.ConnectionString
+            Dim connString As ConnectionStringSettings = connStrings(name)
+            If connString IsNot Nothing Then
+              providerName = connString.ProviderName
+              connectionString = connString.ConnectionString
               Return True
             End If
           End If
@@ -189,8 +189,7 @@ Public NotInheritable Class SqlExec
       If Not String.IsNullOrEmpty(query) AndAlso
          (query.IndexOfAny(Path.GetInvalidPathChars()) < 0) AndAlso
          File.Exists(query) Then
-        Dim text As String = CommandLine.ReadAllText(query, inputEncoding)
-        query = text
+        query = CommandLine.ReadAllText(query, inputEncoding)
       End If
     Catch e As Exception
       ' do nothing
@@ -269,8 +268,7 @@ Public NotInheritable Class SqlExec
       If Not String.IsNullOrEmpty(query) AndAlso
          (query.IndexOfAny(Path.GetInvalidPathChars()) < 0) AndAlso
          File.Exists(query) Then
-        Dim text As String = CommandLine.ReadAllText(query, inputEncoding)
-        query = text
+        query = CommandLine.ReadAllText(query, inputEncoding)
       End If
     Catch e As Exception
       ' do nothing
@@ -335,8 +333,8 @@ Public NotInheritable Class SqlExec
     ' The converter's method travels as the state object to DbDataReaderByAction, which feeds it
     ' each reader.
     Dim read As New Action(Of IDataReader)(AddressOf converter.ConvertDataReader)
-    Dim haveRecords As Boolean = False
-    Dim shouldClose As Boolean = True
+    Dim encrypt As Boolean = False
+    Dim trustServerCertificate As Boolean = True
     Dim readState As Object
 
     DbSqlConnect.ConnectionTimeout = If(formatter.ConnectionTimeout >= 0, formatter.ConnectionTimeout, ConfigurationHelper.GetAppSettingsInteger("ConnectionTimeout", -1))
@@ -352,7 +350,7 @@ Public NotInheritable Class SqlExec
     End If
 
     readState = read
-    DbSqlConnect.DbExecute(Of Object)(provider, connectionString, query, AddressOf DbDataReaders.DbDataReaderByAction(Of Object), readState, Nothing, AddressOf InfoMessageHandler, haveRecords, shouldClose)
+    DbSqlConnect.DbExecute(Of Object)(provider, connectionString, query, AddressOf DbDataReaders.DbDataReaderByAction(Of Object), readState, Nothing, AddressOf InfoMessageHandler, encrypt, trustServerCertificate)
 
     ' On failure, no output is written. A file deleted above stays deleted.
     If DbLastExecuteStatus.LastStatus <> DbExecuteStatus.Ok Then
