@@ -280,31 +280,31 @@ Public NotInheritable Class CsvToFmt
 
         sbFmt.AppendLine("9.0")
 
-        Dim dataType1 As String
-        Dim dataType2 As String
-        Dim dataType3 As String
-        Dim dataType4 As String
+        Dim separatorTerminator As String
+        Dim closingQuoteTerminator As String
+        Dim bothQuotesTerminator As String
+        Dim openingQuoteTerminator As String
         ' Each field's terminator runs from the end of its value to the start of the next one.
         ' It holds the closing quote if this column is quoted, then the separator, then the
         ' opening quote if the next column is quoted. With a comma and a double quote,
-        ' dataType3 is "\",\"", which matches "," between two quoted values.
-        dataType1 = """" + columnSeparator + """"
-        dataType2 = """\" + stringDelimiter + columnSeparator + """"
-        dataType3 = """\" + stringDelimiter + columnSeparator + "\" + stringDelimiter + """"
-        dataType4 = """" + columnSeparator + "\" + stringDelimiter + """"
+        ' bothQuotesTerminator is "\",\"", which matches "," between two quoted values.
+        separatorTerminator = """" + columnSeparator + """"
+        closingQuoteTerminator = """\" + stringDelimiter + columnSeparator + """"
+        bothQuotesTerminator = """\" + stringDelimiter + columnSeparator + "\" + stringDelimiter + """"
+        openingQuoteTerminator = """" + columnSeparator + "\" + stringDelimiter + """"
 
         Dim rowNum As Integer
         Dim columnNum As Integer
         rowNum = 1
         columnNum = 1
-        Dim dataType As String
+        Dim terminator As String
         ' When the first column is quoted, an extra field with length 0 and server order 0
         ' consumes each line's opening quote, so the field count gets one more. CsvData drops
         ' this field again because its size is 0.
         If unquote(first) Then
-            dataType = """\" + stringDelimiter + """"
+            terminator = """\" + stringDelimiter + """"
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}", data.GetLength(0) - first + 1))
-            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  0    {2,-8}     {3,-2}  {1,-30} """"", rowNum, """FIRST_QUOTE""", dataType, 0))
+            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  0    {2,-8}     {3,-2}  {1,-30} """"", rowNum, """FIRST_QUOTE""", terminator, 0))
             rowNum = rowNum + 1
         Else
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}", data.GetLength(0) - first))
@@ -313,23 +313,23 @@ Public NotInheritable Class CsvToFmt
         ' below.
         For column = first To data.GetLength(0) - 2
             If unquote(column) AndAlso unquote(column + 1) Then
-                dataType = dataType3
+                terminator = bothQuotesTerminator
             ElseIf unquote(column) Then
-                dataType = dataType2
+                terminator = closingQuoteTerminator
             ElseIf unquote(column + 1) Then
-                dataType = dataType4
+                terminator = openingQuoteTerminator
             Else
-                dataType = dataType1
+                terminator = separatorTerminator
             End If
-            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(column, 0)) & """", dataType, columnNum))
+            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(column, 0)) & """", terminator, columnNum))
             rowNum = rowNum + 1
             columnNum = columnNum + 1
         Next
-        Dim lineDataType As String
+        Dim lineTerminator As String
         ' The last field ends at its closing quote, when quoted, and then the file's line
         ' break. Any break other than a lone CR or LF is written as \r\n.
-        lineDataType = """" + If(unquote(data.GetLength(0) - 1), "\""", "") + If(lineSeparator = vbCr, "\r", If(lineSeparator = vbLf, "\n", "\r\n")) + """"
-        sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(data.GetLength(0) - 1, 0)) & """", lineDataType, columnNum))
+        lineTerminator = """" + If(unquote(data.GetLength(0) - 1), "\""", "") + If(lineSeparator = vbCr, "\r", If(lineSeparator = vbLf, "\n", "\r\n")) + """"
+        sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(data.GetLength(0) - 1, 0)) & """", lineTerminator, columnNum))
 
         CommandLine.WriteAllText(outFileName, sbFmt.ToString, outputEncoding)
     End Sub
