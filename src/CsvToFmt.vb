@@ -253,17 +253,17 @@ Public NotInheritable Class CsvToFmt
         Dim unquote(data.GetLength(0) - 1) As Boolean
         Dim row, column As Integer
         ' The first index of data selects the column and the second the row, with row 0 as the
-        ' header, so row here walks columns.
-        For row = first To data.GetLength(0) - 1
+        ' header.
+        For column = first To data.GetLength(0) - 1
             ' A column counts as quoted only when every data cell is a quoted string. An empty
             ' cell clears the flag, and a header-only file leaves it True.
-            unquote(row) = True
-            If data(row, 0) IsNot Nothing AndAlso TypeOf data(row, 0) Is String AndAlso CStr(data(row, 0)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(row, 0)).EndsWith("""", StringComparison.Ordinal) Then
-                data(row, 0) = CStr(data(row, 0)).Substring(1, CStr(data(row, 0)).Length - 2)
+            unquote(column) = True
+            If data(column, 0) IsNot Nothing AndAlso TypeOf data(column, 0) Is String AndAlso CStr(data(column, 0)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(column, 0)).EndsWith("""", StringComparison.Ordinal) Then
+                data(column, 0) = CStr(data(column, 0)).Substring(1, CStr(data(column, 0)).Length - 2)
             End If
-            For column = 1 To data.GetLength(1) - 1
-                If data(row, column) IsNot Nothing AndAlso TypeOf data(row, column) Is String AndAlso CStr(data(row, column)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(row, column)).EndsWith("""", StringComparison.Ordinal) Then Continue For
-                unquote(row) = False
+            For row = 1 To data.GetLength(1) - 1
+                If data(column, row) IsNot Nothing AndAlso TypeOf data(column, row) Is String AndAlso CStr(data(column, row)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(column, row)).EndsWith("""", StringComparison.Ordinal) Then Continue For
+                unquote(column) = False
                 Exit For
             Next
         Next
