@@ -250,20 +250,20 @@ Public NotInheritable Class CsvToFmt
         ' Column 0 is scanned only when the file carries its own row-number column. Otherwise
         ' the scan and the format file start at column 1.
         Dim first As Integer = If(ParserCsv.HasRowNum(text), 0, 1)
-        Dim unquote(data.GetLength(0) - 1) As Boolean
+        Dim quoted(data.GetLength(0) - 1) As Boolean
         Dim row, column As Integer
         ' The first index of data selects the column and the second the row, with row 0 as the
         ' header.
         For column = first To data.GetLength(0) - 1
             ' A column counts as quoted only when every data cell is a quoted string. An empty
             ' cell clears the flag, and a header-only file leaves it True.
-            unquote(column) = True
+            quoted(column) = True
             If data(column, 0) IsNot Nothing AndAlso TypeOf data(column, 0) Is String AndAlso CStr(data(column, 0)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(column, 0)).EndsWith("""", StringComparison.Ordinal) Then
                 data(column, 0) = CStr(data(column, 0)).Substring(1, CStr(data(column, 0)).Length - 2)
             End If
             For row = 1 To data.GetLength(1) - 1
                 If data(column, row) IsNot Nothing AndAlso TypeOf data(column, row) Is String AndAlso CStr(data(column, row)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(column, row)).EndsWith("""", StringComparison.Ordinal) Then Continue For
-                unquote(column) = False
+                quoted(column) = False
                 Exit For
             Next
         Next
@@ -301,7 +301,7 @@ Public NotInheritable Class CsvToFmt
         ' When the first column is quoted, an extra field with length 0 and server order 0
         ' consumes each line's opening quote, so the field count gets one more. CsvData drops
         ' this field again because its size is 0.
-        If unquote(first) Then
+        If quoted(first) Then
             terminator = """\" + stringDelimiter + """"
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}", data.GetLength(0) - first + 1))
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  0    {2,-8}     {3,-2}  {1,-30} """"", rowNum, """FIRST_QUOTE""", terminator, 0))
@@ -312,11 +312,11 @@ Public NotInheritable Class CsvToFmt
         ' This covers all columns except the last, which ends at the line break and is written
         ' below.
         For column = first To data.GetLength(0) - 2
-            If unquote(column) AndAlso unquote(column + 1) Then
+            If quoted(column) AndAlso quoted(column + 1) Then
                 terminator = bothQuotesTerminator
-            ElseIf unquote(column) Then
+            ElseIf quoted(column) Then
                 terminator = closingQuoteTerminator
-            ElseIf unquote(column + 1) Then
+            ElseIf quoted(column + 1) Then
                 terminator = openingQuoteTerminator
             Else
                 terminator = separatorTerminator
@@ -328,7 +328,7 @@ Public NotInheritable Class CsvToFmt
         Dim lineTerminator As String
         ' The last field ends at its closing quote, when quoted, and then the file's line
         ' break. Any break other than a lone CR or LF is written as \r\n.
-        lineTerminator = """" + If(unquote(data.GetLength(0) - 1), "\""", "") + If(lineSeparator = vbCr, "\r", If(lineSeparator = vbLf, "\n", "\r\n")) + """"
+        lineTerminator = """" + If(quoted(data.GetLength(0) - 1), "\""", "") + If(lineSeparator = vbCr, "\r", If(lineSeparator = vbLf, "\n", "\r\n")) + """"
         sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(data.GetLength(0) - 1, 0)) & """", lineTerminator, columnNum))
 
         CommandLine.WriteAllText(outFileName, sbFmt.ToString, outputEncoding)
