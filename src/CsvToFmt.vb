@@ -293,9 +293,9 @@ Public NotInheritable Class CsvToFmt
         bothQuotesTerminator = """\" + stringDelimiter + columnSeparator + "\" + stringDelimiter + """"
         openingQuoteTerminator = """" + columnSeparator + "\" + stringDelimiter + """"
 
-        Dim rowNum As Integer
+        Dim fieldNumber As Integer
         Dim columnNum As Integer
-        rowNum = 1
+        fieldNumber = 1
         columnNum = 1
         Dim terminator As String
         ' When the first column is quoted, an extra field with length 0 and server order 0
@@ -304,8 +304,8 @@ Public NotInheritable Class CsvToFmt
         If quoted(first) Then
             terminator = """\" + stringDelimiter + """"
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}", data.GetLength(0) - first + 1))
-            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  0    {2,-8}     {3,-2}  {1,-30} """"", rowNum, """FIRST_QUOTE""", terminator, 0))
-            rowNum = rowNum + 1
+            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  0    {2,-8}     {3,-2}  {1,-30} """"", fieldNumber, """FIRST_QUOTE""", terminator, 0))
+            fieldNumber = fieldNumber + 1
         Else
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}", data.GetLength(0) - first))
         End If
@@ -321,15 +321,15 @@ Public NotInheritable Class CsvToFmt
             Else
                 terminator = separatorTerminator
             End If
-            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(column, 0)) & """", terminator, columnNum))
-            rowNum = rowNum + 1
+            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", fieldNumber, """" & CStr(data(column, 0)) & """", terminator, columnNum))
+            fieldNumber = fieldNumber + 1
             columnNum = columnNum + 1
         Next
         Dim lineTerminator As String
         ' The last field ends at its closing quote, when quoted, and then the file's line
         ' break. Any break other than a lone CR or LF is written as \r\n.
         lineTerminator = """" + If(quoted(data.GetLength(0) - 1), "\""", "") + If(lineSeparator = vbCr, "\r", If(lineSeparator = vbLf, "\n", "\r\n")) + """"
-        sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(data.GetLength(0) - 1, 0)) & """", lineTerminator, columnNum))
+        sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", fieldNumber, """" & CStr(data(data.GetLength(0) - 1, 0)) & """", lineTerminator, columnNum))
 
         CommandLine.WriteAllText(outFileName, sbFmt.ToString, outputEncoding)
     End Sub
