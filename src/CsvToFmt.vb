@@ -157,7 +157,7 @@ Friend Class CsvData
         Dim fieldName As String
         Dim column As Integer
         Dim fmt As FmtReader
-        Dim firstColumn As Integer
+        Dim fieldColumn As Integer
         Dim field As FmtField
         Dim unquotedName As String
 
@@ -190,26 +190,26 @@ Friend Class CsvData
             fmt = New FmtReader(fmtFileName, inputEncoding)
             ' Starting at -1 maps the first format field to column 0 when the file has its own
             ' row-number column, and to column 1 otherwise.
-            firstColumn = If(_HasRowNum, -1, 0)
+            fieldColumn = If(_HasRowNum, -1, 0)
             For Each field In fmt.Fields
                 ' Fields of length 0, such as the leading-quote field MakeFmt writes, have no
                 ' column in the parsed data and do not advance the index.
                 If field.Size = "0" Then
                     Continue For
                 End If
-                firstColumn = firstColumn + 1
+                fieldColumn = fieldColumn + 1
                 unquotedName = FmtField.GetUnquotedValue(field.Name)
                 _FieldNames.Add(unquotedName)
-                _FieldColumns(unquotedName) = firstColumn
+                _FieldColumns(unquotedName) = fieldColumn
                 ' Server column order 0 means the field is read but not loaded. Such fields
                 ' stay in FieldNames but are marked skipped.
                 _FieldSkipped(unquotedName) = (field.Order = "0")
             Next
 
-            ' firstColumn now holds the highest column index the format file needs. With no
+            ' fieldColumn now holds the highest column index the format file needs. With no
             ' row-number column and three fields it is 3, so the data needs at least 4
             ' columns.
-            If Data.GetLength(0) <= firstColumn Then
+            If Data.GetLength(0) <= fieldColumn Then
                 _HasLessColumns = True
             End If
             If HasLessColumns Then Throw New InvalidOperationException(String.Format("{0} has {1} columns while {2} has {3}", csvFileName, Data.GetLength(0) - If(HasRowNum, 0, 1), fmtFileName, _FieldColumns.Count))
