@@ -350,29 +350,29 @@ Friend NotInheritable Class DataCleaner
         If canDouble AndAlso numberFormats.Count > 1 Then
             ' Try to guess the number formet
             If (canNumberGroupComma OrElse canNumberGroupDot) Then
-                Dim pos1 As Integer = s.IndexOf(","C)
-                Dim pos2 As Integer = s.IndexOf("."C)
+                Dim commaPos As Integer = s.IndexOf(","C)
+                Dim dotPos As Integer = s.IndexOf("."C)
 
                 ' Only a value with one kind of separator says anything about grouping; both or
                 ' neither leave the flags as they are.
-                If pos1 > 0 AndAlso pos2 < 0 Then
-                    pos1 = s.LastIndexOf(","C)
+                If commaPos > 0 AndAlso dotPos < 0 Then
+                    commaPos = s.LastIndexOf(","C)
                     ' Fewer than three characters after the last comma means it can't group
                     ' digits, as in "1,5". "1,234" keeps it possible; "1,2345" rules it out
                     ' because a digit sits four places on.
-                    IF pos1 > s.Length - 4 Then
+                    IF commaPos > s.Length - 4 Then
                         canNumberGroupComma = False
                     Else
-                        IF pos1 < s.Length - 4 AndAlso "0123456789".IndexOf(s(pos1 + 4)) >=0 THen
+                        IF commaPos < s.Length - 4 AndAlso "0123456789".IndexOf(s(commaPos + 4)) >=0 THen
                             canNumberGroupComma = False
                         End IF
                     End IF
-                ElseIf pos2 > 0 AndAlso pos1 < 0 Then
-                    pos2 = s.LastIndexOf("."C)
-                    IF pos2 > s.Length - 4 Then
+                ElseIf dotPos > 0 AndAlso commaPos < 0 Then
+                    dotPos = s.LastIndexOf("."C)
+                    IF dotPos > s.Length - 4 Then
                         canNumberGroupDot = False
                     Else
-                        IF pos2 < s.Length - 4 AndAlso  "0123456789".IndexOf(s(pos2 + 4)) >=0 THen
+                        IF dotPos < s.Length - 4 AndAlso  "0123456789".IndexOf(s(dotPos + 4)) >=0 THen
                             canNumberGroupDot = False
                         End IF
                     End IF
