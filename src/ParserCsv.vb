@@ -30,27 +30,27 @@ Public Class ParserCsv
   End Function
   Public Shared Function GetColumnSeparator(ByVal text As String) As String
     If String.IsNullOrEmpty(text) Then Return Nothing
-    Dim i, j, k, l As Integer, index As Integer, firstLine As String
+    Dim commaPairCount, commaCount, semicolonCount, tabCount As Integer, index As Integer, firstLine As String
     ' Only the first line, up to the first CR or LF, is counted.
     index = text.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf})
     firstLine = If(index < 0, text, text.Substring(0, index))
-    ' Each count is the number of characters removed, so i counts two per comma pair. For
-    ' example, "a,,b,,c" gives i=4 and j=4.
-    i = firstLine.Length - firstLine.Replace(",,", "").Length
-    j = firstLine.Length - firstLine.Replace(",", "").Length
-    k = firstLine.Length - firstLine.Replace(";", "").Length
-    l = firstLine.Length - firstLine.Replace(vbTab, "").Length
+    ' Each count is the number of characters removed, so commaPairCount counts two per
+    ' comma pair. For example, "a,,b,,c" gives commaPairCount=4 and commaCount=4.
+    commaPairCount = firstLine.Length - firstLine.Replace(",,", "").Length
+    commaCount = firstLine.Length - firstLine.Replace(",", "").Length
+    semicolonCount = firstLine.Length - firstLine.Replace(";", "").Length
+    tabCount = firstLine.Length - firstLine.Replace(vbTab, "").Length
     ' Test comma-comma separator (numerous fields without data in csv file).
-    If i > 0 AndAlso i = j AndAlso j > l AndAlso j > k Then Return ",,"
+    If commaPairCount > 0 AndAlso commaPairCount = commaCount AndAlso commaCount > tabCount AndAlso commaCount > semicolonCount Then Return ",,"
     ' Test semicolon separator.
-    If k > j AndAlso k > l Then Return ";"
+    If semicolonCount > commaCount AndAlso semicolonCount > tabCount Then Return ";"
     ' Test comma separator.
-    If j > k AndAlso j > l Then Return ","
+    If commaCount > semicolonCount AndAlso commaCount > tabCount Then Return ","
     ' Test tab separator.
-    If l > k AndAlso l > j Then Return vbTab
-    ' Ties fall through to here, where any semicolon wins. For example, "a,b;c" gives j=1 and
-    ' k=1, so ";".
-    If k > 0 Then Return ";"
+    If tabCount > semicolonCount AndAlso tabCount > commaCount Then Return vbTab
+    ' Ties fall through to here, where any semicolon wins. For example, "a,b;c" gives
+    ' commaCount=1 and semicolonCount=1, so ";".
+    If semicolonCount > 0 Then Return ";"
     Return vbNullChar
   End Function
   Public Shared Function GetLineSeparator(ByVal text As String) As String
