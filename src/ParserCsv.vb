@@ -80,15 +80,15 @@ Public Class ParserCsv
     Dim columnData As New List(Of String)
     Dim field As String = Nothing
     ' Get column names.
-    Dim p As New CsvReader(text, fieldSeparator, stringDelimiter)
-    Dim state As CsvReaderState = p.ReadNext()
+    Dim reader As New CsvReader(text, fieldSeparator, stringDelimiter)
+    Dim state As CsvReaderState = reader.ReadNext()
     While state <> CsvReaderState.RowEnd
       Select Case state
         Case CsvReaderState.ColumnEnd ' Get column.
-          If unquote Then p.GetUnquotedValue(field) Else p.GetValue(field)
+          If unquote Then reader.GetUnquotedValue(field) Else reader.GetValue(field)
           columnData.Add(field)
       End Select
-      state = p.ReadNext()
+      state = reader.ReadNext()
     End While
     ' Set "_RowNum" column status.
     rowNumColumn = If(String.Equals(columnData(0), "_RowNum", StringComparison.OrdinalIgnoreCase), 0, 1)
@@ -111,7 +111,7 @@ Public Class ParserCsv
       Select Case state
         Case CsvReaderState.ColumnEnd
           j += 1
-          If unquote Then p.GetUnquotedValue(field) Else p.GetValue(field)
+          If unquote Then reader.GetUnquotedValue(field) Else reader.GetValue(field)
           If j <= k Then
             arr(j, i) = field
           Else
@@ -124,7 +124,7 @@ Public Class ParserCsv
           ' Data rows are numbered from 0, so the first data row (i=1) gets 0.
           If rowNumColumn = 1 Then arr(0, i) = i - 1
       End Select
-      state = p.ReadNext()
+      state = reader.ReadNext()
     End While
   End Sub
   Friend Sub GetNextUrl(ByVal text As String, ByRef nextUrl As String) Implements IParser.GetNextUrl
