@@ -77,7 +77,7 @@ Public Class ParserCsv
     Dim columnName As String
     fieldSeparator = If(String.IsNullOrEmpty(separator), GetColumnSeparator(text), separator)
     stringDelimiter = GetStringDelimiter(text, fieldSeparator)
-    Dim columnData As New List(Of String)
+    Dim columnNames As New List(Of String)
     Dim field As String = Nothing
     ' Get column names.
     Dim reader As New CsvReader(text, fieldSeparator, stringDelimiter)
@@ -86,22 +86,22 @@ Public Class ParserCsv
       Select Case state
         Case CsvReaderState.ColumnEnd ' Get column.
           If unquote Then reader.GetUnquotedValue(field) Else reader.GetValue(field)
-          columnData.Add(field)
+          columnNames.Add(field)
       End Select
       state = reader.ReadNext()
     End While
     ' Set "_RowNum" column status.
-    rowNumColumn = If(String.Equals(columnData(0), "_RowNum", StringComparison.OrdinalIgnoreCase), 0, 1)
+    rowNumColumn = If(String.Equals(columnNames(0), "_RowNum", StringComparison.OrdinalIgnoreCase), 0, 1)
     ' Create array and get data.
     Dim rowCount As Integer = CsvReader.GetRowCount(text, stringDelimiter)
     ' arr is indexed (column, row), and row 0 holds the header names.
-    ReDim arr(columnData.Count + rowNumColumn - 1, rowCount - 1)
+    ReDim arr(columnNames.Count + rowNumColumn - 1, rowCount - 1)
     i = 0
     ' j starts one before the first data column: at 0 when the numbering column is added,
     ' otherwise at -1.
     j = rowNumColumn - 1
     If rowNumColumn = 1 Then arr(0, 0) = "_RowNum"
-    For Each columnName In columnData
+    For Each columnName In columnNames
       j += 1
       arr(j, i) = columnName
     Next
