@@ -286,12 +286,10 @@ Public Class ArrayToCsvConverter
                     End If
                 Case "System.DateTime"
                     If Not String.IsNullOrEmpty(DateTimeFormat) Then
-                        Dim v As String
                         Dim dt As DateTime
                         Try
                             dt = CDate(value)
-                            v = dt.ToString(DateTimeFormat, CultureInfo.InvariantCulture)
-                            value = v
+                            value = dt.ToString(DateTimeFormat, CultureInfo.InvariantCulture)
                         Catch ex As System.FormatException
                             DateTimeFormat = Nothing
                             value = String.Format(CultureInfo.InvariantCulture, "{0}", value)
