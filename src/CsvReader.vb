@@ -105,7 +105,7 @@ Public Class CsvReader
 		Me.ColumnSeparator = If(String.IsNullOrEmpty(columnSeparator), String.Empty, columnSeparator)
 		Me.StringDelimiter = stringDelimiter
 		Me.QuotedDelimiter = stringDelimiter & stringDelimiter
-		Me.ColumnSeparatorFirstChar = If(String.IsNullOrEmpty(columnSeparator), ChrW(0), columnSeparator(0))
+		Me.ColumnSeparatorFirstChar = If(String.IsNullOrEmpty(columnSeparator), ControlChars.NullChar, columnSeparator(0))
 
 		' With no separator only quotes and line breaks stop the scan, so each row comes out as a
 		' single value.
