@@ -351,11 +351,11 @@ Public NotInheritable Class CsvToInsert
             End If
         End If
 
-        Dim loc As DbProvider = Nothing
-        SqlExec.ParseConnectionString(connectionString, loc)
+        Dim provider As DbProvider = Nothing
+        SqlExec.ParseConnectionString(connectionString, provider)
 
         Dim conn = New DbObjectConnection()
-        conn.SetConnectionString(loc.ProviderName, connectionString)
+        conn.SetConnectionString(provider.ProviderName, connectionString)
 
         Dim objInfo = New DbObjectInfo()
         Dim fields = New List(Of DbFieldInfo)()
