@@ -196,25 +196,25 @@ Public NotInheritable Class CsvToInsert
             Return
         End If
 
-        Dim pk = 0
-        Dim id = 0
+        Dim keyCount = 0
+        Dim identityCount = 0
         For Each field In fields
             ' _RowNum is never a key, even when its values are unique. Clearing it here,
-            ' before counting, keeps it out of pk and id.
+            ' before counting, keeps it out of keyCount and identityCount.
             If String.Equals(field.FieldName, "_RowNum", StringComparison.OrdinalIgnoreCase) Then
                 field.IsPrimaryKey = False
                 field.IsIdentity = False
             End If
             If field.IsPrimaryKey Then
-                pk += 1
+                keyCount += 1
             End If
             If field.IsIdentity Then
-                id += 1
+                identityCount += 1
             End If
         Next
 
         ' With no unique column, a synthetic integer identity ID is added as the first column.
-        If pk = 0 Then
+        If keyCount = 0 Then
             Dim primaryKey = New DbCreateTableFieldInfo() With {
                 .FieldName = "ID",
                 .SystemType = GetType(Integer)
@@ -225,17 +225,17 @@ Public NotInheritable Class CsvToInsert
             primaryKey.IsIdentity = True
 
             fields.Insert(0, primaryKey)
-        ElseIf pk <> 1 Then
-            ' Because identity implies key, id = 1 leaves exactly that one identity field as
-            ' the key.
-            If id = 1 Then
+        ElseIf keyCount <> 1 Then
+            ' Because identity implies key, identityCount = 1 leaves exactly that one identity
+            ' field as the key.
+            If identityCount = 1 Then
                 'Clear primary key flag for all fields except identity
                 For Each field In fields
                     If field.IsPrimaryKey AndAlso Not field.IsIdentity Then
                         field.IsPrimaryKey = False
                     End If
                 Next
-            ElseIf id = 0 Then
+            ElseIf identityCount = 0 Then
                 'Keep just one primary key field, and clear primary key flag for all other fields
                 Dim keep = False
                 ' The first key column in field order wins.
