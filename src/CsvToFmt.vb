@@ -3,7 +3,7 @@ Imports System.Text
 Friend Class FmtField
     Public Number As String
     Public DataType As String
-    Public F As String
+    Public PrefixLength As String
     Public Size As String
     Public Separator As String
     Public Order As String
@@ -62,7 +62,7 @@ Friend Class FmtReader
         field = New FmtField
         ReadField(s, position, field.Number)
         ReadField(s, position, field.DataType)
-        ReadField(s, position, field.F)
+        ReadField(s, position, field.PrefixLength)
         ReadField(s, position, field.Size)
         ReadField(s, position, field.Separator)
         ReadField(s, position, field.Order)
