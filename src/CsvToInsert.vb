@@ -384,9 +384,7 @@ Public NotInheritable Class CsvToInsert
             ElseIf objInfo.ObjectType.TypeName Is Nothing Then
                 Throw New ArgumentException(String.Format(Globalization.CultureInfo.InvariantCulture, My.Resources.DatabaseObjectNotExists, table))
             ElseIf objInfo.ObjectType.IsDbTableOrView Then
-                Dim opLoadFields = loader.LoadFields(objInfo.ObjectSchema, objInfo.ObjectName, Nothing, objInfo.ObjectType, fields)
-
-                If Not opLoadFields Then
+                If Not loader.LoadFields(objInfo.ObjectSchema, objInfo.ObjectName, Nothing, objInfo.ObjectType, fields) Then
                     Throw New InvalidOperationException(DbLastExecuteStatus.LastMessage)
                 End If
 
@@ -396,9 +394,7 @@ Public NotInheritable Class CsvToInsert
                     f.Connection = conn
                 Next
             ElseIf objInfo.ObjectType.IsDbRoutine Then
-                Dim opLoadParams = loader.LoadParameters(objInfo.ObjectSchema, objInfo.ObjectName, params)
-
-                If Not opLoadParams Then
+                If Not loader.LoadParameters(objInfo.ObjectSchema, objInfo.ObjectName, params) Then
                     Throw New InvalidOperationException(DbLastExecuteStatus.LastMessage)
                 End If
 
