@@ -5,7 +5,7 @@ Friend Class FmtField
     Public DataType As String
     Public PrefixLength As String
     Public Size As String
-    Public Separator As String
+    Public Terminator As String
     Public Order As String
     Public Name As String
     Public Collation As String
@@ -64,7 +64,7 @@ Friend Class FmtReader
         ReadField(s, position, field.DataType)
         ReadField(s, position, field.PrefixLength)
         ReadField(s, position, field.Size)
-        ReadField(s, position, field.Separator)
+        ReadField(s, position, field.Terminator)
         ReadField(s, position, field.Order)
         ReadField(s, position, field.Name)
         ReadField(s, position, field.Collation)
