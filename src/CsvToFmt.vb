@@ -3,9 +3,9 @@ Imports System.Text
 Friend Class FmtField
     Public Number As String
     Public DataType As String
-    Public F As String
+    Public PrefixLength As String
     Public Size As String
-    Public Separator As String
+    Public Terminator As String
     Public Order As String
     Public Name As String
     Public Collation As String
@@ -62,9 +62,9 @@ Friend Class FmtReader
         field = New FmtField
         ReadField(s, position, field.Number)
         ReadField(s, position, field.DataType)
-        ReadField(s, position, field.F)
+        ReadField(s, position, field.PrefixLength)
         ReadField(s, position, field.Size)
-        ReadField(s, position, field.Separator)
+        ReadField(s, position, field.Terminator)
         ReadField(s, position, field.Order)
         ReadField(s, position, field.Name)
         ReadField(s, position, field.Collation)
@@ -157,7 +157,7 @@ Friend Class CsvData
         Dim fieldName As String
         Dim column As Integer
         Dim fmt As FmtReader
-        Dim firstColumn As Integer
+        Dim fieldColumn As Integer
         Dim field As FmtField
         Dim unquotedName As String
 
@@ -190,26 +190,26 @@ Friend Class CsvData
             fmt = New FmtReader(fmtFileName, inputEncoding)
             ' Starting at -1 maps the first format field to column 0 when the file has its own
             ' row-number column, and to column 1 otherwise.
-            firstColumn = If(_HasRowNum, -1, 0)
+            fieldColumn = If(_HasRowNum, -1, 0)
             For Each field In fmt.Fields
                 ' Fields of length 0, such as the leading-quote field MakeFmt writes, have no
                 ' column in the parsed data and do not advance the index.
                 If field.Size = "0" Then
                     Continue For
                 End If
-                firstColumn = firstColumn + 1
+                fieldColumn = fieldColumn + 1
                 unquotedName = FmtField.GetUnquotedValue(field.Name)
                 _FieldNames.Add(unquotedName)
-                _FieldColumns(unquotedName) = firstColumn
+                _FieldColumns(unquotedName) = fieldColumn
                 ' Server column order 0 means the field is read but not loaded. Such fields
                 ' stay in FieldNames but are marked skipped.
                 _FieldSkipped(unquotedName) = (field.Order = "0")
             Next
 
-            ' firstColumn now holds the highest column index the format file needs. With no
+            ' fieldColumn now holds the highest column index the format file needs. With no
             ' row-number column and three fields it is 3, so the data needs at least 4
             ' columns.
-            If Data.GetLength(0) <= firstColumn Then
+            If Data.GetLength(0) <= fieldColumn Then
                 _HasLessColumns = True
             End If
             If HasLessColumns Then Throw New InvalidOperationException(String.Format("{0} has {1} columns while {2} has {3}", csvFileName, Data.GetLength(0) - If(HasRowNum, 0, 1), fmtFileName, _FieldColumns.Count))
@@ -250,20 +250,20 @@ Public NotInheritable Class CsvToFmt
         ' Column 0 is scanned only when the file carries its own row-number column. Otherwise
         ' the scan and the format file start at column 1.
         Dim first As Integer = If(ParserCsv.HasRowNum(text), 0, 1)
-        Dim unquote(data.GetLength(0) - 1) As Boolean
+        Dim quoted(data.GetLength(0) - 1) As Boolean
         Dim row, column As Integer
         ' The first index of data selects the column and the second the row, with row 0 as the
-        ' header, so row here walks columns.
-        For row = first To data.GetLength(0) - 1
+        ' header.
+        For column = first To data.GetLength(0) - 1
             ' A column counts as quoted only when every data cell is a quoted string. An empty
             ' cell clears the flag, and a header-only file leaves it True.
-            unquote(row) = True
-            If data(row, 0) IsNot Nothing AndAlso TypeOf data(row, 0) Is String AndAlso CStr(data(row, 0)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(row, 0)).EndsWith("""", StringComparison.Ordinal) Then
-                data(row, 0) = CStr(data(row, 0)).Substring(1, CStr(data(row, 0)).Length - 2)
+            quoted(column) = True
+            If data(column, 0) IsNot Nothing AndAlso TypeOf data(column, 0) Is String AndAlso CStr(data(column, 0)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(column, 0)).EndsWith("""", StringComparison.Ordinal) Then
+                data(column, 0) = CStr(data(column, 0)).Substring(1, CStr(data(column, 0)).Length - 2)
             End If
-            For column = 1 To data.GetLength(1) - 1
-                If data(row, column) IsNot Nothing AndAlso TypeOf data(row, column) Is String AndAlso CStr(data(row, column)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(row, column)).EndsWith("""", StringComparison.Ordinal) Then Continue For
-                unquote(row) = False
+            For row = 1 To data.GetLength(1) - 1
+                If data(column, row) IsNot Nothing AndAlso TypeOf data(column, row) Is String AndAlso CStr(data(column, row)).StartsWith("""", StringComparison.Ordinal) AndAlso CStr(data(column, row)).EndsWith("""", StringComparison.Ordinal) Then Continue For
+                quoted(column) = False
                 Exit For
             Next
         Next
@@ -280,56 +280,56 @@ Public NotInheritable Class CsvToFmt
 
         sbFmt.AppendLine("9.0")
 
-        Dim dataType1 As String
-        Dim dataType2 As String
-        Dim dataType3 As String
-        Dim dataType4 As String
+        Dim separatorTerminator As String
+        Dim closingQuoteTerminator As String
+        Dim bothQuotesTerminator As String
+        Dim openingQuoteTerminator As String
         ' Each field's terminator runs from the end of its value to the start of the next one.
         ' It holds the closing quote if this column is quoted, then the separator, then the
         ' opening quote if the next column is quoted. With a comma and a double quote,
-        ' dataType3 is "\",\"", which matches "," between two quoted values.
-        dataType1 = """" + columnSeparator + """"
-        dataType2 = """\" + stringDelimiter + columnSeparator + """"
-        dataType3 = """\" + stringDelimiter + columnSeparator + "\" + stringDelimiter + """"
-        dataType4 = """" + columnSeparator + "\" + stringDelimiter + """"
+        ' bothQuotesTerminator is "\",\"", which matches "," between two quoted values.
+        separatorTerminator = """" + columnSeparator + """"
+        closingQuoteTerminator = """\" + stringDelimiter + columnSeparator + """"
+        bothQuotesTerminator = """\" + stringDelimiter + columnSeparator + "\" + stringDelimiter + """"
+        openingQuoteTerminator = """" + columnSeparator + "\" + stringDelimiter + """"
 
-        Dim rowNum As Integer
+        Dim fieldNumber As Integer
         Dim columnNum As Integer
-        rowNum = 1
+        fieldNumber = 1
         columnNum = 1
-        Dim dataType As String
+        Dim terminator As String
         ' When the first column is quoted, an extra field with length 0 and server order 0
         ' consumes each line's opening quote, so the field count gets one more. CsvData drops
         ' this field again because its size is 0.
-        If unquote(first) Then
-            dataType = """\" + stringDelimiter + """"
+        If quoted(first) Then
+            terminator = """\" + stringDelimiter + """"
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}", data.GetLength(0) - first + 1))
-            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  0    {2,-8}     {3,-2}  {1,-30} """"", rowNum, """FIRST_QUOTE""", dataType, 0))
-            rowNum = rowNum + 1
+            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  0    {2,-8}     {3,-2}  {1,-30} """"", fieldNumber, """FIRST_QUOTE""", terminator, 0))
+            fieldNumber = fieldNumber + 1
         Else
             sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0}", data.GetLength(0) - first))
         End If
         ' This covers all columns except the last, which ends at the line break and is written
         ' below.
         For column = first To data.GetLength(0) - 2
-            If unquote(column) AndAlso unquote(column + 1) Then
-                dataType = dataType3
-            ElseIf unquote(column) Then
-                dataType = dataType2
-            ElseIf unquote(column + 1) Then
-                dataType = dataType4
+            If quoted(column) AndAlso quoted(column + 1) Then
+                terminator = bothQuotesTerminator
+            ElseIf quoted(column) Then
+                terminator = closingQuoteTerminator
+            ElseIf quoted(column + 1) Then
+                terminator = openingQuoteTerminator
             Else
-                dataType = dataType1
+                terminator = separatorTerminator
             End If
-            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(column, 0)) & """", dataType, columnNum))
-            rowNum = rowNum + 1
+            sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", fieldNumber, """" & CStr(data(column, 0)) & """", terminator, columnNum))
+            fieldNumber = fieldNumber + 1
             columnNum = columnNum + 1
         Next
-        Dim lineDataType As String
+        Dim lineTerminator As String
         ' The last field ends at its closing quote, when quoted, and then the file's line
         ' break. Any break other than a lone CR or LF is written as \r\n.
-        lineDataType = """" + If(unquote(data.GetLength(0) - 1), "\""", "") + If(lineSeparator = vbCr, "\r", If(lineSeparator = vbLf, "\n", "\r\n")) + """"
-        sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", rowNum, """" & CStr(data(data.GetLength(0) - 1, 0)) & """", lineDataType, columnNum))
+        lineTerminator = """" + If(quoted(data.GetLength(0) - 1), "\""", "") + If(lineSeparator = vbCr, "\r", If(lineSeparator = vbLf, "\n", "\r\n")) + """"
+        sbFmt.AppendLine(String.Format(Globalization.CultureInfo.InvariantCulture, "{0,-2}  SQLCHAR   0  255  {2,-8}     {3,-2}  {1,-30} """"", fieldNumber, """" & CStr(data(data.GetLength(0) - 1, 0)) & """", lineTerminator, columnNum))
 
         CommandLine.WriteAllText(outFileName, sbFmt.ToString, outputEncoding)
     End Sub

@@ -30,27 +30,27 @@ Public Class ParserCsv
   End Function
   Public Shared Function GetColumnSeparator(ByVal text As String) As String
     If String.IsNullOrEmpty(text) Then Return Nothing
-    Dim i, j, k, l As Integer, index As Integer, firstLine As String
+    Dim commaPairCount, commaCount, semicolonCount, tabCount As Integer, index As Integer, firstLine As String
     ' Only the first line, up to the first CR or LF, is counted.
     index = text.IndexOfAny(New Char() {ControlChars.Cr, ControlChars.Lf})
     firstLine = If(index < 0, text, text.Substring(0, index))
-    ' Each count is the number of characters removed, so i counts two per comma pair. For
-    ' example, "a,,b,,c" gives i=4 and j=4.
-    i = firstLine.Length - firstLine.Replace(",,", "").Length
-    j = firstLine.Length - firstLine.Replace(",", "").Length
-    k = firstLine.Length - firstLine.Replace(";", "").Length
-    l = firstLine.Length - firstLine.Replace(vbTab, "").Length
+    ' Each count is the number of characters removed, so commaPairCount counts two per
+    ' comma pair. For example, "a,,b,,c" gives commaPairCount=4 and commaCount=4.
+    commaPairCount = firstLine.Length - firstLine.Replace(",,", "").Length
+    commaCount = firstLine.Length - firstLine.Replace(",", "").Length
+    semicolonCount = firstLine.Length - firstLine.Replace(";", "").Length
+    tabCount = firstLine.Length - firstLine.Replace(vbTab, "").Length
     ' Test comma-comma separator (numerous fields without data in csv file).
-    If i > 0 AndAlso i = j AndAlso j > l AndAlso j > k Then Return ",,"
+    If commaPairCount > 0 AndAlso commaPairCount = commaCount AndAlso commaCount > tabCount AndAlso commaCount > semicolonCount Then Return ",,"
     ' Test semicolon separator.
-    If k > j AndAlso k > l Then Return ";"
+    If semicolonCount > commaCount AndAlso semicolonCount > tabCount Then Return ";"
     ' Test comma separator.
-    If j > k AndAlso j > l Then Return ","
+    If commaCount > semicolonCount AndAlso commaCount > tabCount Then Return ","
     ' Test tab separator.
-    If l > k AndAlso l > j Then Return vbTab
-    ' Ties fall through to here, where any semicolon wins. For example, "a,b;c" gives j=1 and
-    ' k=1, so ";".
-    If k > 0 Then Return ";"
+    If tabCount > semicolonCount AndAlso tabCount > commaCount Then Return vbTab
+    ' Ties fall through to here, where any semicolon wins. For example, "a,b;c" gives
+    ' commaCount=1 and semicolonCount=1, so ";".
+    If semicolonCount > 0 Then Return ";"
     Return vbNullChar
   End Function
   Public Shared Function GetLineSeparator(ByVal text As String) As String
@@ -77,31 +77,31 @@ Public Class ParserCsv
     Dim columnName As String
     fieldSeparator = If(String.IsNullOrEmpty(separator), GetColumnSeparator(text), separator)
     stringDelimiter = GetStringDelimiter(text, fieldSeparator)
-    Dim columnData As New List(Of String)
+    Dim columnNames As New List(Of String)
     Dim field As String = Nothing
     ' Get column names.
-    Dim p As New CsvReader(text, fieldSeparator, stringDelimiter)
-    Dim state As CsvReaderState = p.ReadNext()
+    Dim reader As New CsvReader(text, fieldSeparator, stringDelimiter)
+    Dim state As CsvReaderState = reader.ReadNext()
     While state <> CsvReaderState.RowEnd
       Select Case state
         Case CsvReaderState.ColumnEnd ' Get column.
-          If unquote Then p.GetUnquotedValue(field) Else p.GetValue(field)
-          columnData.Add(field)
+          If unquote Then reader.GetUnquotedValue(field) Else reader.GetValue(field)
+          columnNames.Add(field)
       End Select
-      state = p.ReadNext()
+      state = reader.ReadNext()
     End While
     ' Set "_RowNum" column status.
-    rowNumColumn = If(String.Equals(columnData(0), "_RowNum", StringComparison.OrdinalIgnoreCase), 0, 1)
+    rowNumColumn = If(String.Equals(columnNames(0), "_RowNum", StringComparison.OrdinalIgnoreCase), 0, 1)
     ' Create array and get data.
     Dim rowCount As Integer = CsvReader.GetRowCount(text, stringDelimiter)
     ' arr is indexed (column, row), and row 0 holds the header names.
-    ReDim arr(columnData.Count + rowNumColumn - 1, rowCount - 1)
+    ReDim arr(columnNames.Count + rowNumColumn - 1, rowCount - 1)
     i = 0
     ' j starts one before the first data column: at 0 when the numbering column is added,
     ' otherwise at -1.
     j = rowNumColumn - 1
     If rowNumColumn = 1 Then arr(0, 0) = "_RowNum"
-    For Each columnName In columnData
+    For Each columnName In columnNames
       j += 1
       arr(j, i) = columnName
     Next
@@ -111,7 +111,7 @@ Public Class ParserCsv
       Select Case state
         Case CsvReaderState.ColumnEnd
           j += 1
-          If unquote Then p.GetUnquotedValue(field) Else p.GetValue(field)
+          If unquote Then reader.GetUnquotedValue(field) Else reader.GetValue(field)
           If j <= k Then
             arr(j, i) = field
           Else
@@ -124,7 +124,7 @@ Public Class ParserCsv
           ' Data rows are numbered from 0, so the first data row (i=1) gets 0.
           If rowNumColumn = 1 Then arr(0, i) = i - 1
       End Select
-      state = p.ReadNext()
+      state = reader.ReadNext()
     End While
   End Sub
   Friend Sub GetNextUrl(ByVal text As String, ByRef nextUrl As String) Implements IParser.GetNextUrl
