@@ -65,9 +65,9 @@ Public Class DbObjectInfo
 
     ''' <summary>
     ''' </summary>
-    ''' <remarkes>
+    ''' <remarks>
     ''' This property is initialized from <see cref="ObjectName"/> setter.
-    ''' </remarkes>
+    ''' </remarks>
     Public Property ObjectSchema() As String Implements IDbObjectInfo.ObjectSchema
         Get
             Return _ObjectSchema
@@ -90,9 +90,9 @@ Public Class DbObjectInfo
 
     ''' <summary>
     ''' </summary>
-    ''' <remarkes>
+    ''' <remarks>
     ''' Setter initializes <see cref="ObjectSchema"/> property. 
-    ''' </remarkes>
+    ''' </remarks>
     Public Property ObjectName() As String Implements IDbObjectInfo.ObjectName
         Get
             Return _ObjectName
