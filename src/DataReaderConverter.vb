@@ -181,7 +181,7 @@ Public Class DataReaderToCsvConverter
             i = -1
             For Each schemaRow As System.Data.DataRow In schemaTable.Rows
                 i += 1
-                Dim columnName As String = CType(schemaRow("ColumnName"), String)
+                Dim columnName As String = reader.GetName(i)
                 Dim dataType As Object = schemaRow("DataType")
                 Dim datatypeName As String = If(TypeOf dataType Is Type, DirectCast(dataType, Type).FullName, CStr(dataType))
                 Dim providerType As Object

@@ -115,9 +115,9 @@ Public Class DbQueryBuilderTableMerge
             binding.TableColumn = -1
 
             If server.ServerType = DbServerType.PostgreSQL Then
-                ' PostgreSQL literals are cast to the column type. With DataType "integer" a
-                ' row value comes out as "5::integer AS id".
-                binding.ValueFormat = "{1}::" & binding.DataTypeProperties.DataType & " AS {0}"
+                ' PostgreSQL literals are cast to the column type as the server names it, with its
+                ' length when it has one: "5::integer AS id" or "'ab'::character(3) AS c".
+                binding.ValueFormat = "{1}::" & field.DataType & If(String.IsNullOrEmpty(field.MaxLength), "", "(" & field.MaxLength & ")") & " AS {0}"
             End If
 
             Dim column As Integer

@@ -140,6 +140,16 @@ Public Class CsvToSqlTests
         ' Run again, the merge changes nothing.
         Ok(folder, "execute", connection, "merge.sql")
         Assert.Equal(found, Rows(folder, connection, table))
+
+        ' PostgreSQL casts the inserted values to the column types, and a timestamp(3) and a char(3)
+        ' value stay whole.
+        If IsPg(connection) Then
+            Ok(folder, "execute", connection, "DROP TABLE IF EXISTS " & table & "_t; CREATE TABLE " & table & "_t (id int PRIMARY KEY, at timestamp(3), c char(3))")
+            File.WriteAllText(Path.Combine(folder, "t.csv"), "id,at,c" & vbLf & "1,2024-01-02 03:04:05.123,xyz" & vbLf)
+            Ok(folder, "merge", connection, "t.csv", "t.sql", "/table=" & table & "_t")
+            Ok(folder, "execute", connection, "t.sql")
+            Assert.Contains("1;""2024-01-02 03:04:05.123"";""xyz""", Ok(folder, "execute", connection, "SELECT id, at::text AS at, c FROM " & table & "_t", "/asCsv"))
+        End If
     End Sub
 
     <Theory>

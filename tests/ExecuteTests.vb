@@ -115,6 +115,8 @@ Public Class ExecuteTests
         Assert.Equal("""src"",id,amount,'name',created,'note'" & vbLf &
                      """pg"",1,12.50,'a;b \""q\""',2024-01-02 03:04,''" & vbLf &
                      """pg"",2,-3.25,'plain',2024-01-02 03:04,'x'" & vbLf, output)
+        ' A column that the query leaves unnamed is headed with the name the server gives it.
+        Assert.Equal("?column?;""b""" & vbLf & "1;""x""" & vbLf, RunOk(folder, "execute", "pgnet", "select 1, 'x' as b", "/asCsv"))
 
         File.WriteAllText(Path.Combine(folder, "page.htm"), "<html><head><title>{title}</title></head><body>[rows]</body></html>")
         RunOk(folder, "execute", "mynet", "select 5 as n", "out.htm", "/template=page.htm", "/title=Report", "/placeHolder=[rows]")
